@@ -507,7 +507,7 @@ ErrHandler:
         strZipDay = ""
         strZipYear = ""
         strZipfullDate = ""
-        strZipDay = Day(Today)
+        strZipDay = DateAndTime.Day(Today)
         ' Runs only on days 1 to 5. DateAdd takes the previous month, so in January it checks
         ' December of the year before.
         If strZipDay = 1 Or strZipDay = 2 Or strZipDay = 3 Or strZipDay = 4 Or strZipDay = 5 Then

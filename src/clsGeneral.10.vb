@@ -223,11 +223,11 @@ Herr:
         ' The Double becomes text under the current culture, so the split looks for g_DecimalSep.
         ' With two decimals, 1.23 gives Z = 1.2 here and X = 3 from the last digit, which the
         ' query reads as X=.03.
-        d_lclZTemp = Mid(ZUpperZLower, 1, InStr(1, ZUpperZLower, g_DecimalSep) + 1)
+        d_lclZTemp = Mid(ZUpperZLower, 1, InStr(1, CStr(ZUpperZLower), g_DecimalSep) + 1)
         ' "-0.0" and "0.0" both parse to 0, so the sign survives only in the text. A leading minus
         ' picks the smallest table probability for Z = 0, any other value the largest.
         If d_lclZTemp = 0 Then
-            i_lclIndex = InStr(1, ZUpperZLower, "-")
+            i_lclIndex = InStr(1, CStr(ZUpperZLower), "-")
             If i_lclIndex = 1 Then
                 s_lclSqlStr = "select min(StdNormalProb) as StdNormalProbValue from ZValue where Z =" & ReplaceCommaByDecimal(d_lclZTemp) & " and X=." & 0.0 & ReplaceCommaByDecimal(d_lclZUpperZLower)
             Else

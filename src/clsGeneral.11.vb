@@ -102,7 +102,7 @@ ErrHandler:
         Dim s_lclXValue, s_lclZValue As String
 
         i_lclDecimalPos = 0 : d_lclProb = 0 : s_lclZValue = "" : s_lclXValue = ""
-        i_lclDecimalPos = InStr(1, value, ".")
+        i_lclDecimalPos = InStr(1, CStr(value), ".")
 
         If i_lclDecimalPos <> 0 Then
             'z value is fetched

@@ -27,22 +27,6 @@ Partial Friend Class clsGeneral
         Dim BelowOutSpecXPosL() As Double
     End Structure
 
-    Private Structure LOGFONT
-        Dim lfHeight As Integer
-        Dim lfWidth As Integer
-        Dim lfEscapement As Integer
-        Dim lfOrientation As Integer
-        Dim lfWeight As Integer
-        Dim lfItalic As Byte
-        Dim lfUnderline As Byte
-        Dim lfStrikeOut As Byte
-        Dim lfCharSet As Byte
-        Dim lfOutPrecision As Byte
-        Dim lfClipPrecision As Byte
-        Dim lfQuality As Byte
-        Dim lfPitchAndFamily As Byte
-        Dim lfFaceName As String
-    End Structure
 
     'Variables for Normal distribution chart
 #End Region

@@ -241,7 +241,7 @@ SrvErr:
     ''' Only mode "V" runs a query. Rows come back in parameter sequence order, and a parameter is
     ''' listed only if it has matching rows in both partparameter and unitofmeasurement.
     ''' </summary>
-    Function PopulatePartPara(ByVal vPartCode As String, ByVal vProcessCode, ByVal lclmode As String) As Odbc.OdbcDataReader
+    Function PopulatePartPara(ByVal vPartCode As String, ByVal vProcessCode As String, ByVal lclmode As String) As Odbc.OdbcDataReader
 
         On Error GoTo SrvErr
 

@@ -189,7 +189,7 @@ Partial Friend Class frmReadingData
 			' stay open.
 			objExcelApp.ActiveWorkbook.Close(0)
 			objExcelApp.Quit()
-			System.Runtime.InteropServices.Marshal.FinalReleaseComObject(objExcelApp)
+			If System.Runtime.InteropServices.Marshal.IsComObject(objExcelApp) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(objExcelApp)
 			objExcelApp = Nothing
 		End If
 

@@ -101,7 +101,7 @@ Partial Friend Class frmReadingData
                             s_lclCSVFileReadingDate = Trim(Mid(TempStr1, 1, datecount - 1))
                             ' Rebuilds the date as month-day-year without zero padding, after
                             ' parsing it with the current culture.
-                            s_lclCSVFileReadingDate = Month(s_lclCSVFileReadingDate) & "-" & Day(s_lclCSVFileReadingDate) & "-" & Year(s_lclCSVFileReadingDate)
+                            s_lclCSVFileReadingDate = Month(s_lclCSVFileReadingDate) & "-" & DateAndTime.Day(s_lclCSVFileReadingDate) & "-" & Year(s_lclCSVFileReadingDate)
                             s_lclCSVFileReadingTime = Trim(Mid(TempStr1, datecount + 1, Len(TempStr1)))
                         End If
                     End If

@@ -4,7 +4,6 @@ Imports Microsoft.VisualBasic.Compatibility
 Partial Friend Class frmReadingData
 	Inherits System.Windows.Forms.Form
 	
-	Private Const VK_ESCAPE As Integer = &H1BS
 	
     ''' <summary>
     ''' Walks every running job and parameter. When a parameter's sampling interval has run out

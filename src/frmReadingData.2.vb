@@ -59,7 +59,7 @@ ErrHand:
 
             ' The name is day, month and year with no zero padding, so 5 March 2024 gives
             ' "532024.txt".
-            FileName = Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt"
+            FileName = DateAndTime.Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt"
 
             ' The log folder and file are created before the two writes below.
             CreateLogFileFolderFile(FileName)

@@ -318,7 +318,7 @@ err_Renamed:
 		oFSO2 = CreateObject("Scripting.FileSystemObject")
 		' Day and month are not zero-padded, so day 1 month 12 and day 11 month 2 both begin
 		' "112".
-		s_FileName = CStr(Day(Now.Date)) & CStr(Month(Now.Date)) & CStr(Year(Now.Date)) & ".txt"
+		s_FileName = CStr(DateAndTime.Day(Now.Date)) & CStr(Month(Now.Date)) & CStr(Year(Now.Date)) & ".txt"
 		' A missing folder is created together with an empty log file, so the append branch below
 		' is taken.
 		If oFSO2.FolderExists(s_FolderPath) = False Then

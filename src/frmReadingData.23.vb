@@ -29,7 +29,7 @@ Partial Friend Class frmReadingData
         fso = CreateObject("Scripting.FileSystemObject")
         ' No zero padding is added, so day 5 and month 3 give "53" followed by the four year
         ' digits. Keep this pattern if other code looks these files up by name.
-        sFile = Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt"
+        sFile = DateAndTime.Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt"
         ' CreateFolder needs the parent to exist, so levels are created top-down and only when
         ' missing. Every branch leaves Path ending in Unscanned\<s_MappedFolder>\.
         If fso.FolderExists(Path) = False Then
@@ -157,7 +157,7 @@ ErrHndl:
         sFile = ""
         Path = My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles\"
         fso = CreateObject("Scripting.FileSystemObject")
-        sFile = Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt"
+        sFile = DateAndTime.Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt"
         'To Supress dialog box
         If fso.FolderExists(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles") = False Then
             fso.CreateFolder(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles")
