@@ -60,6 +60,7 @@ Module ModCommon
     Public gblBackEnd As String = "SQLSERVER"
     Public gblServer As String = ""
     Public gblServerName As String = ""
+    Public gblCompanyName As String = ""
     Public gblLocalHostName As String = ""
     Public gblHostnameWinHandle As String = ""
     Public gblLoggedInUser As String = ""
@@ -88,7 +89,8 @@ Module ModCommon
     Public db As New ADODB.Connection
     Public Cnn As OdbcConnection
     ''' <summary>The plant database of the SELLANEX Sanand, Mirabex MySQL and Telrevex modes.</summary>
-    Public CnnPlant As OdbcConnection
+    Public CnnPlant As Common.DbConnection
+    Private f_lclPlantProvider As Common.DbProviderFactory
 
     ''' <summary>Shows a message box and returns its answer; tests put a recorder in its place.</summary>
     Public ShowMessage As Func(Of String, MsgBoxStyle, MsgBoxResult) = Function(s_Text, l_Style) MsgBox(s_Text, l_Style, My.Application.Info.Title)
@@ -391,7 +393,9 @@ ErrHandler:
     ''' <summary>Opens the plant database of the SELLANEX Sanand, Mirabex MySQL and Telrevex modes.</summary>
     Public Function DBADONetSELLANEXSanandConnection() As Boolean
         On Error GoTo ErrHandler
-        CnnPlant = New OdbcConnection(s_lclPlantConnection)
+        f_lclPlantProvider = Common.DbProviderFactories.GetFactory(My.Settings.PlantProvider)
+        CnnPlant = f_lclPlantProvider.CreateConnection()
+        CnnPlant.ConnectionString = s_lclPlantConnection
         CnnPlant.Open()
         Return True
 ErrHandler:
@@ -443,12 +447,10 @@ ErrHandler:
         gblHostnameWinHandle = gblLocalHostName & l_WinHandle
     End Sub
 
-    ''' <summary>Reads the first Company row: the station's server name when the company keeps one.</summary>
+    ''' <summary>Reads the first Company row: the company's name.</summary>
     Public Sub GetCompanyInfo()
-        Dim ds_lclCompany As DataSet = DataSetReturn("Select * from Company")
-        If ds_lclCompany.Tables(0).Rows.Count > 0 AndAlso ds_lclCompany.Tables(0).Columns.Contains("ServerName") Then
-            If Not IsDBNull(ds_lclCompany.Tables(0).Rows(0)("ServerName")) Then gblServerName = ds_lclCompany.Tables(0).Rows(0)("ServerName")
-        End If
+        Dim ds_lclCompany As DataSet = DataSetReturn("Select CompanyName from Company")
+        If ds_lclCompany.Tables(0).Rows.Count > 0 Then gblCompanyName = ds_lclCompany.Tables(0).Rows(0)(0).ToString
     End Sub
 
     ''' <summary>Opens the help file beside the program at the topic given, when there is one.</summary>
@@ -490,21 +492,31 @@ ErrHandler:
 
 #Region "Queries"
     ''' <summary>Runs a select on the main database and returns its rows in table 0.</summary>
-    Public Function DataSetReturn(ByVal s_Sql As String) As DataSet
-        Return FillDataSet(s_Sql, Cnn)
+    Public Function DataSetReturn(ByVal s_Sql As String, ByVal ParamArray o_Values() As Object) As DataSet
+        Return FillDataSet(s_Sql, Cnn, OdbcFactory.Instance, o_Values)
     End Function
 
     Public Function DataSetReturnSellanexSanand(ByVal s_Sql As String) As DataSet
-        Return FillDataSet(s_Sql, CnnPlant)
+        Return FillDataSet(s_Sql, CnnPlant, f_lclPlantProvider)
     End Function
 
     Public Function DataSetReturnSellanexLorrevel(ByVal s_Sql As String) As DataSet
-        Return FillDataSet(s_Sql, CnnPlant)
+        Return FillDataSet(s_Sql, CnnPlant, f_lclPlantProvider)
     End Function
 
-    Private Function FillDataSet(ByVal s_Sql As String, ByVal c_Connection As OdbcConnection) As DataSet
+    Private Function FillDataSet(ByVal s_Sql As String, ByVal c_Connection As Common.DbConnection, ByVal f_Provider As Common.DbProviderFactory, Optional ByVal o_Values() As Object = Nothing) As DataSet
         Dim ds_lclData As New DataSet
-        Using a_lclAdapter As New OdbcDataAdapter(s_Sql, c_Connection)
+        Dim p_lclParameter As Common.DbParameter
+        Using a_lclAdapter As Common.DbDataAdapter = f_Provider.CreateDataAdapter()
+            a_lclAdapter.SelectCommand = c_Connection.CreateCommand()
+            a_lclAdapter.SelectCommand.CommandText = s_Sql
+            If o_Values IsNot Nothing Then
+                For Each o_lclValue As Object In o_Values
+                    p_lclParameter = a_lclAdapter.SelectCommand.CreateParameter()
+                    p_lclParameter.Value = o_lclValue
+                    a_lclAdapter.SelectCommand.Parameters.Add(p_lclParameter)
+                Next
+            End If
             a_lclAdapter.Fill(ds_lclData)
         End Using
         If ds_lclData.Tables.Count = 0 Then ds_lclData.Tables.Add()
@@ -574,20 +586,22 @@ ErrHandler:
 
     ''' <summary>The precision (decimal places) of a job's parameter.</summary>
     Public Function GetPrecisionInd(ByVal l_JobSerialNo As Integer, ByVal s_PartParaCode As String) As Integer
-        Dim ds_lclData As DataSet = DataSetReturn("Select WP.PrecisionInd from JobParameter JP, WoQapParameter WP where JP.JobSerialNo = " & l_JobSerialNo & " and JP.PartParaCode = '" & Replace(s_PartParaCode, "'", "''") & "' and JP.PartParaCode = WP.PartParaCode and JP.WorkOrderNo = WP.WorkOrderNo and JP.WorkOrderDate = WP.WorkOrderDate and JP.PartNo = WP.PartNo and JP.ProcessCode = WP.ProcessCode")
+        Dim ds_lclData As DataSet = DataSetReturn("Select WP.PrecisionInd from JobParameter JP, WoQapParameter WP where JP.JobSerialNo = ? and JP.PartParaCode = ? and JP.PartParaCode = WP.PartParaCode and JP.WorkOrderNo = WP.WorkOrderNo and JP.WorkOrderDate = WP.WorkOrderDate and JP.PartNo = WP.PartNo and JP.ProcessCode = WP.ProcessCode", l_JobSerialNo, s_PartParaCode)
         If ds_lclData.Tables(0).Rows.Count > 0 AndAlso Not IsDBNull(ds_lclData.Tables(0).Rows(0)(0)) Then Return ds_lclData.Tables(0).Rows(0)(0)
         Return 0
     End Function
 
     ''' <summary>A machine's description, for the grid's tooltip.</summary>
     Public Function MachineDesc(ByVal s_MachineCode As String) As String
-        Dim ds_lclData As DataSet = DataSetReturn("Select MachineDesc from Machine where MachineCode = '" & Replace(s_MachineCode, "'", "''") & "'")
+        Dim ds_lclData As DataSet = DataSetReturn("Select MachineDesc from Machine where MachineNo = ?", s_MachineCode)
         If ds_lclData.Tables(0).Rows.Count > 0 AndAlso Not IsDBNull(ds_lclData.Tables(0).Rows(0)(0)) Then Return ds_lclData.Tables(0).Rows(0)(0)
         Return ""
     End Function
 
-    ''' <summary>The URL of a machine's OPC XML-DA server: the one of the settings.</summary>
+    ''' <summary>The URL of a machine's OPC XML-DA server: its own, else the one of the settings.</summary>
     Public Function GetMachineNoOPCServerUrl(ByVal s_MachineNo As String) As String
+        Dim ds_lclData As DataSet = DataSetReturn("Select OPCServerUrl from Machine where MachineNo = ?", s_MachineNo)
+        If ds_lclData.Tables(0).Rows.Count > 0 AndAlso ds_lclData.Tables(0).Rows(0)(0).ToString <> "" Then Return ds_lclData.Tables(0).Rows(0)(0)
         Return My.Settings.ProRead_OPCServerRefrence_OPC_XML_DA_WrapperService
     End Function
 
@@ -604,8 +618,7 @@ ErrHandler:
     ''' <summary>The last eight readings of a job's parameter, oldest first, as "reading|date|time|sampleNo".</summary>
     Public Function FillReadingArray(ByVal l_JobSerialNo As Integer, ByVal s_PartParaCode As String) As ArrayList
         Dim l_lclList As New ArrayList
-        Dim ds_lclData As DataSet = DataSetReturn("Select Reading, ReadingDate, ReadingTime, SampleNo from JobReading where JobSerialNo = " & l_JobSerialNo & _
-            " and PartParaCode = '" & Replace(s_PartParaCode, "'", "''") & "' order by SampleNo desc, ReadingSerialNo desc")
+        Dim ds_lclData As DataSet = DataSetReturn("Select Reading, ReadingDate, ReadingTime, SampleNo from JobReading where JobSerialNo = ? and PartParaCode = ? order by SampleNo desc, ReadingSerialNo desc", l_JobSerialNo, s_PartParaCode)
         Dim i As Integer
         For i = Math.Min(8, ds_lclData.Tables(0).Rows.Count) - 1 To 0 Step -1
             With ds_lclData.Tables(0).Rows(i)
@@ -621,15 +634,15 @@ ErrHandler:
     ''' JobParameter. Returns the block's R-bar and X-double-bar for the revision table.
     ''' </summary>
     Public Sub CalNUpdateControlLimit(ByVal l_JobSrNo As Integer, ByVal s_PartParaCode As String, ByVal i_SampleSize As Short, ByVal i_ReCalcAfter As Short, ByVal i_PrecisionInd As Short, ByVal d_A2 As Double, ByVal d_D3 As Double, ByVal d_D4 As Double, ByVal d_B3 As Double, ByVal d_B4 As Double, ByVal d_A3 As Double, ByRef d_UCL As Double, ByRef d_LCL As Double, ByRef d_UCLr As Double, ByRef d_LCLr As Double, ByRef d_UCLxS As Double, ByRef d_LCLxS As Double, ByRef d_UCLs As Double, ByRef d_LCLs As Double, ByRef d_RBar As Double, ByRef d_XDBar As Double)
-        Dim s_lclWhere As String = " where JobSerialNo = " & l_JobSrNo & " and PartParaCode = '" & Replace(s_PartParaCode, "'", "''") & "' and (HomogenizationInd is null or HomogenizationInd = 'N')"
-        Dim ds_lclData As DataSet = DataSetReturn("Select SampleNo from JobSample" & s_lclWhere & " order by SampleNo")
+        Dim s_lclWhere As String = " where JobSerialNo = ? and PartParaCode = ? and (HomogenizationInd is null or HomogenizationInd = 'N')"
+        Dim ds_lclData As DataSet = DataSetReturn("Select SampleNo from JobSample" & s_lclWhere & " order by SampleNo", l_JobSrNo, s_PartParaCode)
         Dim l_lclBlock As Integer
         Dim d_lclSBar As Double
         If i_ReCalcAfter <= 0 Then Exit Sub
         l_lclBlock = (ds_lclData.Tables(0).Rows.Count \ i_ReCalcAfter) * i_ReCalcAfter
         If l_lclBlock = 0 Then Exit Sub
         ds_lclData = DataSetReturn("Select avg(XBar), avg(SampleRange), avg(StdDeviation) from JobSample" & s_lclWhere & _
-            " and SampleNo >= " & ds_lclData.Tables(0).Rows(l_lclBlock - i_ReCalcAfter)(0) & " and SampleNo <= " & ds_lclData.Tables(0).Rows(l_lclBlock - 1)(0))
+            " and SampleNo >= ? and SampleNo <= ?", l_JobSrNo, s_PartParaCode, ds_lclData.Tables(0).Rows(l_lclBlock - i_ReCalcAfter)(0), ds_lclData.Tables(0).Rows(l_lclBlock - 1)(0))
         With ds_lclData.Tables(0).Rows(0)
             d_XDBar = .Item(0)
             d_RBar = .Item(1)

@@ -43,21 +43,13 @@ Namespace AxiGrid210_75B4A91C
         End Property
 
         ''' <summary>An OLE colour, as ColorTranslator.ToOle gives it.</summary>
-        Public Property CellBackColor(ByVal lRow As Integer, ByVal vCol As Object) As UInteger
-            Get
-                Dim c As Color = CellAt(lRow, vCol).Style.BackColor
-                If c.IsEmpty Then c = DefaultCellStyle.BackColor
-                Return BitConverter.ToUInt32(BitConverter.GetBytes(ColorTranslator.ToOle(c)), 0)
-            End Get
+        Public WriteOnly Property CellBackColor(ByVal lRow As Integer, ByVal vCol As Object) As UInteger
             Set(ByVal value As UInteger)
                 CellAt(lRow, vCol).Style.BackColor = ColorTranslator.FromOle(BitConverter.ToInt32(BitConverter.GetBytes(value), 0))
             End Set
         End Property
 
-        Public Property CellSelected(ByVal lRow As Integer, ByVal vCol As Object) As Boolean
-            Get
-                Return CellAt(lRow, vCol).Selected
-            End Get
+        Public WriteOnly Property CellSelected(ByVal lRow As Integer, ByVal vCol As Object) As Boolean
             Set(ByVal value As Boolean)
                 CellAt(lRow, vCol).Selected = value
             End Set
