@@ -12,4 +12,4 @@ $SQL -e "use proread" 2>/dev/null || bash "$REPO/src/Database/createdb.sh" prore
 $SQL -e "use sanand" 2>/dev/null || bash "$REPO/stubs/plantdb.sh"
 cd "$BIN"
 export LD_PRELOAD=$BIN/libwinpath.so
-if [ -z "$DISPLAY" ]; then exec xvfb-run -a mono ProRead.exe; else exec mono ProRead.exe; fi
+if [ -z "$DISPLAY" ]; then exec xvfb-run -a mono "$BIN/ProRead.exe"; else exec mono "$BIN/ProRead.exe"; fi

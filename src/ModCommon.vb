@@ -420,13 +420,13 @@ ErrHandler:
     End Sub
 
     ''' <summary>
-    ''' True when another copy of the program runs. Under Mono every program's process is named
-    ''' "mono", so there the other process must also run this program's file.
+    ''' True when another copy of this program file runs. Under Mono every program's process is
+    ''' named "mono", so there the other process's command line must name this program's file.
     ''' </summary>
     Public Function PrevInstance() As Boolean
         Dim p_lclCurrent As Process = Process.GetCurrentProcess()
         Dim p_lclOther As Process
-        Dim s_lclFile As String = Path.GetFileName(Reflection.Assembly.GetEntryAssembly().Location)
+        Dim s_lclFile As String = GetType(ModCommon).Assembly.Location
         If b_lclOtherInstance.HasValue Then Return b_lclOtherInstance.Value
         b_lclOtherInstance = False
         For Each p_lclOther In Process.GetProcessesByName(p_lclCurrent.ProcessName)
@@ -465,7 +465,7 @@ ErrHandler:
     Public Sub DisplayError(ByVal l_ErrNo As Integer, ByVal s_ErrDesc As String, Optional ByVal s_Module As String = "", Optional ByVal s_Procedure As String = "")
         Dim s_lclText As String = l_ErrNo & " " & s_ErrDesc & IIf(s_Module & s_Procedure <> "", " (" & s_Module & " " & s_Procedure & ")", "")
         Try
-            File.AppendAllText(Path.Combine(My.Application.Info.DirectoryPath, "ErrorLog.txt"), Format(Now, "dd-MMM-yyyy HH:mm:ss") & " " & s_lclText & vbCrLf)
+            File.AppendAllText(Path.Combine(My.Application.Info.DirectoryPath, "ErrorLog.txt"), Format(Now, "dd-MMM-yyyy HH:mm:ss") & " " & s_lclText & vbCrLf & Err.GetException()?.StackTrace & vbCrLf)
         Catch
         End Try
         ShowMessage(s_lclText, MsgBoxStyle.Critical)
