@@ -234,6 +234,8 @@ Namespace AxiGrid210_75B4A91C
             End If
             cell.Style = old.Style
             Rows(lRow - 1).Cells(old.ColumnIndex) = cell
+            ' Mono's cell collection inserts the new cell in front of the old one instead of replacing it.
+            If Rows(lRow - 1).Cells.Contains(old) Then Rows(lRow - 1).Cells.Remove(old)
         End Sub
 
         Public Sub set_CellTextFlags(ByVal lRow As Integer, ByVal vCol As Object, ByVal eFlags As iGrid210_75B4A91C.ETextFormatFlags)
@@ -259,6 +261,13 @@ Namespace AxiGrid210_75B4A91C
         Protected Overrides Sub OnCurrentCellDirtyStateChanged(ByVal e As EventArgs)
             MyBase.OnCurrentCellDirtyStateChanged(e)
             If IsCurrentCellDirty AndAlso TypeOf CurrentCell Is DataGridViewCheckBoxCell Then CommitEdit(DataGridViewDataErrorContexts.Commit)
+        End Sub
+
+        ' Under Mono a click on a check box raises no CurrentCellDirtyStateChanged; its content
+        ' click commits it.
+        Protected Overrides Sub OnCellContentClick(ByVal e As DataGridViewCellEventArgs)
+            MyBase.OnCellContentClick(e)
+            If IsCurrentCellInEditMode AndAlso TypeOf CurrentCell Is DataGridViewCheckBoxCell Then CommitEdit(DataGridViewDataErrorContexts.Commit)
         End Sub
 
         ' Only a value the user commits from the editor counts; values set by code do not.
