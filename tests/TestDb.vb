@@ -48,9 +48,9 @@ Public Module TestDb
 
     ''' <summary>
     ''' i_Jobs open jobs of this station (serials 1, 2, ...; work orders WO1, WO2, ...) of part s_Part on
-    ''' machine s_Machine, each with i_Params parameters PC1, PC2, ... ("Para 1" ...): spec 9 to 11,
-    ''' control limits 9.5 to 10.5, range limits 0 to 1, samples of 5, three decimals; the station
-    ''' unmanned, and one Company row.
+    ''' machine s_Machine, each with i_Params variable parameters PC1, PC2, ... ("Para 1" ...) on
+    ''' instrument I1 of type T1 (interface OPC): spec 9 to 11, control limits 9.5 to 10.5, range
+    ''' limits 0 to 1, samples of 5, three decimals; the station unmanned, and one Company row.
     ''' </summary>
     Public Function SeedJobs(ByVal i_Jobs As Integer, ByVal i_Params As Integer, Optional ByVal s_Part As String = "P100", Optional ByVal s_Machine As String = "M1") As Integer()
         Dim l_Serials As New List(Of Integer)
@@ -59,6 +59,8 @@ Public Module TestDb
         Exec("insert into Process (ProcessCode, ProcessDescription) values ('PR1', 'Turning')")
         Exec("insert into UnitOfMeasurement (UomCode, UomDescription) values ('MM', 'Millimetre')")
         Exec("insert into Machine (MachineNo, MachineDesc) values (?, ?)", s_Machine, "Machine " & s_Machine)
+        Exec("insert into InstrumentInterface (InterfaceCode) values ('OPC')")
+        Exec("insert into InstrumentType (InstrumentType, InterfaceCode) values ('T1', 'OPC')")
         Exec("insert into LocalMachine (StationNo, Manned) values (?, 'N')", ModCommon.gblLocalHostName)
         Exec("insert into Company (CompanyName, RequestTime, GlobalTrendSetting) values ('Test Co', 1, 'N')")
         For p As Integer = 1 To i_Params
@@ -68,7 +70,7 @@ Public Module TestDb
             Exec("insert into Job (JobSerialNo, WorkOrderNo, WorkOrderDate, PartNo, ProcessCode, QapProcessSeqNo, MachineNo, BatchNo, JobStartDate, JobStartTime, StationNo, ServerId) values (?, ?, ?, ?, 'PR1', 1, ?, 'B1', ?, '08:00:00 AM', ?, ?)",
                  j, "WO" & j, d_Today, s_Part, s_Machine, d_Today, ModCommon.gblLocalHostName, ModCommon.gblServer)
             For p As Integer = 1 To i_Params
-                Exec("insert into JobParameter (JobSerialNo, WorkOrderNo, WorkOrderDate, PartNo, ProcessCode, PartParaCode, MachineNo, BatchNo, StationNo, JobStartDate, JobStartTime, CentPercentInspInd, InstrumentNo, MappedSequence, UomCode, LSLValue, USLValue, NominalValue, SampleSize, RepetativeReCalc, ReCalcLimitAfterSamples, LCLXBar, UCLXBar, LCLr, UCLr) values (?, ?, ?, ?, 'PR1', ?, ?, 'B1', ?, ?, '08:00:00 AM', 'N', 'I1', ?, 'MM', 9, 11, 10, 5, 'N', 0, 9.5, 10.5, 0, 1)",
+                Exec("insert into JobParameter (JobSerialNo, WorkOrderNo, WorkOrderDate, PartNo, ProcessCode, PartParaCode, PartParaType, MachineNo, BatchNo, StationNo, JobStartDate, JobStartTime, CentPercentInspInd, InstrumentNo, InstrumentType, MappedSequence, UomCode, LSLValue, USLValue, NominalValue, SampleSize, RepetativeReCalc, ReCalcLimitAfterSamples, LCLXBar, UCLXBar, LCLr, UCLr) values (?, ?, ?, ?, 'PR1', ?, 'V', ?, 'B1', ?, ?, '08:00:00 AM', 'N', 'I1', 'T1', ?, 'MM', 9, 11, 10, 5, 'N', 0, 9.5, 10.5, 0, 1)",
                      j, "WO" & j, d_Today, s_Part, "PC" & p, s_Machine, ModCommon.gblLocalHostName, d_Today, p)
                 Exec("insert into WoQapParameter (WorkOrderNo, WorkOrderDate, PartNo, ProcessCode, PartParaCode, PartParaSeqNo, SampleFrequency, SettingValue, OneSidedInd, CriticalInd, PrecisionInd, Chart) values (?, ?, ?, 'PR1', ?, ?, 60, 10, 'B', 'N', 3, 'XBAR-R')",
                      "WO" & j, d_Today, s_Part, "PC" & p, p)
