@@ -252,20 +252,19 @@ ErrHandler:
                     lcl_i_Count = lcl_i_Count + 1
                 End If
             Next L_i_Count
-        End If
-
-        ' Same rule as for the part grid: nothing ticked disables OK, all ticked ticks the box,
-        ' and some ticked unticks it under b_lclChkRemSelectAll.
-        If lcl_i_Count = 0 Then
-            chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Unchecked
-            cmdOk.Enabled = False
-        ElseIf lcl_i_Count = grdPart.RowCount Then
-            chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Checked
-            cmdOk.Enabled = True
-        ElseIf lcl_i_Count < grdPart.RowCount Then
-            b_lclChkRemSelectAll = True
-            chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Unchecked
-            cmdOk.Enabled = True
+            ' Same rule as for the part grid: nothing ticked disables OK, all ticked ticks the box,
+            ' and some ticked unticks it under b_lclChkRemSelectAll.
+            If lcl_i_Count = 0 Then
+                chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Unchecked
+                cmdOk.Enabled = False
+            ElseIf lcl_i_Count = grdPart.RowCount Then
+                chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Checked
+                cmdOk.Enabled = True
+            ElseIf lcl_i_Count < grdPart.RowCount Then
+                b_lclChkRemSelectAll = True
+                chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Unchecked
+                cmdOk.Enabled = True
+            End If
         End If
         g_PartCode = lcl_s_PartCode
 
