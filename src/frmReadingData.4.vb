@@ -290,9 +290,6 @@ Partial Friend Class frmReadingData
 
                     If g_CpCpk = True Then
 
-                        ' The serial is converted to Short for the call, so it must be 32767 or
-                        ' less. A larger value raises an error here, and the handler ends the rest
-                        ' of the population.
                         DisplayCpCpk(grdReadings.get_CellValue(i_lclGridrow, "JobserialNos"), RetrieveParameter(grdReadings.get_CellValue(i_lclGridrow, "Parameter")))
                         ' DisplayCpCpk returns its results through form fields. They are cleared
                         ' at the start of every call, so a parameter with no database row shows
@@ -319,7 +316,7 @@ ErrHandler:
     ''' Looks up the stored capability figures for one job parameter and puts them in
     ''' s_lclGrdReadingsCp and s_lclGrdReadingsCpk. Errors are reported and leave both fields empty.
     ''' </summary>
-    Private Sub DisplayCpCpk(ByRef i_JobSerialNo As Short, ByRef s_ParameterName As String)
+    Private Sub DisplayCpCpk(ByRef i_JobSerialNo As Integer, ByRef s_ParameterName As String)
         Dim s_lclSql As String
         Dim Rs_lclJobParameter As DataSet
         On Error GoTo ErrHandler
@@ -351,7 +348,7 @@ ErrHandler:
     ''' <summary>
     ''' Same as DisplayCpCpk, but for Pp and Ppk, using the LastPp and LastPpk columns.
     ''' </summary>
-    Private Sub DisplayPpPpk(ByRef i_JobSerialNo As Short, ByRef s_ParameterName As String)
+    Private Sub DisplayPpPpk(ByRef i_JobSerialNo As Integer, ByRef s_ParameterName As String)
         Dim s_lclSql As String
         Dim Rs_lclJobParameter As DataSet
         On Error GoTo ErrHandler

@@ -662,29 +662,6 @@ FetchStatsConstants_Error:
                         End If
                     End If
 
-                    ' Condition to enable chart checkbox any 3 Parameters
-                    ' Condition for enabling chart checkbox in repeat forms.
-                    If i_lclChartCount < 4 Then
-                        ' With no stored selection, the first category C rows are ticked.
-                        ' Otherwise only rows whose index text occurs in s_lclRowNoSelected are
-                        ' ticked.
-                        If s_lclRowNoSelected = "" Then
-                            If j_lclJobs(i_JobCount).JobPrameters(i_ParaCount).s_Category = "C" Then
-                                .set_CellValue(i_lclGridRowIndex, "Charts", True)
-                                i_lclChartCount = i_lclChartCount + 1
-                            End If
-                        Else
-                            If s_lclRowNoSelected <> "" Then
-                                If j_lclJobs(i_JobCount).JobPrameters(i_ParaCount).s_Category = "C" Then
-                                    If InStr(1, s_lclRowNoSelected, CStr(i_lclGridRowIndex)) <> 0 Then
-                                        .set_CellValue(i_lclGridRowIndex, "Charts", True)
-                                        i_lclChartCount = i_lclChartCount + 1
-                                    End If
-                                End If
-                            End If
-                        End If
-                    End If
-
                 End With
 
             Next i_ParaCount

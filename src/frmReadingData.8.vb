@@ -44,10 +44,10 @@ Partial Friend Class frmReadingData
             s_lclCentPercentInsp = ""
 
             'To Chek If It Is Cpk Job Or Ppk Job
-            CheckCpCpkOrPpPpk(CShort(grdReadings.get_CellValue(CInt(ctr), "JobserialNos")), s_ParamCode)
+            CheckCpCpkOrPpPpk(CInt(grdReadings.get_CellValue(CInt(ctr), "JobserialNos")), s_ParamCode)
 
             'To Display Sample Or Reading Nos
-            grdReadings.set_CellValue(CInt(ctr), "SampleNo", SampleOrReading(CShort(grdReadings.get_CellValue(CInt(ctr), "JobserialNos")), s_ParamCode, s_lclCentPercentInsp))
+            grdReadings.set_CellValue(CInt(ctr), "SampleNo", SampleOrReading(CInt(grdReadings.get_CellValue(CInt(ctr), "JobserialNos")), s_ParamCode, s_lclCentPercentInsp))
 
             If (s_lclCentPercentInsp = "Y") Then
                 i = (CShort(i + 1))
@@ -124,7 +124,7 @@ ErrHandler:
     'Parameter      : Input Parameter Job Serial No And Paramerer Code
     'Returns        : None
     '*******************************************************************************
-    Private Sub CheckCpCpkOrPpPpk(ByRef i_JobSerialNo As Short, ByRef s_ParameterName As String)
+    Private Sub CheckCpCpkOrPpPpk(ByRef i_JobSerialNo As Integer, ByRef s_ParameterName As String)
 
         On Error GoTo ErrHandler
 
@@ -157,7 +157,7 @@ ErrHandler:
     'Parameter      : Input(J_SRNo,Prd_Param_Code) And Output(Smpl_No/Rdng_No)
     'Returns        : None
     '*******************************************************************************
-    Private Function SampleOrReading(ByRef i_JobSerialNo As Short, ByRef s_PartParaCode As String, ByRef s_CentPercentInsp As String)
+    Private Function SampleOrReading(ByRef i_JobSerialNo As Integer, ByRef s_PartParaCode As String, ByRef s_CentPercentInsp As String)
 
         On Error GoTo ErrHandler
 

@@ -1,0 +1,27 @@
+Option Strict Off
+Imports System.Reflection
+
+''' <summary>J2: the reading screen's load and refresh (frmReadingData).</summary>
+Public Class ReadingScreenTests
+    <Fact>
+    Public Sub RefreshShowsLastReadingSampleAndReadingNumbers()
+        TestDb.Fresh("SellanexCommonFile", "SellanexEngineCSVFile")
+        TestDb.SeedJobs(2, 3)
+        TestDb.Exec("insert into ConfigureFolderPath (PCSFolderpath, ScanningFrequency) values (?, 1)", IO.Path.GetTempPath())
+        For n = 1 To 2
+            TestDb.Exec("insert into JobReading (JobSerialNo, PartParaCode, SampleNo, ReadingSerialNo, Reading) values (1, 'PC2', 1, ?, ?)", n, 9.9 + n / 10)
+        Next
+        TestDb.Exec("update WoQapParameter set CriticalInd = 'C' where PartParaCode = 'PC1'")
+        ModCommon.g_PartCode = "'P100'"
+        Using f As New frmReadingData
+            f.Show()
+            GetType(frmReadingData).GetMethod("tmrToFillGrid_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+            Dim g = f.grdReadings
+            Assert.Equal(6, g.RowCount)
+            ' Rows of job 2 come first; row 5 is job 1's PC2.
+            Assert.Equal({"PC2 || Para 2", "10.1", "1", "2/5"}, {g.get_CellValue(5, "Parameter"), CStr(g.get_CellValue(5, "Reading")), CStr(g.get_CellValue(5, "SampleNo")), g.get_CellValue(5, "ReadingNo")})
+            Assert.Equal({"0", "", "0/5"}, {CStr(g.get_CellValue(1, "Reading")), CStr(g.get_CellValue(1, "SampleNo")), g.get_CellValue(1, "ReadingNo")})
+            Assert.Empty(TestDb.Messages)
+        End Using
+    End Sub
+End Class
