@@ -16,4 +16,5 @@ import sys, xml.etree.ElementTree as ET
 a = ET.parse(sys.argv[1]).getroot().find("assembly")
 print(f"{a.get('passed')} passed, {a.get('failed')} failed, {a.get('skipped')} skipped")
 PY
+[ $? -eq 0 ] || rc=1
 exit $rc

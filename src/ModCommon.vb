@@ -86,7 +86,7 @@ Module ModCommon
     Public objLanguage As New LanguageText
 
     ''' <summary>The main database, for ADO recordsets and for ADO.NET.</summary>
-    Public db As New ADODB.Connection
+    Public db As ADODB.Connection
     Public Cnn As OdbcConnection
     ''' <summary>The plant database of the SELLANEX Sanand, Mirabex MySQL and Telrevex modes.</summary>
     Public CnnPlant As Common.DbConnection
@@ -383,6 +383,7 @@ Module ModCommon
         On Error GoTo ErrHandler
         Cnn = New OdbcConnection(s_lclConnection)
         Cnn.Open()
+        db = New ADODB.Connection
         db.Open(s_lclConnection)
         Return True
 ErrHandler:

@@ -32,7 +32,6 @@ Public Module TestDb
         Next
         Global.ProRead.My.MySettings.Default("Modes") = String.Join(",", s_Modes)
         Global.ProRead.My.MySettings.Default("ConnectionString") = "Driver={MariaDB Unicode};Server=127.0.0.1;Port=3398;User=root;Database=" & Name & ";InitStmt=SET SESSION sql_mode='STRICT_TRANS_TABLES,NO_BACKSLASH_ESCAPES'"
-        ModCommon.db = New ADODB.Connection
         ModCommon.GetMultiSingleMode1()
         ModCommon.CheckConnectionSetting()
         Assert.True(ModCommon.DBADONetConnection())
