@@ -233,7 +233,9 @@ Namespace AxiGrid210_75B4A91C
                 cell.Value = old.Value
             End If
             cell.Style = old.Style
-            Rows(lRow - 1).Cells(old.ColumnIndex) = cell
+            ' Mono's cell indexer inserts without removing, so the old cell is removed first.
+            Rows(lRow - 1).Cells.RemoveAt(old.ColumnIndex)
+            Rows(lRow - 1).Cells.Insert(old.ColumnIndex, cell)
         End Sub
 
         Public Sub set_CellTextFlags(ByVal lRow As Integer, ByVal vCol As Object, ByVal eFlags As iGrid210_75B4A91C.ETextFormatFlags)

@@ -1,0 +1,33 @@
+Option Strict Off
+Imports System.IO
+Imports System.Reflection
+
+''' <summary>J11: OPC server mode, values read from the OPC XML-DA server of the job's machine.</summary>
+Public Class OpcServerTests
+    <Fact>
+    Public Sub TickSavesAndShowsTheServersValues()
+        TestDb.Fresh("OPCServer")
+        TestDb.SeedJobs(1, 2)
+        TestDb.Exec("update WoQapParameter set SettingValue = 0")
+        Dim s_Values As String = Path.GetTempFileName()
+        File.WriteAllText(s_Values, "{""Para 1"": 10.123, ""Para 2"": 9.876}")
+        Dim p As Process = Process.Start(New ProcessStartInfo("python3", String.Format("""{0}"" --values ""{1}"" --port 8191", Path.Combine(TestDb.Repo, "stubs", "opcserver.py"), s_Values)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Try
+            p.StandardOutput.ReadLine()
+            TestDb.Exec("update Machine set OPCServerUrl = 'http://127.0.0.1:8191/OPCXMLDA'")
+            Using f As New frmReadingData
+                f.s_lclJobSerialNo = {"1"}
+                f.Show()
+                Application.DoEvents()
+                GetType(frmReadingData).GetMethod("tmrSFrequency_Tick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, {Nothing, EventArgs.Empty})
+                Dim r = TestDb.Rows("select PartParaCode, Reading from JobReading order by PartParaCode")
+                Assert.Equal({"PC1 10.123", "PC2 9.876"}, {r(0)(0) & " " & r(0)(1), r(1)(0) & " " & r(1)(1)})
+                Assert.Equal({"10.123", "9.876"}, {CStr(f.grdReadings.CellValue(1, "Reading")), CStr(f.grdReadings.CellValue(2, "Reading"))})
+                Assert.Empty(TestDb.Messages)
+            End Using
+        Finally
+            p.Kill()
+            File.Delete(s_Values)
+        End Try
+    End Sub
+End Class
