@@ -121,7 +121,7 @@ Partial Friend Class frmReadingData
         S_ProcessTimeFileName = (CStr(DateAndTime.Day(Now.Date)) & CStr(Month(Now.Date)) & (CStr(Year(Now.Date)) & ".txt"))
         '********Add code to create process time file*******************"
 
-        If g_ExcelSCL = True And g_SELLANEXSanand = True And g_MirabexMySQL = True And g_Telrevex = True And g_OPCServer = True Then
+        If g_ExcelSCL = False And g_SELLANEXSanand = False And g_MirabexMySQL = False And g_Telrevex = False And g_OPCServer = False Then
             s_lclShareFolderPath(0) = s_lclCSVFolderPath
         End If
 
@@ -897,7 +897,7 @@ Partial Friend Class frmReadingData
                                     AllFile.CreateFolder(strDateDB & "\" & FileDate)
                                 End If
                                 If AllFile.FileExists(strDateDB & "\" & FileDate & "\" & CSVFileds.Tables(0).Rows(CountLoop).Item("FName").ToString) Then
-                                    Rename(strDateDB & "\" & CSVFileds.Tables(0).Rows(CountLoop).Item("FName").ToString, strDateDB & "\" & "Ren" & CSVFileds.Tables(0).Rows(CountLoop).Item("FName").ToString)
+                                    Rename(strDateDB & "\" & FileDate & "\" & CSVFileds.Tables(0).Rows(CountLoop).Item("FName").ToString, strDateDB & "\" & FileDate & "\" & "Ren" & CSVFileds.Tables(0).Rows(CountLoop).Item("FName").ToString)
                                 End If
                                 AllFile.MoveFile(SearchDirectory & CSVFileds.Tables(0).Rows(CountLoop).Item("FName").ToString, strDateDB & "\" & FileDate & "\")
                             Else
