@@ -1,0 +1,64 @@
+Option Strict Off
+Imports System.IO
+Imports System.Reflection
+
+''' <summary>J3: Sellanex CSV and Engine CSV files of the share folder become readings.</summary>
+Public Class CsvFileTests
+    ''' <summary>
+    ''' Scan, then one tick, with two files of the open job's part (the second with one value out of
+    ''' spec and one beyond the reject band) and one file of no part.
+    ''' </summary>
+    <Theory>
+    <InlineData("SellanexCsvFile")>
+    <InlineData("SellanexEngineCSVFile")>
+    Public Sub ScanTurnsFilesIntoReadings(ByVal s_Mode As String)
+        TestDb.Fresh("SellanexCommonFile", s_Mode)
+        TestDb.SeedJobs(1, 2)
+        TestDb.Exec("update JobParameter set MappedSequence = MappedSequence + 6")
+        TestDb.Exec("insert into ConfigurableParameter (RejectReadingPercentage) values (10)")
+        Dim s_Share As String = Path.Combine(Path.GetTempPath(), "proread_j3_share")
+        Dim s_App As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SellanexCsvFiles")
+        For Each s In {s_Share, s_App}
+            If Directory.Exists(s) Then Directory.Delete(s, True)
+        Next
+        Directory.CreateDirectory(s_Share)
+        TestDb.Exec("insert into ConfigureFolderPath (PCSFolderpath, ScanningFrequency) values (?, 0)", s_Share)
+        ModCommon.g_PartCode = "'P100'"
+        ' Values in rows 7 and 8 (setting value 10 is added), column C (Sellanex: time in B6) or D
+        ' (Engine: batch in B2, time of the file).
+        Dim s_Col As String = If(s_Mode = "SellanexCsvFile", ",,", ",,,")
+        For Each s In {"P100_1.csv|0.02|0.7", "P100_2.csv|1.1|2.5", "X9_1.csv|0|0"}
+            Dim a() As String = s.Split("|"c)
+            File.WriteAllText(Path.Combine(s_Share, a(0)), "Part,B7" & vbCrLf & "Batch,B7" & vbCrLf & "x" & vbCrLf & "x" & vbCrLf & "x" & vbCrLf &
+                              "Date," & Format(Today, "yyyy-MM-dd") & "/10:15:00" & vbCrLf & "P1" & s_Col & a(1) & vbCrLf & "P2" & s_Col & a(2) & vbCrLf)
+            File.SetLastWriteTime(Path.Combine(s_Share, a(0)), Now.AddMinutes(-10))
+        Next
+
+        Using f As New frmReadingData
+            f.Show()
+            ' Activation (no window manager here) would start this refresh.
+            Invoke(f, "tmrToFillGrid_Tick")
+            f.ChkBuzzer.Checked = False
+            f.cmdScan.PerformClick()
+            Invoke(f, "tmrSFrequency_Tick")
+            Assert.Equal("Red", f.grdReadings.Rows(0).Cells("Reading").Style.BackColor.Name)
+        End Using
+
+        Dim s_Batch() As String = If(s_Mode = "SellanexCsvFile", {"P100_1", "P100_2"}, {"B7", "B7"})
+        Assert.Equal(String.Format("PC1 10.02 {0};PC2 10.7 {0};PC1 11.1 {1}", s_Batch), String.Join(";", From r As DataRow In TestDb.Rows("select * from JobReading order by Reading") Select r!PartParaCode & " " & r!Reading & " " & r!BatchNo))
+        Assert.Equal("PC2 12.5", String.Join(";", From r As DataRow In TestDb.Rows("select * from OutOfSpecJobReading") Select r!PartParaCode & " " & r!Reading))
+        Assert.Empty(TestDb.Messages)
+        Dim s_Month As String = Format(Today, "MMMyyyy"), s_Day As String = Today.Day & Today.Month & Today.Year & ".txt"
+        Assert.Empty(Directory.GetFiles(s_Share))
+        Assert.True(File.Exists(Path.Combine(s_App, "HistoryFiles", "P", s_Month, "P100_2.csv")))
+        Assert.Contains("Unscan file name is X9_1.csv", File.ReadAllText(Path.Combine(s_App, "HistoryFiles", "Unscanned", s_Month, s_Day)))
+        Assert.True(File.Exists(Path.Combine(s_App, "HistoryFiles", "Unscanned", s_Month, "X9_1.csv")))
+        Assert.Contains("Scan CSV File P100_2.csv", File.ReadAllText(Path.Combine(s_App, "LogFiles", s_Day)))
+        Assert.Contains("Total Time", File.ReadAllText(Path.Combine(s_App, "ProcessTime", s_Day)))
+        Assert.Equal(s_Mode <> "SellanexCsvFile", File.Exists(Path.Combine(s_Share, "ProqmsBackup", s_Month, "P100_1.csv")))
+    End Sub
+
+    Private Shared Sub Invoke(ByVal f As Object, ByVal s_Handler As String)
+        f.GetType().GetMethod(s_Handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, {Nothing, EventArgs.Empty})
+    End Sub
+End Class
