@@ -317,7 +317,7 @@ CheckDumpedError:
 
                 If s_Date <> "" Then
 
-                    s_Date = ModCommon.ChangeDateFormat(s_Date)
+                    s_Date = ModCommon.ChangeDateFormat(DateValue(s_Date))
                     s_Date = Replace(s_Date, "'", "") & " " & s_Time
                     s_Date = VB6.Format(s_Date, "yyyy-mm-dd hh:mm:ss")
                 Else
@@ -498,7 +498,7 @@ CheckDumpedError:
                 s_Time = VB6.Format(s_Date, "hh:mm:ss AM/PM")
                 s_Time = Replace(s_Time, ".", ":")
 
-                s_Date = ModCommon.ChangeDateFormat(s_Date)
+                s_Date = ModCommon.ChangeDateFormat(DateValue(s_Date))
                 sScanTime = Replace(s_Date, "'", "") & " " & s_Time
             Else
                 sScanTime = s_Date

@@ -96,7 +96,7 @@ Partial Friend Class frmReadingData
                 ' 7 gives readings from the last week, and the cutoff used is logged to the
                 ' process-time file.
                 If s_Date <> "" Then
-                    s_Date = Replace(ChangeDateFormat(s_Date), "'", "") & " " & s_lcl_TimeStr
+                    s_Date = Replace(ChangeDateFormat(DateValue(s_Date)), "'", "") & " " & s_lcl_TimeStr
 
                     If gblBackEnd = "ACCESS" Then s_Date = Replace(s_Date, "#", "")
                     s_Date = VB6.Format(s_Date, "mm-dd-yyyy hh:mm AM/PM")

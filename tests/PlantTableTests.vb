@@ -1,0 +1,62 @@
+Option Strict Off
+Imports System.IO
+Imports System.Reflection
+
+''' <summary>
+''' J7 SELLANEX Sanand and J8 Mirabex MySQL / Telrevex: Scan on the reading screen turns the new
+''' rows of the plant table (the stand-ins of stubs/plantdb.sql, made as NAME_sanand etc.) into
+''' readings of the open job and records the scan time.
+''' </summary>
+Public Class PlantTableTests
+    ''' <summary>Makes this test's copy of the plant database and points the program at it.</summary>
+    Private Shared Function Plant(ByVal s_Db As String, ByVal s_Provider As String, ByVal s_Connection As String) As String
+        Dim s_Name As String = TestDb.Name & "_" & s_Db
+        Dim s_Sql As String = File.ReadAllText(Path.Combine(TestDb.Repo, "stubs", "plantdb.sql"))
+        Mariadb(Text.RegularExpressions.Regex.Replace(s_Sql, "\b(sanand|mirabex|telrevex)\b", TestDb.Name & "_$1"), "")
+        Global.ProRead.My.MySettings.Default("PlantProvider") = s_Provider
+        Global.ProRead.My.MySettings.Default("PlantConnectionString") = String.Format(s_Connection, s_Name)
+        ModCommon.CheckConnectionSetting()
+        Assert.True(ModCommon.DBADONetSELLANEXSanandConnection())
+        Return s_Name
+    End Function
+
+    Private Shared Sub Mariadb(ByVal s_Sql As String, ByVal s_Db As String)
+        Dim p As Process = Process.Start(New ProcessStartInfo("mariadb", "--no-defaults --protocol=TCP -h127.0.0.1 -P3399 -uroot " & s_Db) With {.UseShellExecute = False, .RedirectStandardInput = True})
+        p.StandardInput.Write(s_Sql)
+        p.StandardInput.Close()
+        p.WaitForExit()
+        Assert.Equal(0, p.ExitCode)
+    End Sub
+
+    ''' <summary>Clicks Scan and lets the scan timer tick once.</summary>
+    Private Shared Sub Scan(ByVal f As frmReadingData, Optional ByVal b_Click As Boolean = True)
+        If b_Click Then Invoke(f, "cmdScan_Click")
+        Invoke(f, "tmrSFrequency_Tick")
+    End Sub
+
+    Private Shared Sub Invoke(ByVal f As frmReadingData, ByVal s_Handler As String)
+        GetType(frmReadingData).GetMethod(s_Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub SanandScanSavesNewRowsOnce()
+        TestDb.Fresh("SellanexCommonFile", "SELLANEXSanand", "SELLANEXLorrevel")
+        Dim s_Plant As String = Plant("sanand", "MySqlConnector", "Server=127.0.0.1;Port=3398;User ID=root;Database={0};SslMode=None")
+        TestDb.SeedJobs(1, 2, "ENG123456789")
+        TestDb.Exec("Update Job set TableNames = 'SanandReadings'")
+        TestDb.Exec("Update JobParameter set MappedSequence = MappedSequence + 3")
+        TestDb.Exec("Insert into ScanTableData values ('SanandReadings', '2024-05-01 10:00:00', 3, 2)")
+        Mariadb("Insert into SanandReadings (SrNo, TestDateTime, EngineNo, Reading1, Reading2) values (1, '2024-05-01 09:00:00', 'ENG123456789A01', 0.5, 0.6), (2, '2024-05-01 11:00:00', 'ENG123456789A02', 0.1, 0.2), (3, '2024-05-01 12:30:00', 'ENG123456789A03', 0.3, 0.4)", s_Plant)
+        Using f As New frmReadingData
+            f.Show()
+            f.ChkBuzzer.Checked = False
+            Application.DoEvents()
+            Scan(f)
+            Assert.Equal({10.1, 10.3, 10.2, 10.4}, TestDb.Rows("Select Reading from JobReading order by PartParaCode, Reading").Cast(Of DataRow).Select(Function(r) CDbl(r(0))))
+            Assert.Equal(#5/1/2024 12:30:00 PM#, CDate(TestDb.Rows("Select LastScantime from ScanTableData")(0)(0)))
+            Scan(f, False)
+            Assert.Equal(4, TestDb.Rows("Select * from JobReading").Count)
+        End Using
+        Assert.Empty(TestDb.Messages)
+    End Sub
+End Class
