@@ -141,7 +141,7 @@ Partial Friend Class frmReadingData
                     TempStr1 = Trim(s_ReadingData(gblMirabexMySQLDateSeq - 1))
                     datecount = InStr(1, TempStr1, " ")
                     s_lclCSVFileReadingDate = VB6.Format(TempStr1, "yyyy-MM-dd")
-                    s_lclCSVFileReadingTime = Replace(VB6.Format(Trim(s_ReadingData(gblMirabexMySQLTimeSeq - 1)), "hh:mm:ss AM/PM"), ".", ":")
+                    s_lclCSVFileReadingTime = Replace(VB6.Format(Replace(Trim(s_ReadingData(gblMirabexMySQLTimeSeq - 1)), ".", ":"), "hh:mm:ss AM/PM"), ".", ":")
                 ElseIf g_OPCServer Then
                     'OPC Server Implementation
                     TempStr1 = Trim(s_ReadingData(2))

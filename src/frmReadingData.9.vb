@@ -516,6 +516,7 @@ Partial Friend Class frmReadingData
                         lblFileStatus.Refresh() 'Add code for  progerssbar 29/04/2011
                         WritrProcessTime(Application.StartupPath.ToString(), "ProcessTime", "----------------------------------------------------------------------")
                         GetDataFromTableMirabexMySQLDb(ArrayFileData(0, 0), ArrayFileData(0, 1), gblMirabexMySQLDateSeq, gblMirabexMySQLTimeSeq)
+                        DsSetSellanexSanand = DsSetSellanexLorrevel
                         s_lclExcelPartCode = ""
 
                         If DsSetSellanexSanand.Tables(0).DefaultView.Count > 0 Then
@@ -584,7 +585,7 @@ Partial Friend Class frmReadingData
                                         ' as yyyy-mm-dd followed by the time as hh:mm with AM or
                                         ' PM, so 14:07:09 becomes 02:07 PM after the date.
                                         ReadingTime = VB6.Format(DsSetSellanexSanand.Tables(0).DefaultView.Item(0).DataView.Item(i).Row(gblMirabexMySQLDateSeq - 1).ToString(), "yyyy-mm-dd")
-                                        ReadingTime = ReadingTime & " " & VB6.Format(DsSetSellanexSanand.Tables(0).DefaultView.Item(0).DataView.Item(i).Row(gblMirabexMySQLTimeSeq - 1).ToString(), "hh:mm AMPM")
+                                        ReadingTime = ReadingTime & " " & VB6.Format(Replace(DsSetSellanexSanand.Tables(0).DefaultView.Item(0).DataView.Item(i).Row(gblMirabexMySQLTimeSeq - 1).ToString(), ".", ":"), "hh:mm AMPM")
                                     Else
                                         WritrProcessTime(Application.StartupPath.ToString(), "ProcessTime", objLanguage.Getresstring(4375) & s_lclExcelPartCode & objLanguage.Getresstring(3231) & "-" & objLanguage.Getresstring(1111) & objLanguage.Getresstring(3231) & DsSetSellanexSanand.Tables(0).DefaultView.Item(0).DataView.Item(i).Row(gblMirabexMySQLProcessSeq - 1).ToString() & "-" & objLanguage.Getresstring(3231) & ArrayFileData(iRowCount, 0))
                                     End If

@@ -59,4 +59,26 @@ Public Class PlantTableTests
         End Using
         Assert.Empty(TestDb.Messages)
     End Sub
+
+    <Fact>
+    Public Sub MirabexScanSavesRowsAfterLastScan()
+        TestDb.Fresh("SellanexCommonFile", "MirabexMySQL")
+        Dim s_Plant As String = Plant("mirabex", "System.Data.Odbc", "Driver={{MariaDB Unicode}};Server=127.0.0.1;Port=3399;User=root;Database={0}")
+        ModCommon.gblMirabexMySQLTablName = "MirabexReadings"
+        ModCommon.gblMirabexMySQLPartSeq = 1 : ModCommon.gblMirabexMySQLProcessSeq = 2 : ModCommon.gblMirabexMySQLComponentSeq = 3
+        ModCommon.gblMirabexMySQLDateSeq = 4 : ModCommon.gblMirabexMySQLTimeSeq = 5
+        TestDb.SeedJobs(1, 2, "P100")
+        TestDb.Exec("Update JobParameter set MappedSequence = MappedSequence + 5")
+        TestDb.Exec("Insert into ScanTableData (TableNames, LastScantime) values ('MirabexReadings', '2024-05-01 10:00 AM')")
+        Mariadb("Insert into MirabexReadings (PartNo, ProcessCode, ComponentNo, ReadingDate, ReadingTime, Reading1, Reading2) values ('P100', 'PR1', 'C1', '2024-05-01', 9.30, 0.5, 0.6), ('P100', 'PR1', 'C2', '2024-05-01', 11.00, 0.1, 0.2), ('P100', 'PR1', 'C3', '2024-05-01', 12.30, 0.3, 0.4)", s_Plant)
+        Using f As New frmReadingData
+            f.Show()
+            f.ChkBuzzer.Checked = False
+            Application.DoEvents()
+            Scan(f)
+            Assert.Equal({10.1, 10.3, 10.2, 10.4}, TestDb.Rows("Select Reading from JobReading order by PartParaCode, Reading").Cast(Of DataRow).Select(Function(r) CDbl(r(0))))
+            Assert.Equal(#5/1/2024 12:30:00 PM#, CDate(TestDb.Rows("Select LastScantime from ScanTableData")(0)(0)))
+        End Using
+        Assert.Empty(TestDb.Messages)
+    End Sub
 End Class
