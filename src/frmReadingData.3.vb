@@ -163,7 +163,7 @@ Partial Friend Class frmReadingData
                 ArrParameters(i_LoopVar2, 0) = rs1.Tables(0).Rows(j).Item("JobSerialNo").ToString
                 ArrParameters(i_LoopVar2, 1) = rs1.Tables(0).Rows(j).Item("PartParaCode").ToString
                 ArrParameters(i_LoopVar2, 2) = rs1.Tables(0).Rows(j).Item("PartParaDescription").ToString
-                If g_HeatTreatment = False Or (g_Telrevex = True And g_TelrevexVertical = True) Then
+                If g_Telrevex = False Or (g_Telrevex = True And g_TelrevexVertical = True) Then
                     ArrParameters(i_LoopVar2, 3) = Val(rs1.Tables(0).Rows(j).Item("MappedSequence").ToString)
                 Else
                     If g_Telrevex = True And g_TelrevexVertical = False Then

@@ -81,4 +81,26 @@ Public Class PlantTableTests
         End Using
         Assert.Empty(TestDb.Messages)
     End Sub
+
+    <Fact>
+    Public Sub TelrevexScanSavesEachRowToItsParameter()
+        TestDb.Fresh("SellanexCommonFile", "Telrevex")
+        Dim s_Plant As String = Plant("telrevex", "System.Data.Odbc", "Driver={{MariaDB Unicode}};Server=127.0.0.1;Port=3399;User=root;Database={0};InitStmt=SET SESSION sql_mode='ORACLE'")
+        ModCommon.gblMirabexMySQLTablName = "TelrevexReadings"
+        ModCommon.gblMirabexMySQLPartSeq = 1 : ModCommon.gblMirabexMySQLProcessSeq = 2 : ModCommon.gblMirabexMySQLComponentSeq = 3
+        ModCommon.gblMirabexMySQLDateSeq = 4 : ModCommon.gblMirabexMySQLTimeSeq = 4
+        ModCommon.gblVeldalixMappedParameterCol = 5 : ModCommon.gblVeldalixMappedReadingCol = 6
+        TestDb.SeedJobs(1, 2, "P100")
+        TestDb.Exec("Insert into ScanTableData (TableNames, LastScantime) values ('TelrevexReadings', '2024-05-01 10:00 AM')")
+        Mariadb("Insert into TelrevexReadings values ('P100', 'PR1', 'C1', '2024-05-01 09:30', 'Para 1', 0.5), ('P100', 'PR1', 'C2', '2024-05-01 11:00', 'Para 2', 0.2), ('P100', 'PR1', 'C3', '2024-05-01 12:30', 'Para 1', 0.3)", s_Plant)
+        Using f As New frmReadingData
+            f.Show()
+            f.ChkBuzzer.Checked = False
+            Application.DoEvents()
+            Scan(f)
+            Assert.Equal({"PC1 10.3", "PC2 10.2"}, TestDb.Rows("Select PartParaCode, Reading from JobReading order by PartParaCode").Cast(Of DataRow).Select(Function(r) r(0) & " " & r(1)))
+            Assert.Equal(#5/1/2024 12:30:00 PM#, CDate(TestDb.Rows("Select LastScantime from ScanTableData")(0)(0)))
+        End Using
+        Assert.Empty(TestDb.Messages)
+    End Sub
 End Class
