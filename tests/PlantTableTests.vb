@@ -28,6 +28,24 @@ Public Class PlantTableTests
         Assert.Equal(0, p.ExitCode)
     End Sub
 
+    ''' <summary>The Mirabex/Telrevex column settings (part 1, process 2, component 3, date 4), a job of part P100 and the table's last scan.</summary>
+    Private Shared Sub Columns(ByVal s_Table As String, ByVal i_TimeCol As Integer)
+        ModCommon.gblMirabexMySQLTablName = s_Table
+        ModCommon.gblMirabexMySQLPartSeq = 1 : ModCommon.gblMirabexMySQLProcessSeq = 2 : ModCommon.gblMirabexMySQLComponentSeq = 3
+        ModCommon.gblMirabexMySQLDateSeq = 4 : ModCommon.gblMirabexMySQLTimeSeq = i_TimeCol
+        TestDb.SeedJobs(1, 2, "P100")
+        TestDb.Exec("Insert into ScanTableData (TableNames, LastScantime) values (?, '2024-05-01 10:00 AM')", s_Table)
+    End Sub
+
+    ''' <summary>The reading screen, shown, with the buzzer unticked (there is no sound here).</summary>
+    Private Shared Function Screen() As frmReadingData
+        Dim f As New frmReadingData
+        f.Show()
+        f.ChkBuzzer.Checked = False
+        Application.DoEvents()
+        Return f
+    End Function
+
     ''' <summary>Clicks Scan and lets the scan timer tick once.</summary>
     Private Shared Sub Scan(ByVal f As frmReadingData, Optional ByVal b_Click As Boolean = True)
         If b_Click Then Invoke(f, "cmdScan_Click")
@@ -47,10 +65,7 @@ Public Class PlantTableTests
         TestDb.Exec("Update JobParameter set MappedSequence = MappedSequence + 3")
         TestDb.Exec("Insert into ScanTableData values ('SanandReadings', '2024-05-01 10:00:00', 3, 2)")
         Mariadb("Insert into SanandReadings (SrNo, TestDateTime, EngineNo, Reading1, Reading2) values (1, '2024-05-01 09:00:00', 'ENG123456789A01', 0.5, 0.6), (2, '2024-05-01 11:00:00', 'ENG123456789A02', 0.1, 0.2), (3, '2024-05-01 12:30:00', 'ENG123456789A03', 0.3, 0.4)", s_Plant)
-        Using f As New frmReadingData
-            f.Show()
-            f.ChkBuzzer.Checked = False
-            Application.DoEvents()
+        Using f As frmReadingData = Screen()
             Scan(f)
             Assert.Equal({10.1, 10.3, 10.2, 10.4}, TestDb.Rows("Select Reading from JobReading order by PartParaCode, Reading").Cast(Of DataRow).Select(Function(r) CDbl(r(0))))
             Assert.Equal(#5/1/2024 12:30:00 PM#, CDate(TestDb.Rows("Select LastScantime from ScanTableData")(0)(0)))
@@ -64,17 +79,10 @@ Public Class PlantTableTests
     Public Sub MirabexScanSavesRowsAfterLastScan()
         TestDb.Fresh("SellanexCommonFile", "MirabexMySQL")
         Dim s_Plant As String = Plant("mirabex", "System.Data.Odbc", "Driver={{MariaDB Unicode}};Server=127.0.0.1;Port=3399;User=root;Database={0}")
-        ModCommon.gblMirabexMySQLTablName = "MirabexReadings"
-        ModCommon.gblMirabexMySQLPartSeq = 1 : ModCommon.gblMirabexMySQLProcessSeq = 2 : ModCommon.gblMirabexMySQLComponentSeq = 3
-        ModCommon.gblMirabexMySQLDateSeq = 4 : ModCommon.gblMirabexMySQLTimeSeq = 5
-        TestDb.SeedJobs(1, 2, "P100")
+        Columns("MirabexReadings", 5)
         TestDb.Exec("Update JobParameter set MappedSequence = MappedSequence + 5")
-        TestDb.Exec("Insert into ScanTableData (TableNames, LastScantime) values ('MirabexReadings', '2024-05-01 10:00 AM')")
         Mariadb("Insert into MirabexReadings (PartNo, ProcessCode, ComponentNo, ReadingDate, ReadingTime, Reading1, Reading2) values ('P100', 'PR1', 'C1', '2024-05-01', 9.30, 0.5, 0.6), ('P100', 'PR1', 'C2', '2024-05-01', 11.00, 0.1, 0.2), ('P100', 'PR1', 'C3', '2024-05-01', 12.30, 0.3, 0.4)", s_Plant)
-        Using f As New frmReadingData
-            f.Show()
-            f.ChkBuzzer.Checked = False
-            Application.DoEvents()
+        Using f As frmReadingData = Screen()
             Scan(f)
             Assert.Equal({10.1, 10.3, 10.2, 10.4}, TestDb.Rows("Select Reading from JobReading order by PartParaCode, Reading").Cast(Of DataRow).Select(Function(r) CDbl(r(0))))
             Assert.Equal(#5/1/2024 12:30:00 PM#, CDate(TestDb.Rows("Select LastScantime from ScanTableData")(0)(0)))
@@ -86,17 +94,10 @@ Public Class PlantTableTests
     Public Sub TelrevexScanSavesEachRowToItsParameter()
         TestDb.Fresh("SellanexCommonFile", "Telrevex")
         Dim s_Plant As String = Plant("telrevex", "System.Data.Odbc", "Driver={{MariaDB Unicode}};Server=127.0.0.1;Port=3399;User=root;Database={0};InitStmt=SET SESSION sql_mode='ORACLE'")
-        ModCommon.gblMirabexMySQLTablName = "TelrevexReadings"
-        ModCommon.gblMirabexMySQLPartSeq = 1 : ModCommon.gblMirabexMySQLProcessSeq = 2 : ModCommon.gblMirabexMySQLComponentSeq = 3
-        ModCommon.gblMirabexMySQLDateSeq = 4 : ModCommon.gblMirabexMySQLTimeSeq = 4
+        Columns("TelrevexReadings", 4)
         ModCommon.gblVeldalixMappedParameterCol = 5 : ModCommon.gblVeldalixMappedReadingCol = 6
-        TestDb.SeedJobs(1, 2, "P100")
-        TestDb.Exec("Insert into ScanTableData (TableNames, LastScantime) values ('TelrevexReadings', '2024-05-01 10:00 AM')")
         Mariadb("Insert into TelrevexReadings values ('P100', 'PR1', 'C1', '2024-05-01 09:30', 'Para 1', 0.5), ('P100', 'PR1', 'C2', '2024-05-01 11:00', 'Para 2', 0.2), ('P100', 'PR1', 'C3', '2024-05-01 12:30', 'Para 1', 0.3)", s_Plant)
-        Using f As New frmReadingData
-            f.Show()
-            f.ChkBuzzer.Checked = False
-            Application.DoEvents()
+        Using f As frmReadingData = Screen()
             Scan(f)
             Assert.Equal({"PC1 10.3", "PC2 10.2"}, TestDb.Rows("Select PartParaCode, Reading from JobReading order by PartParaCode").Cast(Of DataRow).Select(Function(r) r(0) & " " & r(1)))
             Assert.Equal(#5/1/2024 12:30:00 PM#, CDate(TestDb.Rows("Select LastScantime from ScanTableData")(0)(0)))
