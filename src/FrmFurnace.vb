@@ -225,7 +225,7 @@ err_handler:
             ' The row is matched by the stop date and time text from the stop pickers, which
             ' FurnaceStopDetails fills from the latest stop without a start. True is returned
             ' whether or not any row matched.
-            str_sqljoin = str_sqljoin & "  where FurnaceStopDate='" & Me.DTPFurStopDate.Value & " " & " " & Me.DTPFurStopTime.Value & "'"
+            str_sqljoin = str_sqljoin & "  where FurnaceStopDate='" & Me.DTPFurStopDate.Value & " " & Me.DTPFurStopTime.Value & "'"
             Call DataSetReturn(str_sqljoin)
             InsertInFurnaceTable = True
         End If
@@ -388,6 +388,7 @@ err_handler:
                 End If
             End If
             If Not FurnacePrevStopDateWithCurrent = True Then
+                d_PrevStopDate = CDate(rs_lclDateDiff.Tables(0).Rows(0).Item("FurnaceStartDate").ToString)
                 'Error message will be raised if stop date given is less than prev start date time
                 If DateDiff(VB.DateInterval.Day, d_PrevStopDate, d_StopDate) < 0 Then
                     RaiseErrorsMultiLang(PROQMSErrorsMultiLang.MsgGtThanPrevFurStartDateTime)
