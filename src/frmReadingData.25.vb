@@ -124,6 +124,7 @@ Partial Friend Class frmReadingData
 		l_FirstAgType = 0
 		l_AggIntrv = 0
 		l_RqstTagCounter = 0
+		l_Start_Date_Time = Date.FromOADate(0)
 		
 		l_DataDumpedAtleastOnceBool = False
 		l_Exit = False
