@@ -221,9 +221,10 @@ Partial Friend Class frmReadingData
                             Call InsertIntoOutOfSpecReading(linecount, i_JobIndex, "", "")
                         End If
                     ElseIf g_SellanexCommonFile And g_ExcelSCL Then
-                        ' With i_lclPrecisionInd = 2, "3.14159" is saved as "3.14". FormatNumber
+                        ' Rounded to the parameter's own precision (plus one outside g_Ofm, as SaveReading
+                        ' does): precision 1 saves "3.14159" as "3.14". FormatNumber
                         ' also adds group separators, so "1234.5" becomes "1,234.50".
-                        Call SaveReading(FormatNumber(s_ReadingData(Sequence - 1), i_lclPrecisionInd), linecount, i_JobIndex, "", "")
+                        Call SaveReading(FormatNumber(s_ReadingData(Sequence - 1), j_lclJobs(i_JobIndex).JobPrameters(linecount).i_PrecisionInd + IIf(g_Ofm, 0, 1)), linecount, i_JobIndex, "", "")
                     ElseIf g_MirabexPFocus Then
                         'for PFocus
                         If s_lclInstrumentType = "PFOCUS" Then

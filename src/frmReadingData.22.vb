@@ -42,8 +42,8 @@ Partial Friend Class frmReadingData
         ' Walks backwards, so row 0 shows the most recently added file.
         For i_lclRowIndex = i_FileCnt To 0 Step -1
             With DgvFileStatus(i_lclSSTabIndex)
-                .Rows.Add()
-                i_lclColIndex = .RowCount - 1
+                ' Rows.Add gives the added row's index; RowCount - 1 would be the grid's new-row line.
+                i_lclColIndex = .Rows.Add()
                 DgvFileStatus(i_lclSSTabIndex).Rows(i_lclColIndex).Cells("AFile").Value = s_AllFstArrayFile(i_lclSSTabIndex).s_AllTwoArrayFile(i_lclRowIndex).s_AllFile
             End With
         Next

@@ -132,7 +132,7 @@ Partial Friend Class frmReadingData
                     DgvFileStatus(i_intcntStatus).Rows.Item(i_lclIntCtr3).Cells.Item("AFile").Value = (s_AllFstArrayFile(i_intcntStatus).s_AllTwoArrayFile(i_lclIntcntStatuscol).s_AllFile)
                     i_lclIntCtr3 += 1
                 Next
-                If DgvFileStatus(i_intcntStatus).Rows.Item(1).Cells.Item("AFile").Value <> "" Then
+                If DgvFileStatus(i_intcntStatus).Rows.Item(0).Cells.Item("AFile").Value <> "" Then
                     ' The header count is UBound + 1, so an upper bound of 4 shows "- 5".
                     DgvFileStatus(i_intcntStatus).Columns.Item("AFile").HeaderText = objLanguage.GetResString(3978) & " - " & i_lclIntCtr2 + 1
                 Else
@@ -146,7 +146,7 @@ Partial Friend Class frmReadingData
                     DgvFileStatus(i_intcntStatus).Rows.Item(i_lclIntCtr3).Cells.Item("SFile").Value = (s_ScanFstArrayFile(i_intcntStatus).s_ScanTwoArrayFile(i_lclIntcntStatuscol).s_ScanFile)
                     i_lclIntCtr3 += 1
                 Next
-                If DgvFileStatus(i_intcntStatus).Rows.Item(1).Cells.Item("SFile").Value <> "" Then
+                If DgvFileStatus(i_intcntStatus).Rows.Item(0).Cells.Item("SFile").Value <> "" Then
                     DgvFileStatus(i_intcntStatus).Columns.Item("SFile").HeaderText = objLanguage.GetResString(3980) & " - " & i_lclIntCtr2 + 1
                 Else
                     DgvFileStatus(i_intcntStatus).Columns.Item("SFile").HeaderText = objLanguage.GetResString(3980) & " - " & CStr(0)
@@ -157,13 +157,13 @@ Partial Friend Class frmReadingData
                     DgvFileStatus(i_intcntStatus).Rows.Item(i_lclIntCtr3).Cells.Item("USFile").Value = (s_UnscanFstArrayFile(i_intcntStatus).s_UnscanTwoArrayFile(i_lclIntcntStatuscol).s_UnscanFile)
                     i_lclIntCtr3 += 1
                 Next
-                If DgvFileStatus(i_intcntStatus).Rows.Item(1).Cells.Item("USFile").Value <> "" Then
+                If DgvFileStatus(i_intcntStatus).Rows.Item(0).Cells.Item("USFile").Value <> "" Then
                     DgvFileStatus(i_intcntStatus).Columns.Item("USFile").HeaderText = objLanguage.GetResString(3982) & " - " & i_lclIntCtr2 + 1
                 Else
                     DgvFileStatus(i_intcntStatus).Columns.Item("USFile").HeaderText = objLanguage.GetResString(3982) & " - " & CStr(0)
                 End If
-                ' When row 1 has no AFile value, row 0 is removed.
-                If DgvFileStatus(i_intcntStatus).Rows.Item(1).Cells.Item("AFile").Value = "" Then
+                ' When row 0 has no AFile value (no file today), that empty row is removed.
+                If DgvFileStatus(i_intcntStatus).Rows.Item(0).Cells.Item("AFile").Value = "" Then
                     DgvFileStatus(i_intcntStatus).Rows.Remove(DgvFileStatus(i_intcntStatus).Rows.Item(0))
                 End If
             Next
