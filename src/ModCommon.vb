@@ -394,7 +394,7 @@ ErrHandler:
     ''' <summary>Opens the plant database of the SELLANEX Sanand, Mirabex MySQL and Telrevex modes.</summary>
     Public Function DBADONetSELLANEXSanandConnection() As Boolean
         On Error GoTo ErrHandler
-        f_lclPlantProvider = Common.DbProviderFactories.GetFactory(My.Settings.PlantProvider)
+        f_lclPlantProvider = If(My.Settings.PlantProvider = "MySqlConnector", MySqlConnector.MySqlConnectorFactory.Instance, Common.DbProviderFactories.GetFactory(My.Settings.PlantProvider))
         CnnPlant = f_lclPlantProvider.CreateConnection()
         CnnPlant.ConnectionString = s_lclPlantConnection
         CnnPlant.Open()
