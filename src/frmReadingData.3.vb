@@ -183,8 +183,10 @@ Partial Friend Class frmReadingData
 
         i_lclReadingCnt = grdReadings.RowCount
 
-        For i_lclCnt = 0 To i_lclReadingCnt - 1
+        ' Callers index the analysers by grid row (from 1) and by row - 1, so 0 to RowCount are made.
+        For i_lclCnt = 0 To i_lclReadingCnt
             cTrendAnalysis(i_lclCnt) = New ClsTrendAnalysis
+            cTrendAnalysis(i_lclCnt).RaisingTrendSetting()
         Next i_lclCnt
         Exit Sub
 

@@ -139,6 +139,7 @@ CREATE TABLE JobSample (
     Cpk DOUBLE,
     Pp DOUBLE,
     Ppk DOUBLE,
+    ColorStatus VARCHAR(10),
     KEY (JobSerialNo, PartParaCode, SampleNo)
 );
 

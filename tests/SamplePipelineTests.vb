@@ -1,0 +1,70 @@
+Option Strict Off
+Imports System.IO
+Imports System.Reflection
+
+''' <summary>J12-J14: readings through the OPC mode into samples, limits, capability, trends and alarms.</summary>
+Public Class SamplePipelineTests
+    Private Const Port As Integer = 8214
+
+    Private Shared Sub Seed()
+        TestDb.SeedJobs(1, 1)
+        TestDb.Exec("update Machine set OPCServerUrl = ?", "http://127.0.0.1:" & Port & "/OPCXMLDA")
+        ' Flags in column order, PointsOutsideLimitMean to LessThanMeanRangeLevel2: limits, up mean.
+        Settings("YNYNNNNNNNNNNNNNNNNNNNNNNN")
+        TestDb.Exec("insert into Trends values (1, '', ''), (4, '', '')")
+    End Sub
+
+    ''' <summary>This station's trend settings: Cpk/Ppk limits 1.33, the 26 rule flags as Y/N letters, runs of 7.</summary>
+    Private Shared Sub Settings(ByVal s_Flags As String)
+        TestDb.Exec("delete from XBarSettings")
+        TestDb.Exec("insert into XBarSettings values (?, 1.33, 1.33, 'N', 'N', 'N', '" & String.Join("', '", s_Flags.Select(Function(c) CStr(c))) & "', 7, 7, 7, 7)", ModCommon.gblLocalHostName)
+    End Sub
+
+    Private Shared Function Invoke(ByVal o As Object, ByVal s_Name As String, ParamArray a() As Object) As Object
+        Return o.GetType().GetMethod(s_Name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(o, a)
+    End Function
+
+    Private Shared Function Field(ByVal o As Object, ByVal s_Name As String) As Object
+        Return o.GetType().GetField(s_Name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(o)
+    End Function
+
+    <Fact>
+    Public Sub ReadingsFillSamplesLimitsTrendsAndAlarms()
+        TestDb.Fresh("OPCServer")
+        Seed()
+        Dim s_Values As String = Path.GetTempFileName()
+        Dim p As Process = Process.Start(New ProcessStartInfo("python3", String.Format("""{0}"" --values ""{1}"" --port {2}", Path.Combine(TestDb.Repo, "stubs", "opcserver.py"), s_Values, Port)) With {.UseShellExecute = False, .RedirectStandardError = True})
+        ' Seven samples of five, each mean 0.05 above the one before, range 0.2.
+        Dim d_Offsets() As Double = {-0.1, 0, 0.1, 0.05, -0.05}
+        Dim d_Reading As Double
+        Dim i As Integer
+        Try
+            Threading.Thread.Sleep(1000)
+            Using f As New frmReadingData
+                f.s_lclJobSerialNo = {"1"}
+                f.Show()
+                Invoke(f, "cmdScan_Click", Nothing, EventArgs.Empty)
+                For i = 0 To 34
+                    d_Reading = 0.05 * (i \ 5) + d_Offsets(i Mod 5)
+                    File.WriteAllText(s_Values, "{""Para 1"": " & d_Reading.ToString(Globalization.CultureInfo.InvariantCulture) & "}")
+                    Invoke(f, "tmrSFrequency_Tick", Nothing, EventArgs.Empty)
+                Next
+            End Using
+        Finally
+            p.Kill()
+            File.Delete(s_Values)
+        End Try
+        Assert.Empty(TestDb.Messages)
+        Dim r As DataRowCollection = TestDb.Rows("Select SampleNo, XBar, SampleRange, LCLx, UCLx, Cp, Cpk from JobSample order by SampleNo")
+        Assert.Equal(7, r.Count)
+        ' Sample 5: X-bar 10.2, range 0.2; X-double-bar (10+10.05+...+10.2)/5 = 10.1, R-bar 0.2,
+        ' limits 10.1 -/+ 0.577 * 0.2.
+        Assert.Equal(10.2, r(4)("XBar"), 4)
+        Assert.Equal(0.2, r(4)("SampleRange"), 4)
+        Assert.Equal(10.1 - 0.1154, r(4)("LCLx"), 4)
+        Assert.Equal(10.1 + 0.1154, r(4)("UCLx"), 4)
+        Dim c As DataRowCollection = TestDb.Rows("Select Trend, SampleNo from CorrectiveAction where Trend = 4")
+        Assert.Equal(1, c.Count)
+        Assert.Equal(7, c(0)("SampleNo"))
+    End Sub
+End Class
