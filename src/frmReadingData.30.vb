@@ -351,6 +351,7 @@ ErrHandler:
         End If
         If b_lclBuzzerPlay = True And b_Flag = False Then
             My.Computer.Audio.Stop()
+            b_lclBuzzerPlay = False
         End If
         Exit Sub
 ErrHandler:

@@ -8,6 +8,7 @@ Public Class SamplePipelineTests
 
     Private Shared Sub Seed()
         TestDb.SeedJobs(1, 1)
+        TestDb.Exec("update JobParameter set ReCalcLimitAfterSamples = 5")
         TestDb.Exec("update Machine set OPCServerUrl = ?", "http://127.0.0.1:" & Port & "/OPCXMLDA")
         ' Flags in column order, PointsOutsideLimitMean to LessThanMeanRangeLevel2: limits, up mean.
         Settings("YNYNNNNNNNNNNNNNNNNNNNNNNN")
@@ -29,7 +30,7 @@ Public Class SamplePipelineTests
     End Function
 
     <Fact>
-    Public Sub ReadingsFillSamplesLimitsTrendsAndAlarms()
+    Public Sub ReadingsFillSamplesLimitsCapabilityAndTrends()
         TestDb.Fresh("OPCServer")
         Seed()
         Dim s_Values As String = Path.GetTempFileName()
@@ -43,6 +44,7 @@ Public Class SamplePipelineTests
             Using f As New frmReadingData
                 f.s_lclJobSerialNo = {"1"}
                 f.Show()
+                f.ChkBuzzer.Checked = False
                 Invoke(f, "cmdScan_Click", Nothing, EventArgs.Empty)
                 For i = 0 To 34
                     d_Reading = 0.05 * (i \ 5) + d_Offsets(i Mod 5)
@@ -63,6 +65,9 @@ Public Class SamplePipelineTests
         Assert.Equal(0.2, r(4)("SampleRange"), 4)
         Assert.Equal(10.1 - 0.1154, r(4)("LCLx"), 4)
         Assert.Equal(10.1 + 0.1154, r(4)("UCLx"), 4)
+        ' sigma = R-bar / d2 = 0.2 / 2.326: Cp = 2 / (6 sigma), Cpk = (11 - 10.1) / (3 sigma).
+        Assert.Equal(3.8767, r(4)("Cp"), 4)
+        Assert.Equal(3.489, r(4)("Cpk"), 4)
         Dim c As DataRowCollection = TestDb.Rows("Select Trend, SampleNo from CorrectiveAction where Trend = 4")
         Assert.Equal(1, c.Count)
         Assert.Equal(7, c(0)("SampleNo"))
