@@ -233,7 +233,10 @@ Namespace AxiGrid210_75B4A91C
                 cell.Value = old.Value
             End If
             cell.Style = old.Style
-            Rows(lRow - 1).Cells(old.ColumnIndex) = cell
+            ' Mono's cell collection inserts on an indexed set, so the old cell is removed first.
+            Dim i As Integer = old.ColumnIndex
+            Rows(lRow - 1).Cells.RemoveAt(i)
+            Rows(lRow - 1).Cells.Insert(i, cell)
         End Sub
 
         Public Sub set_CellTextFlags(ByVal lRow As Integer, ByVal vCol As Object, ByVal eFlags As iGrid210_75B4A91C.ETextFormatFlags)
@@ -259,6 +262,12 @@ Namespace AxiGrid210_75B4A91C
         Protected Overrides Sub OnCurrentCellDirtyStateChanged(ByVal e As EventArgs)
             MyBase.OnCurrentCellDirtyStateChanged(e)
             If IsCurrentCellDirty AndAlso TypeOf CurrentCell Is DataGridViewCheckBoxCell Then CommitEdit(DataGridViewDataErrorContexts.Commit)
+        End Sub
+
+        ' Mono's check box stays dirty without telling, so its click commits it once the click is done.
+        Protected Overrides Sub OnCellContentClick(ByVal e As DataGridViewCellEventArgs)
+            MyBase.OnCellContentClick(e)
+            If TypeOf CurrentCell Is DataGridViewCheckBoxCell Then BeginInvoke(New MethodInvoker(Sub() If IsCurrentCellInEditMode Then CommitEdit(DataGridViewDataErrorContexts.Commit)))
         End Sub
 
         ' Only a value the user commits from the editor counts; values set by code do not.
