@@ -221,7 +221,7 @@ Module ModCommon
         Dim d_RangeSum As Double
         Dim d_SDSum As Double
         Dim d_CurrentXBar As Double
-        Dim d_LastReading As Double
+        Dim d_LastReading As String
         Dim d_Variations As Double
         Dim d_QtyFrequecny As Double
         Dim d_CP As Double
