@@ -45,9 +45,12 @@ Partial Friend Class frmReadingData
 			s_SQLString = "Select PCSFolderpath, LastScanDateTime,ScanningFrequency From ConfigureFolderPath"
 			dtSet = DataSetReturn(s_SQLString)
 			ReDim arr_ShareFolder(dtSet.Tables(0).Rows.Count - 1, 1)
+			' CheckShareFolderExist checks these folders in s_lclShareFolderPath for PFocus.
+			ReDim s_lclShareFolderPath(dtSet.Tables(0).Rows.Count - 1)
 			For i = 0 To dtSet.Tables(0).Rows.Count - 1
                 arr_ShareFolder(i, 0) = dtSet.Tables(0).Rows(i)("PCSFolderpath").ToString
                 arr_ShareFolder(i, 1) = dtSet.Tables(0).Rows(i)("LastScanDateTime").ToString
+                s_lclShareFolderPath(i) = arr_ShareFolder(i, 0)
                 i_lclDataFetchFreq = CShort(dtSet.Tables(0).Rows(0)("ScanningFrequency").ToString)
 			Next 
 			
@@ -87,7 +90,7 @@ Partial Friend Class frmReadingData
 						lblFileName.Refresh()
 						lblFileStatus.Refresh()
 						
-						s_TSFileName = Format(VB.Now, "ddmmyyy_hhmmss") & "_" & dtSet.Tables(0).Rows(j)("PartNo").ToString & "_" & dtSet.Tables(0).Rows(j)("MachineNo").ToString
+						s_TSFileName = Format(VB.Now, "ddMMyyyy_hhmmss") & "_" & dtSet.Tables(0).Rows(j)("PartNo").ToString & "_" & dtSet.Tables(0).Rows(j)("MachineNo").ToString
 						s_TSFileName = s_TSFileName & ".txt"
 						
 						' Length counts every cell of the two-column array, so halving it gives

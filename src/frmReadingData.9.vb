@@ -219,6 +219,8 @@ Partial Friend Class frmReadingData
                     ScanData.Dispose()
                 ElseIf g_MirabexPFocus Then
                     SaveMirabexData()
+                    ' SaveMirabexData has read the files: no rows for the file loop below.
+                    CSVFileds = New DataSet : CSVFileds.Tables.Add()
                     Temp = 1
                 ElseIf g_MirabexMySQL = True Or g_Telrevex = True Then
                     lclSQL = "Select * From ScanTableData"
