@@ -264,7 +264,7 @@ Partial Friend Class frmReadingData
 
                                 For Each FI In FIUsers
 
-                                    s_FileList(i_fileIndex) = FI.ToString
+                                    s_FileList(i_fileIndex) = FI.Name
 
                                     ArrListFIUsers.Add(FI.LastWriteTime)
 

@@ -1,5 +1,6 @@
 ' Stand-in for Excel.Application (Microsoft Excel automation) as the program drives it, late
-' bound: open a workbook, read cells of a range of the sheet shown on opening, close it, quit.
+' bound: open a workbook, read cells of a range of the sheet shown on opening (or of its first
+' sheet and the sheet's used range), close it, quit.
 ' Workbooks are read with ExcelDataReader: .xls and .xlsx as stored (numbers as Double, dates as
 ' Date, text as String), .csv as Excel opens one (comma separated; numbers become Double, TRUE and
 ' FALSE Boolean, the rest stays text). An empty cell is Nothing, as Excel's Empty.
@@ -114,10 +115,44 @@ Namespace Excel
             Return s
         End Function
 
+        ''' <summary>A sheet; every index gives the first sheet, the one read.</summary>
+        Public ReadOnly Property Worksheets(ByVal Index As Object) As Worksheet
+            Get
+                Return New Worksheet(Cells)
+            End Get
+        End Property
+
         ''' <summary>Closes the workbook; nothing is ever saved.</summary>
         Public Sub Close(Optional ByVal SaveChanges As Object = Nothing)
             m_Books.Remove(Me)
         End Sub
+
+    End Class
+
+    Public Class Worksheet
+
+        Private ReadOnly m_Cells As List(Of Object())
+
+        Friend Sub New(ByVal Cells As List(Of Object()))
+            m_Cells = Cells
+        End Sub
+
+        ''' <summary>From A1 to the last row and the last column that has cells.</summary>
+        Public ReadOnly Property UsedRange() As Range
+            Get
+                Dim cols As Integer = 0
+                For Each r As Object() In m_Cells
+                    cols = Math.Max(cols, r.Length)
+                Next
+                Return New Range(m_Cells, 1, 1, m_Cells.Count, cols)
+            End Get
+        End Property
+
+        Public ReadOnly Property Cells(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Range
+            Get
+                Return New Range(m_Cells, RowIndex, ColumnIndex, 1, 1)
+            End Get
+        End Property
 
     End Class
 
@@ -176,6 +211,13 @@ Namespace Excel
         Public ReadOnly Property Rows() As Range
             Get
                 Return New Range(m_Cells, m_Row, m_Column, m_RowCount, m_ColumnCount, True)
+            End Get
+        End Property
+
+        ''' <summary>The columns of this range: Count is their number.</summary>
+        Public ReadOnly Property Columns() As Range
+            Get
+                Return New Range(m_Cells, m_Row, m_Column, 1, m_ColumnCount)
             End Get
         End Property
 

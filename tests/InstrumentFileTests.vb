@@ -1,0 +1,84 @@
+Option Strict Off
+Imports System.IO
+Imports System.Reflection
+
+''' <summary>J9 Mirabex PFocus and J10 WhirlPool: instrument files of a ticked job become readings.</summary>
+Public Class InstrumentFileTests
+    ''' <summary>A ticked job whose parameters read instrument s_Instrument through interface s_Interface, the instrument's folder (name after a backslash, as the code cuts it) last scanned at s_LastScan.</summary>
+    Private Function Setup(ByVal s_Interface As String, ByVal s_Instrument As String, ByVal s_LastScan As String, ByVal i_Map1 As Integer, ByVal i_Map2 As Integer) As String
+        TestDb.SeedJobs(1, 2)
+        TestDb.Exec("insert into InstrumentInterface (InterfaceCode) values (?)", s_Interface)
+        TestDb.Exec("insert into InstrumentType (InstrumentType, InterfaceCode) values ('IT1', ?)", s_Interface)
+        TestDb.Exec("update JobParameter set InstrumentNo = ?, InstrumentType = 'IT1'", s_Instrument)
+        TestDb.Exec("update JobParameter set MappedSequence = ? where PartParaCode = 'PC1'", i_Map1)
+        TestDb.Exec("update JobParameter set MappedSequence = ? where PartParaCode = 'PC2'", i_Map2)
+        Dim s_Dir As String = Path.Combine(Path.GetTempPath(), TestDb.Name)
+        If Directory.Exists(s_Dir) Then Directory.Delete(s_Dir, True)
+        Directory.CreateDirectory(Path.Combine(s_Dir, s_Instrument))
+        Dim s_History As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HistoryFiles")
+        If Directory.Exists(s_History) Then Directory.Delete(s_History, True)
+        TestDb.Exec("insert into ConfigureFolderPath (PCSFolderpath, ScanningFrequency, LastScanDateTime) values (?, 1, ?)", s_Dir & "\" & s_Instrument, s_LastScan)
+        Return Path.Combine(s_Dir, s_Instrument)
+    End Function
+
+    ''' <summary>Opens the reading screen on job 1, then clicks Scan and lets the scan timer tick (ticks given first).</summary>
+    Private Sub Scan(ParamArray s_Ticks() As String)
+        Dim f As New frmReadingData
+        f.s_lclJobSerialNo = New String() {"1"}
+        f.Show()
+        For Each s_Handler In s_Ticks.Concat({"cmdScan_Click", "tmrSFrequency_Tick"})
+            GetType(frmReadingData).GetMethod(s_Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+        Next
+        f.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub PFocusFileOfTodayBecomesReadings()
+        TestDb.Fresh("MirabexPFocus")
+        Dim s_Folder As String = Setup("PFOCUS", "PF01", Format(Today, "MM/dd/yyyy") & " 09:00:00 AM", 141, 141)
+        ' Records on every other line: the value (two decimals implied) at 141, the parameter
+        ' selector at 170 (0 the first parameter), "date:time" at 177 and the batch at 222.
+        Dim s_Lines As New List(Of String)
+        For Each o In {New Object() {1, "00000", "08:30:00", "B0"}, New Object() {2, "00000", "09:05:00", "B1"}, New Object() {3, "00001", "09:10:00", "B2"}}
+            s_Lines.Add(Space(140) & Format(o(0), "000000") & Space(23) & o(1) & Space(2) & Format(Today, "MM/dd/yyyy") & ":" & o(2) & Space(26) & o(3))
+            s_Lines.Add("")
+        Next
+        File.WriteAllLines(Path.Combine(s_Folder, Format(Today, "ddMyyyy") & ".txt"), s_Lines)
+
+        Scan()
+
+        Dim r = TestDb.Rows("select PartParaCode, Reading, ReadingTime, BatchNo from JobReading order by PartParaCode")
+        Assert.Equal(2, r.Count)
+        Assert.Equal({"PC1", "10.02", "09:05:00 AM", "B1"}, {r(0)(0), CStr(r(0)(1)), r(0)(2), Trim(r(0)(3))})
+        Assert.Equal({"PC2", "10.03", "09:10:00 AM", "B2"}, {r(1)(0), CStr(r(1)(1)), r(1)(2), Trim(r(1)(3))})
+        Assert.Equal(Format(Today, "MM/dd/yyyy") & " 09:10:00 AM", TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
+        Assert.Single(Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HistoryFiles", "PF01", Format(Today, "MMMyyyy"))))
+        Assert.Empty(TestDb.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub WhirlPoolXlsRowsAfterTheLastScanBecomeReadings()
+        ' The code reads its dates back with AM/PM, as under US regional settings.
+        Dim c_Culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            TestDb.Fresh("SellanexCommonFile", "WhirlPool")
+            ' Rows of 15 March 2024 at 08:30, 09:05 and 09:10 (day, month, year, hour, minute,
+            ' second), readings 0.01/0.02, 0.03/0.04, 0.05/0.06 in columns 7 and 8.
+            Dim s_Folder As String = Setup("MDLINK", "WP01", "03/15/2024 09:00:00 AM", 7, 8)
+            File.Copy(Path.Combine(TestDb.Repo, "tests", "data", "whirlpool.xls"), Path.Combine(s_Folder, "run1.xls"))
+
+            ' The grid timer the screen starts on activation reads the folder settings first.
+            Scan("tmrToFillGrid_Tick")
+
+            Dim r = TestDb.Rows("select PartParaCode, Reading from JobReading order by ReadingTime, PartParaCode")
+            Assert.Equal({"PC1 10.03", "PC2 10.04", "PC1 10.05", "PC2 10.06"}, r.Cast(Of DataRow).Select(Function(x) x(0) & " " & CStr(x(1))))
+            Assert.Equal("3/15/2024 9:10:00 AM", TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
+            Assert.Empty(Directory.GetFiles(s_Folder))
+            Assert.Equal(2, Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HistoryFiles", "WP01", Format(Today, "MMMyyyy"))).Length)
+            Assert.Empty(TestDb.Messages)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = c_Culture
+        End Try
+    End Sub
+End Class
