@@ -12,6 +12,8 @@ $SQL -e "use proread" 2>/dev/null || bash "$REPO/src/Database/createdb.sh" prore
 $SQL -e "use sanand" 2>/dev/null || bash "$REPO/stubs/plantdb.sh"
 cd "$BIN"
 export LD_PRELOAD=$BIN/libwinpath.so
+# The station's regional settings, English (United States), as the code's date and time texts expect.
+export LANG=en_US.UTF-8
 # Under Xvfb a window manager activates the forms (Mono raises Activated only through one).
 if [ -z "$DISPLAY" ]; then
     exec xvfb-run -a bash -c 'matchbox-window-manager -use_titlebar yes & exec mono "$0"' "$BIN/ProRead.exe"

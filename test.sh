@@ -6,6 +6,8 @@ REPO=$(cd "$(dirname "$0")" && pwd)
 bash "$REPO/build.sh"
 bash "$REPO/stubs/servers.sh"
 BIN=$REPO/tests/bin/Debug/net48
+# The station's regional settings, English (United States), as in start.sh.
+export LANG=en_US.UTF-8
 cd "$BIN"
 set +e
 LD_PRELOAD=$BIN/libwinpath.so xvfb-run -a mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
