@@ -8,6 +8,8 @@
 #   CONVERT(VARCHAR(n), c, 120)             -> DATE_FORMAT(c, '%Y-%m-%d %H:%i:%s')
 #   sp_columns [t]                          -> the columns of t from information_schema, in order
 #   MONTH('text') / YEAR('text')            -> the text read as SQL Server reads a date string
+#   'M/d/yyyy[ h:mm[:ss][ AM|PM]]'          -> 'yyyy-MM-dd[ HH:mm:ss]', as SQL Server (us_english)
+#                                              converts such a text where it meets a datetime
 #   [name]                                  -> `name`
 import re
 import socket
@@ -102,12 +104,23 @@ def sql_server_date(text):
     """The ISO form of a date string as SQL Server (us_english) reads it, or None."""
     s = ' '.join(text.split())
     for f in ('%d-%b-%Y', '%d-%b-%Y %I:%M:%S %p', '%d-%b-%Y %H:%M:%S', '%m/%d/%Y',
-              '%m/%d/%Y %I:%M:%S %p', '%m/%d/%Y %H:%M:%S', '%b %d %Y', '%b %d %Y %I:%M%p'):
+              '%m/%d/%Y %I:%M:%S %p', '%m/%d/%Y %H:%M:%S', '%m/%d/%Y %I:%M %p', '%m/%d/%Y %H:%M',
+              '%b %d %Y', '%b %d %Y %I:%M%p'):
         try:
             return datetime.strptime(s, f).strftime('%Y-%m-%d %H:%M:%S')
         except ValueError:
             pass
     return None
+
+
+US_DATE = re.compile(r'\d{1,2}/\d{1,2}/\d{4}(\s+\d{1,2}:\d{2}(:\d{2})?(\s+[AP]M)?)?', re.I)
+
+
+def us_date(text):
+    """The ISO form of text when it is a whole US date or date-time, or None."""
+    m = US_DATE.fullmatch(text)
+    iso = m and sql_server_date(text)
+    return iso and (iso if m.group(1) else iso[:10])
 
 
 def rewrite(sql):
@@ -146,6 +159,11 @@ def rewrite(sql):
 
     for m in reversed(outside(sql, r'\[((?:[^\]]|\]\])+)\]')):
         sql = sql[:m.start()] + '`' + m.group(1).replace(']]', ']').replace('`', '``') + '`' + sql[m.end():]
+
+    for a, b in reversed(literal_spans(sql)):
+        iso = sql[a] == "'" and us_date(sql[a + 1:b - 1])
+        if iso:
+            sql = sql[:a] + "'" + iso + "'" + sql[b:]
     return sql
 
 

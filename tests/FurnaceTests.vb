@@ -10,7 +10,7 @@ Public Class FurnaceTests
     Public Sub StopBeforeLastStartRefusedThenStopAndStartRecorded()
         TestDb.Fresh("SellanexCommonFile", "HeatTreatment")
         Dim d As Date = Today.AddDays(-1)
-        TestDb.Exec("Insert Into FurnaceStartStop values (?,'a',?,'b')", CStr(d.AddHours(8)), CStr(d.AddHours(10)))
+        TestDb.Exec("Insert Into FurnaceStartStop values (?,'a',?,'b')", d.AddHours(8), d.AddHours(10))
         Using f As New FrmFurnace
             f.FurnaceStatus = True
             f.Show()
@@ -33,7 +33,7 @@ Public Class FurnaceTests
             f.cmdOK.PerformClick()
         End Using
         Dim r = TestDb.Rows("Select FurnaceStopDate, FurnaceStartDate, StartRemarks from FurnaceStartStop where StopRemarks = 'gas'")
-        Assert.Equal({CStr(d.AddHours(11)), CStr(d.AddHours(12)), "fixed"}, {r(0)(0), r(0)(1), r(0)(2)})
+        Assert.Equal({d.AddHours(11), d.AddHours(12), "fixed"}, {r(0)(0), r(0)(1), r(0)(2)})
         Assert.Equal(1, r.Count)
         Assert.Single(TestDb.Messages)
     End Sub

@@ -17,7 +17,7 @@ Public Class InstrumentFileTests
         Directory.CreateDirectory(Path.Combine(s_Dir, s_Instrument))
         Dim s_History As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HistoryFiles")
         If Directory.Exists(s_History) Then Directory.Delete(s_History, True)
-        TestDb.Exec("insert into ConfigureFolderPath (PCSFolderpath, ScanningFrequency, LastScanDateTime) values (?, 1, ?)", s_Dir & "\" & s_Instrument, s_LastScan)
+        TestDb.Exec("insert into ConfigureFolderPath (PCSFolderpath, ScanningFrequency, LastScanDateTime) values (?, 1, ?)", s_Dir & "\" & s_Instrument, CDate(s_LastScan))
         Return Path.Combine(s_Dir, s_Instrument)
     End Function
 
@@ -51,7 +51,7 @@ Public Class InstrumentFileTests
         Assert.Equal(2, r.Count)
         Assert.Equal({"PC1", "10.02", "09:05:00 AM", "B1"}, {r(0)(0), CStr(r(0)(1)), r(0)(2), Trim(r(0)(3))})
         Assert.Equal({"PC2", "10.03", "09:10:00 AM", "B2"}, {r(1)(0), CStr(r(1)(1)), r(1)(2), Trim(r(1)(3))})
-        Assert.Equal(Format(Today, "MM/dd/yyyy") & " 09:10:00 AM", TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
+        Assert.Equal(CDate(Format(Today, "MM/dd/yyyy") & " 09:10:00 AM"), TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
         Assert.Single(Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HistoryFiles", "PF01", Format(Today, "MMMyyyy"))))
         Assert.Empty(TestDb.Messages)
     End Sub
@@ -73,7 +73,7 @@ Public Class InstrumentFileTests
 
             Dim r = TestDb.Rows("select PartParaCode, Reading from JobReading order by ReadingTime, PartParaCode")
             Assert.Equal({"PC1 10.03", "PC2 10.04", "PC1 10.05", "PC2 10.06"}, r.Cast(Of DataRow).Select(Function(x) x(0) & " " & CStr(x(1))))
-            Assert.Equal("3/15/2024 9:10:00 AM", TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
+            Assert.Equal(#3/15/2024 9:10:00 AM#, TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
             Assert.Empty(Directory.GetFiles(s_Folder))
             Assert.Equal(2, Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HistoryFiles", "WP01", Format(Today, "MMMyyyy"))).Length)
             Assert.Empty(TestDb.Messages)

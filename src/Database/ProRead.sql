@@ -1,8 +1,9 @@
 -- ProRead main database: every table and column the program reads or writes, for MariaDB
 -- (lower_case_table_names=1) standing in for the SQL Server database; loaded by createdb.sh.
--- Dates the program writes through ChangeDateFormat are DATETIME. Times, and dates it writes as
--- plain text (a Date put into the SQL string, or VB6.Format text), are VARCHAR: they are stored,
--- compared and read back as the text the program wrote.
+-- Dates the program writes through ChangeDateFormat, or as US text (a Date put into the SQL
+-- string, which the bridge converts as SQL Server does), are DATETIME. Times, and dates it writes
+-- in other text forms (VB6.Format text), are VARCHAR: they are stored, compared and read back as
+-- the text the program wrote.
 
 -- Jobs and their parameters, set up by the planning program
 
@@ -315,7 +316,7 @@ CREATE TABLE Messages (
 
 CREATE TABLE CSVFileDate (
     FName VARCHAR(255),
-    FileDate VARCHAR(40)
+    FileDate DATETIME
 );
 
 CREATE TABLE ScanUnscanFile (
@@ -338,7 +339,7 @@ CREATE TABLE ScanTableData (
 CREATE TABLE ConfigureFolderPath (
     PCSFolderpath VARCHAR(255),
     ScanningFrequency INT,
-    LastScanDateTime VARCHAR(40)
+    LastScanDateTime DATETIME
 );
 
 CREATE TABLE ZipDetail (
@@ -348,15 +349,15 @@ CREATE TABLE ZipDetail (
 );
 
 CREATE TABLE FurnaceStartStop (
-    FurnaceStopDate VARCHAR(40),
+    FurnaceStopDate DATETIME,
     StopRemarks VARCHAR(255),
-    FurnaceStartDate VARCHAR(40),
+    FurnaceStartDate DATETIME,
     StartRemarks VARCHAR(255)
 );
 
 CREATE TABLE TrapPlantScape (
-    StartDateTime VARCHAR(40),
-    EndDateTime VARCHAR(40),
+    StartDateTime DATETIME,
+    EndDateTime DATETIME,
     ServerName VARCHAR(100)
 );
 
