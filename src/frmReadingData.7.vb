@@ -596,7 +596,7 @@ FetchStatsConstants_Error:
                     i_JobNo = j_lclJobs(i_JobCount).JobPrameters(i_ParaCount).d_UCLx
 
                     ' Take the last reading only if there is one
-                    If i_ReadingNumber <> 0 Then
+                    If j_lclJobs(i_JobCount).JobPrameters(i_ParaCount).d_LastReading <> "" And i_ReadingNumber <> 0 Then
                         ' With no reading taken, the value shown is 0 rather than blank.
                         i_LastReading = j_lclJobs(i_JobCount).JobPrameters(i_ParaCount).d_LastReading
                     Else
