@@ -6,7 +6,7 @@ Imports System.Reflection
 Public Class SamplePipelineTests
     Private Const Port As Integer = 8214
 
-    Private Shared Sub Seed()
+    Friend Shared Sub Seed()
         TestDb.SeedJobs(1, 1)
         TestDb.Exec("update JobParameter set ReCalcLimitAfterSamples = 5")
         TestDb.Exec("update Machine set OPCServerUrl = ?", "http://127.0.0.1:" & Port & "/OPCXMLDA")
@@ -16,46 +16,55 @@ Public Class SamplePipelineTests
     End Sub
 
     ''' <summary>This station's trend settings: Cpk/Ppk limits 1.33, the 26 rule flags as Y/N letters, runs of 7.</summary>
-    Private Shared Sub Settings(ByVal s_Flags As String)
+    Friend Shared Sub Settings(ByVal s_Flags As String)
         TestDb.Exec("delete from XBarSettings")
         TestDb.Exec("insert into XBarSettings values (?, 1.33, 1.33, 'N', 'N', 'N', '" & String.Join("', '", s_Flags.Select(Function(c) CStr(c))) & "', 7, 7, 7, 7)", ModCommon.gblLocalHostName)
     End Sub
 
-    Private Shared Function Invoke(ByVal o As Object, ByVal s_Name As String, ParamArray a() As Object) As Object
+    Friend Shared Function Invoke(ByVal o As Object, ByVal s_Name As String, ParamArray a() As Object) As Object
         Return o.GetType().GetMethod(s_Name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(o, a)
     End Function
 
-    Private Shared Function Field(ByVal o As Object, ByVal s_Name As String) As Object
+    Friend Shared Function Field(ByVal o As Object, ByVal s_Name As String) As Object
         Return o.GetType().GetField(s_Name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(o)
     End Function
 
-    <Fact>
-    Public Sub ReadingsFillSamplesLimitsCapabilityAndTrends()
-        TestDb.Fresh("OPCServer")
-        Seed()
+    ''' <summary>
+    ''' The reading screen on job 1 in OPC mode after Scan, given to a_Test with a feed that serves one
+    ''' reading of "Para 1" from this test's OPC stand-in and lets the timer read it.
+    ''' </summary>
+    Friend Shared Sub WithScreen(ByVal a_Test As Action(Of frmReadingData, Action(Of Double)))
         Dim s_Values As String = Path.GetTempFileName()
         Dim p As Process = Process.Start(New ProcessStartInfo("python3", String.Format("""{0}"" --values ""{1}"" --port {2}", Path.Combine(TestDb.Repo, "stubs", "opcserver.py"), s_Values, Port)) With {.UseShellExecute = False, .RedirectStandardError = True})
-        ' Seven samples of five, each mean 0.05 above the one before, range 0.2.
-        Dim d_Offsets() As Double = {-0.1, 0, 0.1, 0.05, -0.05}
-        Dim d_Reading As Double
-        Dim i As Integer
         Try
             Threading.Thread.Sleep(1000)
             Using f As New frmReadingData
                 f.s_lclJobSerialNo = {"1"}
                 f.Show()
-                f.ChkBuzzer.Checked = False
                 Invoke(f, "cmdScan_Click", Nothing, EventArgs.Empty)
-                For i = 0 To 34
-                    d_Reading = 0.05 * (i \ 5) + d_Offsets(i Mod 5)
-                    File.WriteAllText(s_Values, "{""Para 1"": " & d_Reading.ToString(Globalization.CultureInfo.InvariantCulture) & "}")
-                    Invoke(f, "tmrSFrequency_Tick", Nothing, EventArgs.Empty)
-                Next
+                a_Test(f, Sub(d_Reading)
+                              File.WriteAllText(s_Values, "{""Para 1"": " & d_Reading.ToString(Globalization.CultureInfo.InvariantCulture) & "}")
+                              Invoke(f, "tmrSFrequency_Tick", Nothing, EventArgs.Empty)
+                          End Sub)
             End Using
         Finally
             p.Kill()
             File.Delete(s_Values)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReadingsFillSamplesLimitsCapabilityAndTrends()
+        TestDb.Fresh("OPCServer")
+        Seed()
+        ' Seven samples of five, each mean 0.05 above the one before, range 0.2.
+        Dim d_Offsets() As Double = {-0.1, 0, 0.1, 0.05, -0.05}
+        WithScreen(Sub(f, Feed)
+                       f.ChkBuzzer.Checked = False
+                       For i As Integer = 0 To 34
+                           Feed(0.05 * (i \ 5) + d_Offsets(i Mod 5))
+                       Next
+                   End Sub)
         Assert.Empty(TestDb.Messages)
         Dim r As DataRowCollection = TestDb.Rows("Select SampleNo, XBar, SampleRange, LCLx, UCLx, Cp, Cpk from JobSample order by SampleNo")
         Assert.Equal(7, r.Count)

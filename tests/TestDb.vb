@@ -32,6 +32,8 @@ Public Module TestDb
         Next
         Global.ProRead.My.MySettings.Default("Modes") = String.Join(",", s_Modes)
         Global.ProRead.My.MySettings.Default("ConnectionString") = "Driver={MariaDB Unicode};Server=127.0.0.1;Port=3398;User=root;Database=" & Name & ";InitStmt=SET SESSION sql_mode='STRICT_TRANS_TABLES,NO_BACKSLASH_ESCAPES'"
+        ' The program's data file beside the exe the tests run under (the runner's).
+        File.Copy(Path.Combine(Repo, "src", "buzzer.wav"), Path.Combine(Application.StartupPath, "buzzer.wav"), True)
         ModCommon.GetMultiSingleMode1()
         ModCommon.CheckConnectionSetting()
         Assert.True(ModCommon.DBADONetConnection())
