@@ -69,8 +69,9 @@ Partial Friend Class frmReadingData
                 ' A frequency above 9999 minutes is never checked.
                 If j > 9999 Then
                 Else
-                    If SampleStartTime = 0 Then
-                        Exit Sub
+                    ' No start time (0 once its alarm is raised) skips this parameter only.
+                    If Not IsDate(SampleStartTime) Then
+                        Continue For
                     Else
                         ' The due time is the start time plus j minutes. For example, 10:50 AM
                         ' plus 30 gives 11:20 AM.
@@ -89,7 +90,7 @@ Partial Friend Class frmReadingData
                         SampleMin = CShort(Mid(Microsoft.VisualBasic.Compatibility.VB6.Format(SampleStartDate, "hh:mm AM/PM"), 4, 2))
                         ' Only a due date equal to today is compared. A due time that falls on
                         ' another day leaves Temp1 False.
-                        If DateDiff(DateInterval.Day, CDate(Microsoft.VisualBasic.Compatibility.VB6.Format(SampleDate, "dd/MM/yyyy")), CDate(Microsoft.VisualBasic.Compatibility.VB6.Format(Now.Date, "MM/dd/yyyy"))) = 0 Then
+                        If DateDiff(DateInterval.Day, CDate(SampleStartDate).Date, Now.Date) = 0 Then
                             If Mid(Microsoft.VisualBasic.Compatibility.VB6.Format(TimeOfDay, "hh:mm AM/PM"), 7, 8) = "AM" And Mid(Microsoft.VisualBasic.Compatibility.VB6.Format(SampleStartDate, "hh:mm AM/PM"), 7, 8) = "AM" Then
                                 ' On the 12-hour clock, hour 12 comes before hours 1-11 within the
                                 ' same half-day. So 12 is handled apart from the plain hour

@@ -30,4 +30,19 @@ Public Class AlarmTrendTests
             End Sub)
         Assert.Empty(TestDb.Messages)
     End Sub
+
+    <Fact>
+    Public Sub OverdueSampleRaisesItsMessageForEachParameter()
+        TestDb.Fresh("OPCServer", "CriticalParaMonitor")
+        TestDb.SeedJobs(1, 2)
+        TestDb.Exec("update Machine set OPCServerUrl = ?", "http://127.0.0.1:8214/OPCXMLDA")
+        TestDb.Exec("update WoQapParameter set SampleFrequency = 0")
+        TestDb.Exec("insert into Users values ('SV1', 'SUPER')")
+        ' Both samples are due at once; after that only PC2 gets readings, so only PC2 is due again.
+        SamplePipelineTests.WithScreen(Sub(f, Feed)
+                                           Feed(0)
+                                           Feed(0)
+                                       End Sub, "Para 2")
+        Assert.Equal({"PC1", "PC2", "PC2"}, TestDb.Rows("Select Message from Messages").Cast(Of DataRow).Select(Function(r) Left(r(0), 3)).OrderBy(Function(s) s))
+    End Sub
 End Class

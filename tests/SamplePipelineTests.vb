@@ -31,9 +31,9 @@ Public Class SamplePipelineTests
 
     ''' <summary>
     ''' The reading screen on job 1 in OPC mode after Scan, given to a_Test with a feed that serves one
-    ''' reading of "Para 1" from this test's OPC stand-in and lets the timer read it.
+    ''' reading of s_Item from this test's OPC stand-in and lets the timer read it.
     ''' </summary>
-    Friend Shared Sub WithScreen(ByVal a_Test As Action(Of frmReadingData, Action(Of Double)))
+    Friend Shared Sub WithScreen(ByVal a_Test As Action(Of frmReadingData, Action(Of Double)), Optional ByVal s_Item As String = "Para 1")
         Dim s_Values As String = Path.GetTempFileName()
         Dim p As Process = Process.Start(New ProcessStartInfo("python3", String.Format("""{0}"" --values ""{1}"" --port {2}", Path.Combine(TestDb.Repo, "stubs", "opcserver.py"), s_Values, Port)) With {.UseShellExecute = False, .RedirectStandardError = True})
         Try
@@ -43,7 +43,7 @@ Public Class SamplePipelineTests
                 f.Show()
                 Invoke(f, "cmdScan_Click", Nothing, EventArgs.Empty)
                 a_Test(f, Sub(d_Reading)
-                              File.WriteAllText(s_Values, "{""Para 1"": " & d_Reading.ToString(Globalization.CultureInfo.InvariantCulture) & "}")
+                              File.WriteAllText(s_Values, "{""" & s_Item & """: " & d_Reading.ToString(Globalization.CultureInfo.InvariantCulture) & "}")
                               Invoke(f, "tmrSFrequency_Tick", Nothing, EventArgs.Empty)
                           End Sub)
             End Using
