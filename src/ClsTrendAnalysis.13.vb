@@ -351,7 +351,7 @@ err_Renamed:
                     If DsConstantSetting.Tables(0).Rows(i_lclcnt)("SampleRange") > d_lclCenterRange Then
                         i_lclConstantSetting = i_lclConstantSetting + 1
                         i_lclcnt = i_lclcnt - 1
-                        If i_lclcnt <= 0 Then
+                        If i_lclcnt < 0 Then
                             Exit For
                         End If
                     Else
@@ -370,7 +370,7 @@ err_Renamed:
                     If d_lclCenterRange > DsConstantSetting.Tables(0).Rows(i_lclcnt)("SampleRange") Then
                         i_lclConstantSetting = i_lclConstantSetting + 1
                         i_lclcnt = i_lclcnt - 1
-                        If i_lclcnt <= 0 Then
+                        If i_lclcnt < 0 Then
                             Exit For
                         End If
                     Else
@@ -424,7 +424,7 @@ err_Renamed:
                     If DsConstantSetting.Tables(0).Rows(i_lclcnt)("XBar") > d_lclCenterMean Then
                         i_lclConstantSetting = i_lclConstantSetting + 1
                         i_lclcnt = i_lclcnt - 1
-                        If i_lclcnt <= 0 Then
+                        If i_lclcnt < 0 Then
                             Exit For
                         End If
                     Else
@@ -442,7 +442,7 @@ err_Renamed:
                     If d_lclCenterMean > DsConstantSetting.Tables(0).Rows(i_lclcnt)("XBar") Then
                         i_lclConstantSetting = i_lclConstantSetting + 1
                         i_lclcnt = i_lclcnt - 1
-                        If i_lclcnt <= 0 Then
+                        If i_lclcnt < 0 Then
                             Exit For
                         End If
                     Else

@@ -140,6 +140,7 @@ L0:
                     InsertIntoCorrectiveAction(i_lclLevels, i_lclTrend)
                     i_lclarrTrendsIdAndLevels(0, i_lclInd) = i_lclLevels
                     i_lclarrTrendsIdAndLevels(1, i_lclInd) = i_lclTrend
+                    i_lclInd = i_lclInd + 1
                     i_lclZoneRangeCPlus = 0
                 End If
                 ' Trend 21 is recorded after ten consecutive ranges at or below the centre line.
@@ -149,6 +150,7 @@ L0:
                     InsertIntoCorrectiveAction(i_lclLevels, i_lclTrend)
                     i_lclarrTrendsIdAndLevels(0, i_lclInd) = i_lclLevels
                     i_lclarrTrendsIdAndLevels(1, i_lclInd) = i_lclTrend
+                    i_lclInd = i_lclInd + 1
                     i_lclZoneRangeCMinus = 0
                 End If
             End If
@@ -162,6 +164,7 @@ L0:
                         InsertIntoCorrectiveAction(i_lclLevels, i_lclTrend)
                         i_lclarrTrendsIdAndLevels(0, i_lclInd) = i_lclLevels
                         i_lclarrTrendsIdAndLevels(1, i_lclInd) = i_lclTrend
+                        i_lclInd = i_lclInd + 1
                         i_lclZoneRangeBPlus = 0
                     End If
                 Else
@@ -177,6 +180,7 @@ L0:
                         InsertIntoCorrectiveAction(i_lclLevels, i_lclTrend)
                         i_lclarrTrendsIdAndLevels(0, i_lclInd) = i_lclLevels
                         i_lclarrTrendsIdAndLevels(1, i_lclInd) = i_lclTrend
+                        i_lclInd = i_lclInd + 1
                         i_lclZoneRangeBMinus = 0
                     End If
                 Else
@@ -193,6 +197,7 @@ L0:
                         InsertIntoCorrectiveAction(i_lclLevels, i_lclTrend)
                         i_lclarrTrendsIdAndLevels(0, i_lclInd) = i_lclLevels
                         i_lclarrTrendsIdAndLevels(1, i_lclInd) = i_lclTrend
+                        i_lclInd = i_lclInd + 1
                         i_lclZoneRangeAPlus = 0
                     End If
                 Else
@@ -209,6 +214,7 @@ L0:
                         InsertIntoCorrectiveAction(i_lclLevels, i_lclTrend)
                         i_lclarrTrendsIdAndLevels(0, i_lclInd) = i_lclLevels
                         i_lclarrTrendsIdAndLevels(1, i_lclInd) = i_lclTrend
+                        i_lclInd = i_lclInd + 1
                         i_lclZoneRangeAMinus = 0
                     End If
                 Else

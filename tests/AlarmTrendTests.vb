@@ -45,4 +45,39 @@ Public Class AlarmTrendTests
                                        End Sub, "Para 2")
         Assert.Equal({"PC1", "PC2", "PC2"}, TestDb.Rows("Select Message from Messages").Cast(Of DataRow).Select(Function(r) Left(r(0), 3)).OrderBy(Function(s) s))
     End Sub
+
+    ''' <summary>
+    ''' Samples of two ("mean/range" offsets from 10) under fixed limits (mean 9.5-10.5, range 0-1) and
+    ''' the rule flags of SamplePipelineTests.Settings; each trend in s_Trends gets its corrective
+    ''' action, updated from its Trends row (the unmanned path through the analyser's result).
+    ''' </summary>
+    <Theory>
+    <InlineData("NNNNNNNNNNNNNNNNNNNNNNNNNN", "0.7/0.2 0/1.2", "2 3")>
+    <InlineData("NNNYYNNNNNNNNNNNNNNNNNNNNN", "0.3/0.1 0.2/0.2 0.1/0.3 0/0.4 -0.1/0.5 -0.2/0.6 -0.3/0.7", "5 6")>
+    <InlineData("NNNNNNYNNYNNNNNNNNNNNNNNNN", "0.1/0.2 0.1/0.2 0.1/0.2 0.1/0.2 0.1/0.2 0.1/0.2 0.1/0.2", "8 11")>
+    <InlineData("NNNNNNNNNNYNNNNNNNNNNNNNNN", "0/0.5 0/0.5 0/0.5 0/0.5", "12")>
+    <InlineData("NNNNNNNNNNNNYNNNNNNNNNNNNN", "0.4/0.2 0.4/0.2", "18")>
+    <InlineData("NNNNNNNNNNNNNNNYNNNNNNNNNN", "0/0.9 0/0.9", "24 28")>
+    Public Sub TrendFamiliesRaiseTheirCorrectiveActions(ByVal s_Flags As String, ByVal s_Samples As String, ByVal s_Trends As String)
+        TestDb.Fresh("OPCServer")
+        SamplePipelineTests.Seed()
+        TestDb.Exec("update JobParameter set ReCalcLimitAfterSamples = 0, SampleSize = 2")
+        SamplePipelineTests.Settings(s_Flags)
+        TestDb.Exec("update XBarSettings set RaisePpkTrend = ?", If(s_Trends.Contains("28"), "Y", "N"))
+        TestDb.Exec("delete from Trends")
+        For i As Integer = 1 To 28
+            TestDb.Exec("insert into Trends values (?, 'Act', 'RC')", i)
+        Next
+        SamplePipelineTests.WithScreen(Sub(f, Feed)
+                                           f.ChkBuzzer.Checked = False
+                                           For Each s_Sample In s_Samples.Split(" "c)
+                                               Dim d() As Double = s_Sample.Split("/"c).Select(Function(x) Val(x)).ToArray()
+                                               Feed(d(0) - d(1) / 2)
+                                               Feed(d(0) + d(1) / 2)
+                                           Next
+                                       End Sub)
+        For Each s_Trend In s_Trends.Split(" "c)
+            Assert.NotEmpty(TestDb.Rows("Select 1 from CorrectiveAction where Trend = ? and RootCause = 'RC'", CInt(s_Trend)))
+        Next
+    End Sub
 End Class
