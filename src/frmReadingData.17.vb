@@ -76,6 +76,8 @@ Partial Friend Class frmReadingData
         strSQL = strSQL & " '" & IIf(g_SellanexCommonFile Or g_Telrevex, SampleTimeString, Replace(VB6.Format(TimeOfDay, "HH:MM:SS AM/PM"), ".", ":")) & "',"
         strSQL = strSQL & " 'V'," & ReplaceCommaByDecimal(d_lclCurrentStdDev) & " , " & "'" & s_lclSetFault & "','" & s_lclDisposalActionTakenInd & "', "
         strSQL = strSQL & " '" & s_lclMachineNo & "','" & "ADMIN" & "','" & "N" & "'"
+        ' The screen holds no die code or supervisor, so Solbetix's two columns get none.
+        If g_IsSolbetix = True Then strSQL = strSQL & ", Null, Null"
         strSQL = strSQL & ")"
         ExecuteNonQueryForDML(strSQL)
         'For control limit calculation

@@ -10,8 +10,9 @@ Public Class AlarmTrendTests
     End Function
 
     <Fact>
-    Public Sub ColoursAndBuzzerOnEachOutOfLimitReadingUntilStopped()
-        TestDb.Fresh("OPCServer")
+    Public Sub ColoursBuzzerUntilStoppedAndSampleInSolbetixMode()
+        ' Solbetix mode, whose samples name a die code and supervisor.
+        TestDb.Fresh("OPCServer", "IsSolbetix")
         SamplePipelineTests.Seed()
         SamplePipelineTests.WithScreen(
             Sub(f, Feed)
@@ -29,6 +30,7 @@ Public Class AlarmTrendTests
                 Assert.False(SamplePipelineTests.Field(f, "b_lclBuzzerPlay"))
             End Sub)
         Assert.Empty(TestDb.Messages)
+        Assert.Equal(1, TestDb.Rows("Select 1 from JobSample").Count)
     End Sub
 
     <Fact>
