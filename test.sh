@@ -10,6 +10,7 @@ BIN=$REPO/tests/bin/Debug/net48
 export LANG=en_US.UTF-8
 cd "$BIN"
 set +e
+rm -f "$BIN/results.xml"
 LD_PRELOAD=$BIN/libwinpath.so xvfb-run -a mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
     ProRead.Tests.dll -noshadow -xml "$BIN/results.xml" "$@"
 rc=$?

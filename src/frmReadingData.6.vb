@@ -323,10 +323,10 @@ ErrHandler:
             d_TempSampleNo = j_lclJobs(i_lclJobNo).l_JobSerialNumber
             For d_TempPartParaIndNo = 0 To (i_lclJobReadCount - 1)
                 s_lclPartParaName = j_lclJobs(i_lclJobNo).JobPrameters(d_TempPartParaIndNo).s_Code
-                ' A reading number of 0 with b_lclLGNetwork set looks up the final reading of the
+                ' A reading number of 0 with g_LGNetwork set looks up the final reading of the
                 ' previous sample. Example: sample size 5 and next sample 4 give sample 3, reading
                 ' 5.
-                If b_lclLGNetwork And (j_lclJobs(i_lclJobNo).JobPrameters(d_TempPartParaIndNo).i_ReadingNumber = 0) Then
+                If g_LGNetwork And (j_lclJobs(i_lclJobNo).JobPrameters(d_TempPartParaIndNo).i_ReadingNumber = 0) Then
                     i_lclSamplesizeno = j_lclJobs(i_lclJobNo).JobPrameters(d_TempPartParaIndNo).i_SampleSize
                     i_lclSampsizeno = (j_lclJobs(i_lclJobNo).JobPrameters(d_TempPartParaIndNo).l_SampleNumber - 1)
                 Else

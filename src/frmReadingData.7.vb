@@ -570,7 +570,7 @@ FetchStatsConstants_Error:
                     i_lclGridRowIndex = j_lclJobs(i_JobCount).JobPrameters(i_ParaCount).i_GridRow
 
                     'To update reading number with actual comparer with LG
-                    If b_lclLGNetwork = True And j_lclJobs(i_JobCount).JobPrameters(i_ParaCount).i_ReadingNumber = 0 Then
+                    If g_LGNetwork = True And j_lclJobs(i_JobCount).JobPrameters(i_ParaCount).i_ReadingNumber = 0 Then
                         ' On the LG network a parameter with reading number 0 but some samples
                         ' taken is shown as complete, for example 5/5 for sample size 5.
                         If j_lclJobs(i_JobCount).JobPrameters(i_ParaCount).l_SampleCount > 0 Then
