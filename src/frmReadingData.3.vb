@@ -163,7 +163,7 @@ Partial Friend Class frmReadingData
                 ArrParameters(i_LoopVar2, 0) = rs1.Tables(0).Rows(j).Item("JobSerialNo").ToString
                 ArrParameters(i_LoopVar2, 1) = rs1.Tables(0).Rows(j).Item("PartParaCode").ToString
                 ArrParameters(i_LoopVar2, 2) = rs1.Tables(0).Rows(j).Item("PartParaDescription").ToString
-                If g_HeatTreatment = False Or (g_Telrevex = True And g_TelrevexVertical = True) Then
+                If g_Telrevex = False Or (g_Telrevex = True And g_TelrevexVertical = True) Then
                     ArrParameters(i_LoopVar2, 3) = Val(rs1.Tables(0).Rows(j).Item("MappedSequence").ToString)
                 Else
                     If g_Telrevex = True And g_TelrevexVertical = False Then
@@ -183,8 +183,10 @@ Partial Friend Class frmReadingData
 
         i_lclReadingCnt = grdReadings.RowCount
 
-        For i_lclCnt = 0 To i_lclReadingCnt - 1
+        ' Callers index the analysers by grid row (from 1) and by row - 1, so 0 to RowCount are made.
+        For i_lclCnt = 0 To i_lclReadingCnt
             cTrendAnalysis(i_lclCnt) = New ClsTrendAnalysis
+            cTrendAnalysis(i_lclCnt).RaisingTrendSetting()
         Next i_lclCnt
         Exit Sub
 

@@ -121,7 +121,7 @@ Partial Friend Class frmReadingData
         S_ProcessTimeFileName = (CStr(DateAndTime.Day(Now.Date)) & CStr(Month(Now.Date)) & (CStr(Year(Now.Date)) & ".txt"))
         '********Add code to create process time file*******************"
 
-        If g_ExcelSCL = True And g_SELLANEXSanand = True And g_MirabexMySQL = True And g_Telrevex = True And g_OPCServer = True Then
+        If g_ExcelSCL = False And g_SELLANEXSanand = False And g_MirabexMySQL = False And g_Telrevex = False And g_OPCServer = False Then
             s_lclShareFolderPath(0) = s_lclCSVFolderPath
         End If
 
@@ -219,6 +219,8 @@ Partial Friend Class frmReadingData
                     ScanData.Dispose()
                 ElseIf g_MirabexPFocus Then
                     SaveMirabexData()
+                    ' SaveMirabexData has read the files: no rows for the file loop below.
+                    CSVFileds = New DataSet : CSVFileds.Tables.Add()
                     Temp = 1
                 ElseIf g_MirabexMySQL = True Or g_Telrevex = True Then
                     lclSQL = "Select * From ScanTableData"
@@ -516,6 +518,7 @@ Partial Friend Class frmReadingData
                         lblFileStatus.Refresh() 'Add code for  progerssbar 29/04/2011
                         WritrProcessTime(Application.StartupPath.ToString(), "ProcessTime", "----------------------------------------------------------------------")
                         GetDataFromTableMirabexMySQLDb(ArrayFileData(0, 0), ArrayFileData(0, 1), gblMirabexMySQLDateSeq, gblMirabexMySQLTimeSeq)
+                        DsSetSellanexSanand = DsSetSellanexLorrevel
                         s_lclExcelPartCode = ""
 
                         If DsSetSellanexSanand.Tables(0).DefaultView.Count > 0 Then
@@ -584,7 +587,7 @@ Partial Friend Class frmReadingData
                                         ' as yyyy-mm-dd followed by the time as hh:mm with AM or
                                         ' PM, so 14:07:09 becomes 02:07 PM after the date.
                                         ReadingTime = VB6.Format(DsSetSellanexSanand.Tables(0).DefaultView.Item(0).DataView.Item(i).Row(gblMirabexMySQLDateSeq - 1).ToString(), "yyyy-mm-dd")
-                                        ReadingTime = ReadingTime & " " & VB6.Format(DsSetSellanexSanand.Tables(0).DefaultView.Item(0).DataView.Item(i).Row(gblMirabexMySQLTimeSeq - 1).ToString(), "hh:mm AMPM")
+                                        ReadingTime = ReadingTime & " " & VB6.Format(Replace(DsSetSellanexSanand.Tables(0).DefaultView.Item(0).DataView.Item(i).Row(gblMirabexMySQLTimeSeq - 1).ToString(), ".", ":"), "hh:mm AMPM")
                                     Else
                                         WritrProcessTime(Application.StartupPath.ToString(), "ProcessTime", objLanguage.Getresstring(4375) & s_lclExcelPartCode & objLanguage.Getresstring(3231) & "-" & objLanguage.Getresstring(1111) & objLanguage.Getresstring(3231) & DsSetSellanexSanand.Tables(0).DefaultView.Item(0).DataView.Item(i).Row(gblMirabexMySQLProcessSeq - 1).ToString() & "-" & objLanguage.Getresstring(3231) & ArrayFileData(iRowCount, 0))
                                     End If
@@ -897,7 +900,7 @@ Partial Friend Class frmReadingData
                                     AllFile.CreateFolder(strDateDB & "\" & FileDate)
                                 End If
                                 If AllFile.FileExists(strDateDB & "\" & FileDate & "\" & CSVFileds.Tables(0).Rows(CountLoop).Item("FName").ToString) Then
-                                    Rename(strDateDB & "\" & CSVFileds.Tables(0).Rows(CountLoop).Item("FName").ToString, strDateDB & "\" & "Ren" & CSVFileds.Tables(0).Rows(CountLoop).Item("FName").ToString)
+                                    Rename(strDateDB & "\" & FileDate & "\" & CSVFileds.Tables(0).Rows(CountLoop).Item("FName").ToString, strDateDB & "\" & FileDate & "\" & "Ren" & CSVFileds.Tables(0).Rows(CountLoop).Item("FName").ToString)
                                 End If
                                 AllFile.MoveFile(SearchDirectory & CSVFileds.Tables(0).Rows(CountLoop).Item("FName").ToString, strDateDB & "\" & FileDate & "\")
                             Else

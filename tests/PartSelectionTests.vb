@@ -3,9 +3,8 @@ Imports System.Reflection
 
 ''' <summary>J1: the start and the part/job selection (frmPartSelection).</summary>
 Public Class PartSelectionTests
-    ''' <summary>Shows the selection as the start does; its Load opens the connection itself.</summary>
+    ''' <summary>Shows the selection as the start does.</summary>
     Private Function Start() As frmPartSelection
-        ModCommon.db = New ADODB.Connection
         Dim f As New frmPartSelection
         f.Show()
         Application.DoEvents()
@@ -13,7 +12,7 @@ Public Class PartSelectionTests
     End Function
 
     <Fact>
-    Public Sub EmptyListGivesItsMessage()
+    Public Sub EmptyJobListGivesItsMessage()
         TestDb.Fresh("OPCServer")
         Using f As frmPartSelection = Start()
             Assert.Equal({ModCommon.objLanguage.GetResString(ModCommon.PROQMSErrorsMultiLang.MsgNoJobsForMonitoring)}, TestDb.Messages)
