@@ -218,6 +218,7 @@ Partial Friend Class frmReadingData
                         If Trim(s_ReadingData(Sequence - 1)) <> 0 Then
                             Call SaveReading(s_ReadingData(Sequence - 1), linecount, i_JobIndex, "", "")
                         Else
+                            d_lclReading = CDbl(s_ReadingData(Sequence - 1)) + j_lclJobs(i_JobIndex).JobPrameters(linecount).d_Settingvalue
                             Call InsertIntoOutOfSpecReading(linecount, i_JobIndex, "", "")
                         End If
                     ElseIf g_SellanexCommonFile And g_ExcelSCL Then
@@ -246,6 +247,7 @@ Partial Friend Class frmReadingData
                                     End If
                                 End If
                             Else
+                                d_lclReading = CDbl(s_ReadingData(Sequence - 1)) + j_lclJobs(i_JobIndex).JobPrameters(linecount).d_Settingvalue
                                 ' Zero readings follow the same column-171 rule when sent to
                                 ' out-of-spec.
                                 If Trim(s_ReadingData(170)) = 0 And linecount = 0 Then
@@ -260,6 +262,7 @@ Partial Friend Class frmReadingData
                             If Trim(s_ReadingData(Sequence - 1)) <> 0 Then
                                 SaveReading(s_ReadingData(Sequence - 1), linecount, i_JobIndex, "", "")
                             Else
+                                d_lclReading = CDbl(s_ReadingData(Sequence - 1)) + j_lclJobs(i_JobIndex).JobPrameters(linecount).d_Settingvalue
                                 Call InsertIntoOutOfSpecReading(linecount, i_JobIndex, "", "")
                             End If
                         End If

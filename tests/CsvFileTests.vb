@@ -5,8 +5,8 @@ Imports System.Reflection
 ''' <summary>J3: Sellanex CSV and Engine CSV files of the share folder become readings.</summary>
 Public Class CsvFileTests
     ''' <summary>
-    ''' Scan, then one tick, with two files of the open job's part (the second with one value out of
-    ''' spec and one beyond the reject band) and one file of no part.
+    ''' Scan, then one tick, with two files of the open job's part (the first with a zero value, the
+    ''' second with one value out of spec and one beyond the reject band) and one file of no part.
     ''' </summary>
     <Theory>
     <InlineData("SellanexCsvFile")>
@@ -27,7 +27,7 @@ Public Class CsvFileTests
         ' Values in rows 7 and 8 (setting value 10 is added), column C (Sellanex: time in B6) or D
         ' (Engine: batch in B2, time of the file).
         Dim s_Col As String = If(s_Mode = "SellanexCsvFile", ",,", ",,,")
-        For Each s In {"P100_1.csv|0.02|0.7", "P100_2.csv|1.1|2.5", "X9_1.csv|0|0"}
+        For Each s In {"P100_1.csv|0.02|0", "P100_2.csv|1.1|2.5", "X9_1.csv|0|0"}
             Dim a() As String = s.Split("|"c)
             File.WriteAllText(Path.Combine(s_Share, a(0)), "Part,B7" & vbCrLf & "Batch,B7" & vbCrLf & "x" & vbCrLf & "x" & vbCrLf & "x" & vbCrLf &
                               "Date," & Format(Today, "yyyy-MM-dd") & "/10:15:00" & vbCrLf & "P1" & s_Col & a(1) & vbCrLf & "P2" & s_Col & a(2) & vbCrLf)
@@ -45,8 +45,8 @@ Public Class CsvFileTests
         End Using
 
         Dim s_Batch() As String = If(s_Mode = "SellanexCsvFile", {"P100_1", "P100_2"}, {"B7", "B7"})
-        Assert.Equal(String.Format("PC1 10.02 {0};PC2 10.7 {0};PC1 11.1 {1}", s_Batch), String.Join(";", From r As DataRow In TestDb.Rows("select * from JobReading order by Reading") Select r!PartParaCode & " " & r!Reading & " " & r!BatchNo))
-        Assert.Equal("PC2 12.5", String.Join(";", From r As DataRow In TestDb.Rows("select * from OutOfSpecJobReading") Select r!PartParaCode & " " & r!Reading))
+        Assert.Equal(String.Format("PC1 10.02 {0};PC1 11.1 {1}", s_Batch), String.Join(";", From r As DataRow In TestDb.Rows("select * from JobReading order by Reading") Select r!PartParaCode & " " & r!Reading & " " & r!BatchNo))
+        Assert.Equal("PC2 10;PC2 12.5", String.Join(";", From r As DataRow In TestDb.Rows("select * from OutOfSpecJobReading order by Reading") Select r!PartParaCode & " " & r!Reading))
         Assert.Empty(TestDb.Messages)
         Dim s_Month As String = Format(Today, "MMMyyyy"), s_Day As String = Today.Day & Today.Month & Today.Year & ".txt"
         Assert.Empty(Directory.GetFiles(s_Share))

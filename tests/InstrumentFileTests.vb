@@ -39,7 +39,7 @@ Public Class InstrumentFileTests
         ' Records on every other line: the value (two decimals implied) at 141, the parameter
         ' selector at 170 (0 the first parameter), "date:time" at 177 and the batch at 222.
         Dim s_Lines As New List(Of String)
-        For Each o In {New Object() {1, "00000", "08:30:00", "B0"}, New Object() {2, "00000", "09:05:00", "B1"}, New Object() {3, "00001", "09:10:00", "B2"}}
+        For Each o In {New Object() {1, "00000", "08:30:00", "B0"}, New Object() {2, "00000", "09:05:00", "B1"}, New Object() {3, "00001", "09:10:00", "B2"}, New Object() {0, "00001", "09:15:00", "B3"}}
             s_Lines.Add(Space(140) & Format(o(0), "000000") & Space(23) & o(1) & Space(2) & Format(Today, "MM/dd/yyyy") & ":" & o(2) & Space(26) & o(3))
             s_Lines.Add("")
         Next
@@ -51,6 +51,8 @@ Public Class InstrumentFileTests
         Assert.Equal(2, r.Count)
         Assert.Equal({"PC1", "10.02", "09:05:00 AM", "B1"}, {r(0)(0), CStr(r(0)(1)), r(0)(2), Trim(r(0)(3))})
         Assert.Equal({"PC2", "10.03", "09:10:00 AM", "B2"}, {r(1)(0), CStr(r(1)(1)), r(1)(2), Trim(r(1)(3))})
+        ' A zero is logged out of spec with its own value, not PC2's previous one.
+        Assert.Equal("PC2 10", String.Join(";", From x As DataRow In TestDb.Rows("select * from OutOfSpecJobReading") Select x!PartParaCode & " " & x!Reading))
         Assert.Equal(CDate(Format(Today, "MM/dd/yyyy") & " 09:10:00 AM"), TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
         Assert.Single(Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HistoryFiles", "PF01", Format(Today, "MMMyyyy"))))
         Assert.Empty(TestDb.Messages)
