@@ -240,7 +240,7 @@ ErrHandler:
             ElseIf lcl_i_Count < grdPart.RowCount Then
                 ' With only some rows ticked, the box is unticked without letting its handler
                 ' clear those rows.
-                b_lclChkRemSelectAll = True
+                If chkSelectAllPart.CheckState <> System.Windows.Forms.CheckState.Unchecked Then b_lclChkRemSelectAll = True
                 chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Unchecked
                 cmdOk.Enabled = True
             End If
@@ -261,7 +261,7 @@ ErrHandler:
                 chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Checked
                 cmdOk.Enabled = True
             ElseIf lcl_i_Count < grdPart.RowCount Then
-                b_lclChkRemSelectAll = True
+                If chkSelectAllPart.CheckState <> System.Windows.Forms.CheckState.Unchecked Then b_lclChkRemSelectAll = True
                 chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Unchecked
                 cmdOk.Enabled = True
             End If

@@ -420,23 +420,32 @@ ErrHandler:
         End Using
     End Sub
 
+    Private Declare Function readlink Lib "libc" (ByVal s_Path As String, ByVal b_Buffer() As Byte, ByVal l_Size As Integer) As Integer
+
     ''' <summary>
-    ''' True when another copy of this program file runs. Under Mono every program's process is
-    ''' named "mono", so there the other process's command line must name this program's file.
+    ''' True when another copy of this program file runs. Under Mono a copy names itself after its
+    ''' program but other copies are named after Mono, so there another process of the same Mono
+    ''' must have this program's file on its command line (a relative path taken against its
+    ''' working directory).
     ''' </summary>
     Public Function PrevInstance() As Boolean
         Dim p_lclCurrent As Process = Process.GetCurrentProcess()
         Dim p_lclOther As Process
         Dim s_lclFile As String = GetType(ModCommon).Assembly.Location
+        Dim b_lclCwd(4095) As Byte
+        Dim s_lclCwd, s_lclArg As String
         If b_lclOtherInstance.HasValue Then Return b_lclOtherInstance.Value
         b_lclOtherInstance = False
-        For Each p_lclOther In Process.GetProcessesByName(p_lclCurrent.ProcessName)
-            If p_lclOther.Id <> p_lclCurrent.Id Then
-                If Not File.Exists("/proc/" & p_lclOther.Id & "/cmdline") Then
-                    b_lclOtherInstance = True
-                ElseIf File.ReadAllText("/proc/" & p_lclOther.Id & "/cmdline").Contains(s_lclFile) Then
-                    b_lclOtherInstance = True
-                End If
+        For Each p_lclOther In Process.GetProcesses()
+            If p_lclOther.Id = p_lclCurrent.Id Then
+            ElseIf Not File.Exists("/proc/" & p_lclOther.Id & "/cmdline") Then
+                If p_lclOther.ProcessName = p_lclCurrent.ProcessName Then b_lclOtherInstance = True
+            Else
+                s_lclCwd = System.Text.Encoding.UTF8.GetString(b_lclCwd, 0, Math.Max(readlink("/proc/" & p_lclOther.Id & "/cwd", b_lclCwd, 4096), 0))
+                For Each s_lclArg In Split(File.ReadAllText("/proc/" & p_lclOther.Id & "/cmdline"), vbNullChar)
+                    If s_lclArg <> "" AndAlso s_lclCwd <> "" AndAlso Path.GetFullPath(Path.Combine(s_lclCwd, s_lclArg)) = s_lclFile _
+                        AndAlso p_lclOther.MainModule.FileName = p_lclCurrent.MainModule.FileName Then b_lclOtherInstance = True
+                Next
             End If
         Next
         Return b_lclOtherInstance.Value

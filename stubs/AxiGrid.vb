@@ -275,6 +275,7 @@ Namespace AxiGrid210_75B4A91C
             MyBase.OnCellValueChanged(e)
             If IsCurrentCellInEditMode AndAlso CurrentCell.RowIndex = e.RowIndex AndAlso CurrentCell.ColumnIndex = e.ColumnIndex Then
                 RaiseEvent AfterCommitEdit(Me, New __iGrid_AfterCommitEditEvent With {.lCol = e.ColumnIndex + 1})
+                CancelEdit()
             End If
         End Sub
 
