@@ -270,7 +270,8 @@ Namespace AxiGrid210_75B4A91C
             If TypeOf CurrentCell Is DataGridViewCheckBoxCell Then BeginInvoke(New MethodInvoker(Sub() If IsCurrentCellInEditMode Then CommitEdit(DataGridViewDataErrorContexts.Commit)))
         End Sub
 
-        ' Only a value the user commits from the editor counts; values set by code do not.
+        ' Only a value the user commits from the editor counts; values set by code do not. The edit
+        ' then ends, so the editor's value is not committed again at the next click.
         Protected Overrides Sub OnCellValueChanged(ByVal e As DataGridViewCellEventArgs)
             MyBase.OnCellValueChanged(e)
             If IsCurrentCellInEditMode AndAlso CurrentCell.RowIndex = e.RowIndex AndAlso CurrentCell.ColumnIndex = e.ColumnIndex Then

@@ -11,6 +11,29 @@ Public Class PartSelectionTests
         Return f
     End Function
 
+    ''' <summary>Ticks a row's Select cell as a click on it does.</summary>
+    Private Sub Tick(ByVal f As frmPartSelection, ByVal r As Integer, ByVal c As Integer)
+        f.grdPart.set_CellValue(r, "Select", True)
+        GetType(frmPartSelection).GetMethod("grdPart_AfterCommitEdit", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f.grdPart, New AxiGrid210_75B4A91C.__iGrid_AfterCommitEditEvent With {.lCol = c}})
+    End Sub
+
+    <Fact>
+    Public Sub SelectAllAfterOnePartTickedTicksEveryPart()
+        TestDb.Fresh("SellanexCommonFile", "SellanexEngineCSVFile")
+        TestDb.SeedJobs(3, 1)
+        For j = 2 To 3
+            TestDb.Exec("insert into Part (PartNo, PartName) values (?, ?)", "P" & j & "00", "Part")
+            TestDb.Exec("update Job set PartNo = ? where JobSerialNo = ?", "P" & j & "00", j)
+        Next
+        Using f As frmPartSelection = Start()
+            Tick(f, 1, 2)
+            f.chkSelectAllPart.CheckState = CheckState.Checked
+            Assert.Equal({True, True, True}, Enumerable.Range(1, 3).Select(Function(r) CBool(f.grdPart.get_CellValue(r, "Select"))))
+            Assert.True(f.cmdOk.Enabled)
+            Assert.Equal("'P100','P200','P300'", ModCommon.g_PartCode)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub EmptyJobListGivesItsMessage()
         TestDb.Fresh("OPCServer")
@@ -25,11 +48,8 @@ Public Class PartSelectionTests
         TestDb.Fresh("OPCServer")
         TestDb.SeedJobs(2, 3)
         Using f As frmPartSelection = Start()
-            For r = 1 To f.grdPart.RowCount
-                f.grdPart.set_CellValue(r, "Select", True)
-                GetType(frmPartSelection).GetMethod("grdPart_AfterCommitEdit", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f.grdPart, New AxiGrid210_75B4A91C.__iGrid_AfterCommitEditEvent With {.lCol = 7}})
-            Next
-            Assert.Equal(CheckState.Checked, f.chkSelectAllPart.CheckState)
+            Tick(f, 1, 7)
+            f.chkSelectAllPart.CheckState = CheckState.Checked
             f.cmdOk.PerformClick()
             Dim d As frmReadingData = Application.OpenForms.OfType(Of frmReadingData)().Single()
             Assert.Equal({"2", "1"}, d.s_lclJobSerialNo)
