@@ -153,7 +153,7 @@ ErrHand:
         End If
 
         ' Scan and Close come back only after a load and before any scan click.
-        If (g_SELLANEXSanand Or g_MirabexPFocus Or g_MirabexMySQL Or g_Telrevex Or g_OPCServer) And b_lclLoad And Not b_lclScanClick Then
+        If (g_SELLANEXSanand Or g_MirabexPFocus Or g_MirabexMySQL Or g_Telrevex Or g_OPCServer Or g_WhirlPool) And b_lclLoad And Not b_lclScanClick Then
             cmdScan.Enabled = True
             cmdClose.Enabled = True
         End If

@@ -18,8 +18,9 @@ Partial Friend Class frmReadingData
 		End If
 		
 		
-		' These sources do not read share folders, so the folder check is skipped.
-		If g_HeatTreatment = True Or g_SELLANEXSanand = True Or g_MirabexMySQL = True Or g_Telrevex = True Or g_OPCServer = True Then
+		' These sources read no share folder here (PFocus checks its own when it scans), so the
+		' folder check is skipped.
+		If g_HeatTreatment = True Or g_SELLANEXSanand = True Or g_MirabexMySQL = True Or g_Telrevex = True Or g_OPCServer = True Or g_MirabexPFocus = True Then
 		Else
 			Call CheckShareFolderExist()
 		End If

@@ -276,7 +276,7 @@ Partial Friend Class frmReadingData
                                 Folderfilelist = New DataTable
 
                                 Folderfilelist.Columns.Add("FileName")
-                                Folderfilelist.Columns.Add("FileDate")
+                                Folderfilelist.Columns.Add("FileDate", GetType(Date))
                                 Dim dr As DataRow
                                 For i_count As Integer = 0 To s_FileList.Length - 1
                                     dr = Folderfilelist.NewRow
@@ -290,7 +290,7 @@ Partial Friend Class frmReadingData
                                 ' the folder has a stored last scan time that passes the check
                                 ' below. Otherwise they keep the order GetFiles returned.
                                 If arr_ShareFolder(i, 1).ToString.Trim = "" = False Then
-                                    If arr_ShareFolder(i, 1).ToString = "" Or CDate(arr_ShareFolder(i, 1).ToString).ToShortDateString() < Date.Now.ToShortDateString = True Then
+                                    If arr_ShareFolder(i, 1).ToString = "" Or CDate(arr_ShareFolder(i, 1).ToString).Date < Date.Now.Date = True Then
                                         objView.Sort = "FileDate Asc"
 
                                     End If

@@ -21,15 +21,20 @@ Public Class InstrumentFileTests
         Return Path.Combine(s_Dir, s_Instrument)
     End Function
 
-    ''' <summary>Opens the reading screen on job 1, then clicks Scan and lets the scan timer tick (ticks given first).</summary>
-    Private Sub Scan(ParamArray s_Ticks() As String)
+    ''' <summary>Opens the reading screen on job 1 (activation, then the grid timer it starts), clicks Scan (nothing if it is disabled) and lets the scan timer tick.</summary>
+    Private Sub Scan()
         Dim f As New frmReadingData
         f.s_lclJobSerialNo = New String() {"1"}
         f.Show()
-        For Each s_Handler In s_Ticks.Concat({"cmdScan_Click", "tmrSFrequency_Tick"})
-            GetType(frmReadingData).GetMethod(s_Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
-        Next
+        GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+        Tick(f, "tmrToFillGrid_Tick")
+        f.cmdScan.PerformClick()
+        Tick(f, "tmrSFrequency_Tick")
         f.Dispose()
+    End Sub
+
+    Private Sub Tick(ByVal f As frmReadingData, ByVal s_Handler As String)
+        GetType(frmReadingData).GetMethod(s_Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
     End Sub
 
     <Fact>
@@ -63,19 +68,24 @@ Public Class InstrumentFileTests
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
         Try
             TestDb.Fresh("SellanexCommonFile", "WhirlPool")
-            ' Rows of 15 March 2024 at 08:30, 09:05 and 09:10 (day, month, year, hour, minute,
-            ' second), readings 0.01/0.02, 0.03/0.04, 0.05/0.06 in columns 7 and 8.
+            ' run1: rows of 15 March 2024 at 08:30, 09:05 and 09:10 (day, month, year, hour, minute,
+            ' second), readings 0.01/0.02, 0.03/0.04, 0.05/0.06 in columns 7 and 8; run2, written
+            ' later (listed first here, and first as text): a row of 1 October 2024 08:15, 0.07/0.08.
             Dim s_Folder As String = Setup("MDLINK", "WP01", "03/15/2024 09:00:00 AM", 7, 8)
-            File.Copy(Path.Combine(TestDb.Repo, "tests", "data", "whirlpool.xls"), Path.Combine(s_Folder, "run1.xls"))
+            For Each s In {"whirlpool.xls|run1.xls|3/15/2024 9:15 AM", "whirlpool2.xls|run2.xls|10/1/2024 8:20 AM"}
+                Dim a() As String = s.Split("|"c)
+                File.Copy(Path.Combine(TestDb.Repo, "tests", "data", a(0)), Path.Combine(s_Folder, a(1)))
+                File.SetLastWriteTime(Path.Combine(s_Folder, a(1)), CDate(a(2)))
+            Next
 
-            ' The grid timer the screen starts on activation reads the folder settings first.
-            Scan("tmrToFillGrid_Tick")
+            Scan()
 
-            Dim r = TestDb.Rows("select PartParaCode, Reading from JobReading order by ReadingTime, PartParaCode")
-            Assert.Equal({"PC1 10.03", "PC2 10.04", "PC1 10.05", "PC2 10.06"}, r.Cast(Of DataRow).Select(Function(x) x(0) & " " & CStr(x(1))))
-            Assert.Equal(#3/15/2024 9:10:00 AM#, TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
+            Dim r = TestDb.Rows("select PartParaCode, Reading from JobReading order by ReadingDate, ReadingTime, PartParaCode")
+            Assert.Equal({"PC1 10.03", "PC2 10.04", "PC1 10.05", "PC2 10.06", "PC1 10.07", "PC2 10.08"}, r.Cast(Of DataRow).Select(Function(x) x(0) & " " & CStr(x(1))))
+            ' Oldest file first: the last scan ends at the newest row.
+            Assert.Equal(#10/1/2024 8:15:00 AM#, TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
             Assert.Empty(Directory.GetFiles(s_Folder))
-            Assert.Equal(2, Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HistoryFiles", "WP01", Format(Today, "MMMyyyy"))).Length)
+            Assert.Equal(4, Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HistoryFiles", "WP01", Format(Today, "MMMyyyy"))).Length)
             Assert.Empty(TestDb.Messages)
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = c_Culture
