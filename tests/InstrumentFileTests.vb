@@ -21,15 +21,16 @@ Public Class InstrumentFileTests
         Return Path.Combine(s_Dir, s_Instrument)
     End Function
 
-    ''' <summary>Opens the reading screen on job 1 (activation, then the grid timer it starts), clicks Scan (nothing if it is disabled) and lets the scan timer tick.</summary>
+    ''' <summary>Opens the reading screen on job 1 (activation, then the grid timer it starts), clicks Scan and lets the scan timer tick.</summary>
     Private Sub Scan()
         Dim f As New frmReadingData
         f.s_lclJobSerialNo = New String() {"1"}
         f.Show()
         GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
-        Tick(f, "tmrToFillGrid_Tick")
+        ' A timer ticks only while it is enabled, and a click reaches only an enabled button.
+        If f.tmrToFillGrid.Enabled Then Tick(f, "tmrToFillGrid_Tick")
         f.cmdScan.PerformClick()
-        Tick(f, "tmrSFrequency_Tick")
+        If f.tmrSFrequency.Enabled Then Tick(f, "tmrSFrequency_Tick")
         f.Dispose()
     End Sub
 
