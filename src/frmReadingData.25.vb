@@ -292,6 +292,7 @@ Partial Friend Class frmReadingData
 				l_JobIndex = grdReadings.get_CellValue(l_i, "JobIndex")
 				l_paraIndex = grdReadings.get_CellValue(l_i, "ParaIndex")
 				i_lclParaIndex = l_paraIndex
+				i_lcljobIndex = l_JobIndex
 				l_JobSerialNo = j_lclJobs(l_JobIndex).l_JobSerialNumber
 				l_TagName = j_lclJobs(l_JobIndex).JobPrameters(l_paraIndex).s_Code
 				l_County = 1

@@ -4,10 +4,12 @@ Imports System.Reflection
 
 ''' <summary>J5: heat treatment readings pulled from the plant historian on Scan.</summary>
 Public Class HeatTreatmentTests
-    ''' <summary>An open job with tags PC1 and PC2, the historian holding s_Lines; Scan and one poll.</summary>
+    ''' <summary>Open jobs 1 (tags PC1, PC2; samples of 2) and 2 (tag PC2; samples of 3), the historian holding s_Lines; Scan and one poll.</summary>
     Private Shared Function Scan(ByVal s_LastAccess As Object, ParamArray s_Lines() As String) As frmReadingData
         TestDb.Fresh("SellanexCommonFile", "HeatTreatment")
-        TestDb.SeedJobs(1, 2)
+        TestDb.SeedJobs(2, 2)
+        TestDb.Exec("delete from JobParameter where JobSerialNo = 2 and PartParaCode = 'PC1'")
+        TestDb.Exec("update JobParameter set SampleSize = JobSerialNo + 1")
         TestDb.Exec("update Company set ServerName = 'PHT1', AverageType = '1 Min', LastAccessDate = ?", s_LastAccess)
         Dim s_File As String = Path.Combine(Path.GetTempPath(), TestDb.Name & ".csv")
         File.WriteAllLines(s_File, s_Lines)
@@ -27,10 +29,15 @@ Public Class HeatTreatmentTests
 
     <Fact>
     Public Sub ScanSavesHistorianValuesAndMovesLastAccessDate()
-        Dim s_At As String = Format(Now.AddMinutes(-5), "yyyy-MM-dd HH:mm:00")
-        Using f = Scan(Format(Now.AddMinutes(-10), "dd-MMM-yyyy hh:mm:00 tt"), "PC1," & s_At & ",0.2", "PC2," & s_At & ",-0.1")
+        Dim s_At = Function(i As Integer) Format(Now.AddMinutes(i - 6), "yyyy-MM-dd HH:mm:00")
+        Using f = Scan(Format(Now.AddMinutes(-10), "dd-MMM-yyyy hh:mm:00 tt"), "PC1," & s_At(0) & ",0.2", "PC1," & s_At(1) & ",0.4",
+                       "PC2," & s_At(0) & ",-0.1", "PC2," & s_At(1) & ",0.3", "PC2," & s_At(2) & ",0.4")
         End Using
-        Assert.Equal({"PC1|10.2", "PC2|9.9"}, TestDb.Rows("Select PartParaCode, Reading from JobReading order by PartParaCode").Cast(Of DataRow).Select(Function(r) r(0) & "|" & r(1)))
+        Assert.Equal({"1|PC1|1|10.2", "1|PC1|1|10.4", "1|PC2|1|9.9", "1|PC2|1|10.3", "1|PC2|2|10.4", "2|PC2|1|9.9", "2|PC2|1|10.3", "2|PC2|1|10.4"},
+                     TestDb.Rows("Select JobSerialNo, PartParaCode, SampleNo, Reading from JobReading order by 1, 2, 3, ReadingSerialNo").Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+        ' Each sample is closed on its own job: X-bar and range of its own readings.
+        Assert.Equal({"1|PC1|10.3|0.2", "1|PC2|10.1|0.4", "2|PC2|10.2|0.5"},
+                     TestDb.Rows("Select JobSerialNo, PartParaCode, round(XBar, 3), round(SampleRange, 3) from JobSample order by 1, 2").Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
         Assert.True(CDate(TestDb.Rows("Select LastAccessDate from Company")(0)(0)) > Now.AddMinutes(-2))
         Assert.Empty(TestDb.Messages)
     End Sub
