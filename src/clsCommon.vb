@@ -41,7 +41,7 @@ ErrPart:
 
            On Error GoTo ErrHandler
 
-           s_lclFormName = Form.ActiveForm.Name
+           s_lclFormName = Form.ActiveForm?.Name
            s_lclOrigin = "Validation"
 
            If Len(Trim(txtvalue)) >= Length Then

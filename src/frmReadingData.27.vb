@@ -115,15 +115,15 @@ CancelError:
 
         If rs_lcl.Tables(0).Rows.Count > 0 Then
 
-            ' And binds tighter than Or, so this reduces to an empty FurnaceStopDate whatever the
-            ' start date holds. Null columns read as "" through ToString.
+            ' No stop yet, or the last stop already restarted: a stop comes next. Null columns
+            ' read as "" through ToString.
             If rs_lcl.Tables(0).Rows(0).Item("FurnaceStopDate").ToString = "" And rs_lcl.Tables(0).Rows(0).Item("FurnaceStartDate").ToString = "" Or _
-             rs_lcl.Tables(0).Rows(0).Item("FurnaceStopDate").ToString = "" Then
+             rs_lcl.Tables(0).Rows(0).Item("FurnaceStartDate").ToString <> "" Then
                 cmdFurnaceStop.Text = objLanguage.GetResString(4062)
             Else
 
                 ' Stop date set but no start date means the furnace is stopped, so scanning stays
-                ' off. With both dates set the button text is left unchanged.
+                ' off.
                 If rs_lcl.Tables(0).Rows(0).Item("FurnaceStartDate").ToString = "" Then
                     cmdFurnaceStop.Text = objLanguage.GetResString(4063)
                     cmdScan.Enabled = False

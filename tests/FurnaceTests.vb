@@ -1,40 +1,65 @@
 Option Strict Off
 
-''' <summary>J6: a furnace stop and its start recorded through FrmFurnace.</summary>
+''' <summary>J6: a furnace stop and its start recorded through the reading screen's Furnace Stop/Start button and FrmFurnace.</summary>
 Public Class FurnaceTests
     Private Shared Sub Activate(ByVal f As Form)
         GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
     End Sub
 
+    ''' <summary>Keys typed into t, each through its KeyPress and kept unless the handler drops it.</summary>
+    Private Shared Sub Type(ByVal t As TextBox, ByVal s As String)
+        For Each c As Char In s
+            Dim e As New KeyPressEventArgs(c)
+            GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(t, {e})
+            If Not e.Handled Then t.AppendText(e.KeyChar)
+        Next
+    End Sub
+
+    ''' <summary>Presses the button of d; a_Fill fills the dialog it shows, which is cancelled if it stays open.</summary>
+    Private Shared Sub Press(ByVal d As frmReadingData, ByVal a_Fill As Action(Of FrmFurnace))
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               Dim f As FrmFurnace = Application.OpenForms.OfType(Of FrmFurnace)().FirstOrDefault(Function(x) x.Visible)
+                               If f Is Nothing Then Return
+                               t.Stop()
+                               Activate(f)
+                               a_Fill(f)
+                               If f.Visible Then f.cmdCancel.PerformClick()
+                           End Sub
+        t.Start()
+        d.cmdFurnaceStop.PerformClick()
+        t.Dispose()
+    End Sub
+
     <Fact>
     Public Sub StopBeforeLastStartRefusedThenStopAndStartRecorded()
         TestDb.Fresh("SellanexCommonFile", "HeatTreatment")
+        TestDb.SeedJobs(1, 1)
         Dim d As Date = Today.AddDays(-1)
         TestDb.Exec("Insert Into FurnaceStartStop values (?,'a',?,'b')", d.AddHours(8), d.AddHours(10))
-        Using f As New FrmFurnace
-            f.FurnaceStatus = True
-            f.Show()
-            Activate(f)
-            f.DTPFurStopDate.Value = d
-            f.DTPFurStopTime.Value = #9:00:00 AM#
-            f.txtFurStopRemarks.Text = "gas"
-            f.cmdOK.PerformClick()
-            Assert.Equal({ModCommon.objLanguage.GetResString(ModCommon.PROQMSErrorsMultiLang.MsgGtThanPrevFurStartDateTime)}, TestDb.Messages)
-            f.DTPFurStopTime.Value = #11:00:00 AM#
-            f.cmdOK.PerformClick()
-        End Using
-        Using f As New FrmFurnace
-            f.FurnaceStatus = False
-            f.Show()
-            Activate(f)
-            f.DTPFurStartDate.Value = d
-            f.DTPFurStartTime.Value = #12:00:00 PM#
-            f.txtFurStartRemarks.Text = "fixed"
-            f.cmdOK.PerformClick()
-        End Using
-        Dim r = TestDb.Rows("Select FurnaceStopDate, FurnaceStartDate, StartRemarks from FurnaceStartStop where StopRemarks = 'gas'")
-        Assert.Equal({d.AddHours(11), d.AddHours(12), "fixed"}, {r(0)(0), r(0)(1), r(0)(2)})
-        Assert.Equal(1, r.Count)
-        Assert.Single(TestDb.Messages)
+        Dim r As frmReadingData = Global.ProRead.My.MyProject.Forms.frmReadingData
+        r.Show()
+        Activate(r)
+        GetType(frmReadingData).GetMethod("tmrToFillGrid_Tick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(r, {Nothing, EventArgs.Empty})
+        Press(r, Sub(f)
+                     f.DTPFurStopDate.Value = d
+                     f.DTPFurStopTime.Value = #9:00:00 AM#
+                     Type(f.txtFurStopRemarks, "gas#")
+                     f.cmdOK.PerformClick()
+                     f.DTPFurStopTime.Value = #11:00:00 AM#
+                     f.cmdOK.PerformClick()
+                 End Sub)
+        Press(r, Sub(f)
+                     f.DTPFurStartDate.Value = d
+                     f.DTPFurStartTime.Value = #12:00:00 PM#
+                     Type(f.txtFurStartRemarks, "fixed")
+                     f.cmdOK.PerformClick()
+                 End Sub)
+        Assert.Equal(ModCommon.objLanguage.GetResString(4062), r.cmdFurnaceStop.Text)
+        r.Dispose()
+        Dim rs = TestDb.Rows("Select FurnaceStopDate, FurnaceStartDate, StartRemarks from FurnaceStartStop where StopRemarks = 'gas'")
+        Assert.Equal({d.AddHours(11), d.AddHours(12), "fixed"}, {rs(0)(0), rs(0)(1), rs(0)(2)})
+        Assert.Equal(1, rs.Count)
+        Assert.Equal({ModCommon.objLanguage.GetResString(ModCommon.PROQMSErrorsMultiLang.ErrInvalidCharacter), ModCommon.objLanguage.GetResString(ModCommon.PROQMSErrorsMultiLang.MsgGtThanPrevFurStartDateTime)}, TestDb.Messages)
     End Sub
 End Class
