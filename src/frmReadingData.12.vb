@@ -282,6 +282,8 @@ Partial Friend Class frmReadingData
                                     ' reading.
                                     linecount = PIndex(0).ToString
                                     i_JobIndex = PIndex(1).ToString
+                                    i_lclParaIndex = linecount
+                                    i_lcljobIndex = i_JobIndex
                                     Call SaveReading(s_ReadingData(Sequence - 1), linecount, i_JobIndex, "", "")
                                 Else
                                     Dim sDtime As String = ""
