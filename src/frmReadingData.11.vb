@@ -46,7 +46,7 @@ Partial Friend Class frmReadingData
 			i_FromRowNo = 1
 		Else
 			If g_SELLANEXSanand Or g_MirabexMySQL Or g_Telrevex Or g_WhirlPool Then
-				rowcount = DtView.Table.Columns.Count
+				rowcount = DtView.Table.Columns.Count - 1
 				i_FromRowNo = 0
 			ElseIf g_MirabexPFocus Then
 				rowcount = 0

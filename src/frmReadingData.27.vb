@@ -466,6 +466,8 @@ CheckDumpedError:
 
             ' Every job is processed against the same merged map and column headers.
             Call ProcessCSVFileData(l_CntJobParam, l_JobParamLen, "", ab_JobMapp, "", s_ColumnHeaders)
+            ' Telrevex by parameter name: that one call finds the row's parameter among all jobs.
+            If g_Telrevex And Not g_TelrevexVertical Then Exit For
 
         Next
 

@@ -28,12 +28,12 @@ Public Class PlantTableTests
         Assert.Equal(0, p.ExitCode)
     End Sub
 
-    ''' <summary>The Mirabex/Telrevex column settings (part 1, process 2, component 3, date 4), a job of part P100 and the table's last scan.</summary>
-    Private Shared Sub Columns(ByVal s_Table As String, ByVal i_TimeCol As Integer)
+    ''' <summary>The Mirabex/Telrevex column settings (part 1, process 2, component 3, date 4), i_Jobs jobs of part P100 and the table's last scan.</summary>
+    Private Shared Sub Columns(ByVal s_Table As String, ByVal i_TimeCol As Integer, Optional ByVal i_Jobs As Integer = 1)
         ModCommon.gblMirabexMySQLTablName = s_Table
         ModCommon.gblMirabexMySQLPartSeq = 1 : ModCommon.gblMirabexMySQLProcessSeq = 2 : ModCommon.gblMirabexMySQLComponentSeq = 3
         ModCommon.gblMirabexMySQLDateSeq = 4 : ModCommon.gblMirabexMySQLTimeSeq = i_TimeCol
-        TestDb.SeedJobs(1, 2, "P100")
+        TestDb.SeedJobs(i_Jobs, 2, "P100")
         TestDb.Exec("Insert into ScanTableData (TableNames, LastScantime) values (?, '2024-05-01 10:00 AM')", s_Table)
     End Sub
 
@@ -62,9 +62,10 @@ Public Class PlantTableTests
         Dim s_Plant As String = Plant("sanand", "MySqlConnector", "Server=127.0.0.1;Port=3398;User ID=root;Database={0};SslMode=None")
         TestDb.SeedJobs(1, 2, "ENG123456789")
         TestDb.Exec("Update Job set TableNames = 'SanandReadings'")
-        TestDb.Exec("Update JobParameter set MappedSequence = MappedSequence + 3")
+        ' PC2 reads the table's last column.
+        TestDb.Exec("Update JobParameter set MappedSequence = case PartParaCode when 'PC1' then 4 else 13 end")
         TestDb.Exec("Insert into ScanTableData values ('SanandReadings', '2024-05-01 10:00:00', 3, 2)")
-        Mariadb("Insert into SanandReadings (SrNo, TestDateTime, EngineNo, Reading1, Reading2) values (1, '2024-05-01 09:00:00', 'ENG123456789A01', 0.5, 0.6), (2, '2024-05-01 11:00:00', 'ENG123456789A02', 0.1, 0.2), (3, '2024-05-01 12:30:00', 'ENG123456789A03', 0.3, 0.4)", s_Plant)
+        Mariadb("Insert into SanandReadings (SrNo, TestDateTime, EngineNo, Reading1, Reading10) values (1, '2024-05-01 09:00:00', 'ENG123456789A01', 0.5, 0.6), (2, '2024-05-01 11:00:00', 'ENG123456789A02', 0.1, 0.2), (3, '2024-05-01 12:30:00', 'ENG123456789A03', 0.3, 0.4)", s_Plant)
         Using f As frmReadingData = Screen()
             Scan(f)
             Assert.Equal({10.1, 10.3, 10.2, 10.4}, TestDb.Rows("Select Reading from JobReading order by PartParaCode, Reading").Cast(Of DataRow).Select(Function(r) CDbl(r(0))))
@@ -94,7 +95,9 @@ Public Class PlantTableTests
     Public Sub TelrevexScanSavesEachRowToItsParameter()
         TestDb.Fresh("SellanexCommonFile", "Telrevex")
         Dim s_Plant As String = Plant("telrevex", "System.Data.Odbc", "Driver={{MariaDB Unicode}};Server=127.0.0.1;Port=3399;User=root;Database={0};InitStmt=SET SESSION sql_mode='ORACLE'")
-        Columns("TelrevexReadings", 4)
+        ' Open jobs of the part in two processes: each row is saved once, to the job that has its parameter.
+        Columns("TelrevexReadings", 4, 2)
+        TestDb.Exec("Update Job j join JobParameter p on p.JobSerialNo = j.JobSerialNo join WoQapParameter w on w.WorkOrderNo = j.WorkOrderNo set j.ProcessCode = 'PR2', p.ProcessCode = 'PR2', w.ProcessCode = 'PR2' where j.JobSerialNo = 1")
         ModCommon.gblVeldalixMappedParameterCol = 5 : ModCommon.gblVeldalixMappedReadingCol = 6
         Mariadb("Insert into TelrevexReadings values ('P100', 'PR1', 'C1', '2024-05-01 09:30', 'Para 1', 0.5), ('P100', 'PR1', 'C2', '2024-05-01 11:00', 'Para 2', 0.2), ('P100', 'PR1', 'C3', '2024-05-01 12:30', 'Para 1', 0.3)", s_Plant)
         Using f As frmReadingData = Screen()
