@@ -38,7 +38,6 @@ Partial Friend Class frmReadingData
             .HeaderFlat = True
             If b_lclInitGrid = True Then
                 b_lclInitGrid = False
-                If g_Ofm = False Then
                     .AddCol()
                     i_lclGridColumnCount += 1
                     .set_ColKey(i_lclGridColumnCount, "JobNo")
@@ -97,6 +96,15 @@ Partial Friend Class frmReadingData
                     .set_ColHeaderText("ReadingNo", "Reading No")
                     .set_ColHeaderTextAlign("ReadingNo", EHdrTextAlignFlags.alignLeft)
                     .set_ColWidth("ReadingNo", 95)
+
+                ' The Ofm variant shows the signed distance past the specification limit after them.
+                If g_Ofm = True Then
+                    .AddCol()
+                    i_lclGridColumnCount += 1
+                    .set_ColKey(i_lclGridColumnCount, "Variation")
+                    .set_ColHeaderText("Variation", "Variation")
+                    .set_ColHeaderTextAlign("Variation", EHdrTextAlignFlags.alignLeft)
+                    .set_ColWidth("Variation", 95)
                 End If
 
                 .AddCol()

@@ -3,13 +3,15 @@ Imports System.Reflection
 
 ''' <summary>J2: the reading screen's load and refresh (frmReadingData).</summary>
 Public Class ReadingScreenTests
-    <Fact>
-    Public Sub RefreshShowsLastReadingSampleAndReadingNumbers()
-        TestDb.Fresh("SellanexCommonFile", "SellanexEngineCSVFile")
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub RefreshShowsLastReadingSampleAndReadingNumbers(ByVal b_Ofm As Boolean)
+        TestDb.Fresh("SellanexCommonFile", "SellanexEngineCSVFile", If(b_Ofm, "Ofm", ""))
         TestDb.SeedJobs(2, 3)
         TestDb.Exec("insert into ConfigureFolderPath (PCSFolderpath, ScanningFrequency) values (?, 1)", IO.Path.GetTempPath())
         For n = 1 To 2
-            TestDb.Exec("insert into JobReading (JobSerialNo, PartParaCode, SampleNo, ReadingSerialNo, Reading) values (1, 'PC2', 1, ?, ?)", n, 9.9 + n / 10)
+            TestDb.Exec("insert into JobReading (JobSerialNo, PartParaCode, SampleNo, ReadingSerialNo, Reading, Variation) values (1, 'PC2', 1, ?, ?, ?)", n, 9.9 + n / 10, n / 100)
         Next
         TestDb.Exec("update WoQapParameter set CriticalInd = 'C' where PartParaCode = 'PC1'")
         ModCommon.g_PartCode = "'P100'"
@@ -21,6 +23,8 @@ Public Class ReadingScreenTests
             ' Rows of job 2 come first; row 5 is job 1's PC2.
             Assert.Equal({"PC2 || Para 2", "10.1", "1", "2/5"}, {g.get_CellValue(5, "Parameter"), CStr(g.get_CellValue(5, "Reading")), CStr(g.get_CellValue(5, "SampleNo")), g.get_CellValue(5, "ReadingNo")})
             Assert.Equal({"0", "", "0/5"}, {CStr(g.get_CellValue(1, "Reading")), CStr(g.get_CellValue(1, "SampleNo")), g.get_CellValue(1, "ReadingNo")})
+            ' The Ofm variant adds the last reading's stored variation.
+            If b_Ofm Then Assert.Equal({"0.02", "0"}, {CStr(g.get_CellValue(5, "Variation")), CStr(g.get_CellValue(1, "Variation"))})
             Assert.Empty(TestDb.Messages)
         End Using
     End Sub
