@@ -412,7 +412,7 @@ Partial Friend Class frmReadingData
                         Call Variation(d_lclReading, d_lclLSL, d_lclUSL, i_lclGridRow)
 
                         If g_SellanexCommonFile = True Then
-                            s_DBVariable = " Insert into JobReading (Reading, SampleNo, JobSerialNo, PartParaCode,  JobStartDate, JobStartTime, ReadingSerialNo, ReadingDate, ReadingTime,HomogenizationInd"
+                            s_DBVariable = " Insert into JobReading (Reading, SampleNo, JobSerialNo, PartParaCode,  JobStartDate, JobStartTime, ReadingSerialNo, ReadingDate, ReadingTime,HomogenizationInd,Variation"
                             If g_HeatTreatment = False Then
                                 s_DBVariable = s_DBVariable & ",BatchNo"
                             End If
@@ -426,7 +426,7 @@ Partial Friend Class frmReadingData
                             s_DBVariable = s_DBVariable & "'" & Replace(s_lclJobStartTime, "'", "''") & "'," & i_lclReadingSrNo & ","
                             s_DBVariable = s_DBVariable & _
                             IIf(g_SellanexCommonFile = True And g_HeatTreatment = False, "" & ChangeDateFormat(s_CSVFileReadingDate), ChangeDateFormat(d_lclReadingDate)) & ","
-                            s_DBVariable = s_DBVariable & "'" & Replace(s_CSVFileReadingTime, "'", "''") & "'" & "," & "'N'"
+                            s_DBVariable = s_DBVariable & "'" & Replace(s_CSVFileReadingTime, "'", "''") & "'" & "," & "'N'," & ReplaceCommaByDecimal(d_lclVariation)
                             If g_HeatTreatment = False Then
                                 s_DBVariable = s_DBVariable & ",'" & Replace(Mid(s_lclCSVBatchNo, 1, 20), "'", "''") & "'"
                             End If
