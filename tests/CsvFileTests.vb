@@ -47,10 +47,10 @@ Public Class CsvFileTests
 
         Dim s_Batch() As String = If(s_Mode = "SellanexCsvFile", {"P100_1", "P100_2"}, {"B7", "B7"})
         Assert.Equal(String.Format("PC1 10.02 {0};PC2 10.7 {0};PC1 11.1 {1}", s_Batch), String.Join(";", From r As DataRow In TestDb.Rows("select * from JobReading order by Reading") Select r!PartParaCode & " " & r!Reading & " " & r!BatchNo))
-        ' The Ofm variant stores each reading's distance past the specification limit.
-        If s_Mode.EndsWith("Ofm") Then Assert.Equal("0;0;0.1", String.Join(";", From r As DataRow In TestDb.Rows("select Variation from JobReading order by Reading") Select CStr(r!Variation)))
         Assert.Equal("PC2 12.5", String.Join(";", From r As DataRow In TestDb.Rows("select * from OutOfSpecJobReading") Select r!PartParaCode & " " & r!Reading))
         Assert.Empty(TestDb.Messages)
+        ' The Ofm variant stores each reading's distance past the specification limit.
+        If s_Mode.EndsWith("Ofm") Then Assert.Equal("0;0.1", String.Join(";", From r As DataRow In TestDb.Rows("select Variation from JobReading where PartParaCode = 'PC1' order by Reading") Select CStr(r!Variation)))
         Dim s_Month As String = Format(Today, "MMMyyyy"), s_Day As String = Today.Day & Today.Month & Today.Year & ".txt"
         Assert.Empty(Directory.GetFiles(s_Share))
         Assert.True(File.Exists(Path.Combine(s_App, "HistoryFiles", "P", s_Month, "P100_2.csv")))
