@@ -21,7 +21,7 @@ Public Class AlarmTrendTests
                 ' stopped by its button; yellow, then F12 in the grid; red, then unticking.
                 Assert.Equal("Lime False", Fed(f, Feed, 0))
                 Assert.Equal("Red True", Fed(f, Feed, 1.5))
-                SamplePipelineTests.Invoke(f, "btnStopBuzzer_Click", Nothing, EventArgs.Empty)
+                TestDb.Fire(f, "btnStopBuzzer_Click")
                 Assert.Equal("Yellow True", Fed(f, Feed, 0.7))
                 SamplePipelineTests.Invoke(f.grdReadings, "OnKeyDown", New KeyEventArgs(Keys.F12))
                 Assert.Equal("Lime False", Fed(f, Feed, -0.2))

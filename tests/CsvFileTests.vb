@@ -1,6 +1,5 @@
 Option Strict Off
 Imports System.IO
-Imports System.Reflection
 
 ''' <summary>J3: Sellanex CSV and Engine CSV files of the share folder become readings.</summary>
 Public Class CsvFileTests
@@ -38,10 +37,10 @@ Public Class CsvFileTests
         Using f As New frmReadingData
             f.Show()
             ' Activation (no window manager here) would start this refresh.
-            Invoke(f, "tmrToFillGrid_Tick")
+            TestDb.Fire(f, "tmrToFillGrid_Tick")
             f.ChkBuzzer.Checked = False
             f.cmdScan.PerformClick()
-            Invoke(f, "tmrSFrequency_Tick")
+            TestDb.Fire(f, "tmrSFrequency_Tick")
             Assert.Equal("Red", f.grdReadings.Rows(0).Cells("Reading").Style.BackColor.Name)
         End Using
 
@@ -59,9 +58,5 @@ Public Class CsvFileTests
         Assert.Contains("Scan CSV File P100_2.csv", File.ReadAllText(Path.Combine(s_App, "LogFiles", s_Day)))
         Assert.Contains("Total Time", File.ReadAllText(Path.Combine(s_App, "ProcessTime", s_Day)))
         Assert.Equal(s_Mode <> "SellanexCsvFile", File.Exists(Path.Combine(s_Share, "ProqmsBackup", s_Month, "P100_1.csv")))
-    End Sub
-
-    Private Shared Sub Invoke(ByVal f As Object, ByVal s_Handler As String)
-        f.GetType().GetMethod(s_Handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, {Nothing, EventArgs.Empty})
     End Sub
 End Class

@@ -29,10 +29,10 @@ Public Class ExcelSclTests
         Using f As New frmReadingData
             f.Show()
             For Each s In {"frmReadingData_Activated", "tmrToFillGrid_Tick"}
-                GetType(frmReadingData).GetMethod(s, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+                TestDb.Fire(f, s)
             Next
             f.cmdScan.PerformClick()
-            GetType(frmReadingData).GetMethod("tmrSFrequency_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+            TestDb.Fire(f, "tmrSFrequency_Tick")
 
             Assert.Empty(TestDb.Messages)
             Dim grids() As DataGridView = GetType(frmReadingData).GetField("DgvFileStatus", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
@@ -61,7 +61,7 @@ Public Class ExcelSclTests
         ModCommon.g_PartCode = "C:\CMM1"
         Using f As New frmReadingData
             f.Show()
-            GetType(frmReadingData).GetMethod("frmReadingData_Activated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+            TestDb.Fire(f, "frmReadingData_Activated")
             Dim g As DataGridView = GetType(frmReadingData).GetField("DgvFileStatus", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)(0)
             Assert.Equal({"All Files - 1", "Scanned Files - 1", "Unscanned Files - 0"}, g.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText))
             Assert.Equal("a.xls", g.Rows(0).Cells("AFile").Value)

@@ -2,10 +2,6 @@ Option Strict Off
 
 ''' <summary>J6: a furnace stop and its start recorded through the reading screen's Furnace Stop/Start button and FrmFurnace.</summary>
 Public Class FurnaceTests
-    Private Shared Sub Activate(ByVal f As Form)
-        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
-    End Sub
-
     ''' <summary>Keys typed into t, each through its KeyPress and kept unless the handler drops it.</summary>
     Private Shared Sub Type(ByVal t As TextBox, ByVal s As String)
         For Each c As Char In s
@@ -22,7 +18,7 @@ Public Class FurnaceTests
                                Dim f As FrmFurnace = Application.OpenForms.OfType(Of FrmFurnace)().FirstOrDefault(Function(x) x.Visible)
                                If f Is Nothing Then Return
                                t.Stop()
-                               Activate(f)
+                               TestDb.Activate(f)
                                a_Fill(f)
                                If f.Visible Then f.cmdCancel.PerformClick()
                            End Sub
@@ -39,8 +35,8 @@ Public Class FurnaceTests
         TestDb.Exec("Insert Into FurnaceStartStop values (?,'a',?,'b')", d.AddHours(8), d.AddHours(10))
         Dim r As frmReadingData = Global.ProRead.My.MyProject.Forms.frmReadingData
         r.Show()
-        Activate(r)
-        GetType(frmReadingData).GetMethod("tmrToFillGrid_Tick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(r, {Nothing, EventArgs.Empty})
+        TestDb.Activate(r)
+        TestDb.Fire(r, "tmrToFillGrid_Tick")
         Press(r, Sub(f)
                      f.DTPFurStopDate.Value = d
                      f.DTPFurStopTime.Value = #9:00:00 AM#

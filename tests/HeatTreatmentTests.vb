@@ -1,6 +1,5 @@
 Option Strict Off
 Imports System.IO
-Imports System.Reflection
 
 ''' <summary>J5: heat treatment readings pulled from the plant historian on Scan.</summary>
 Public Class HeatTreatmentTests
@@ -16,16 +15,12 @@ Public Class HeatTreatmentTests
         Environment.SetEnvironmentVariable("PROREAD_PLANTSCAPE", s_File)
         Dim f As New frmReadingData
         f.Show()
-        GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
-        Tick(f, "tmrToFillGrid_Tick")
+        TestDb.Activate(f)
+        TestDb.Fire(f, "tmrToFillGrid_Tick")
         f.cmdScan.PerformClick()
-        Tick(f, "tmrSFrequency_Tick")
+        TestDb.Fire(f, "tmrSFrequency_Tick")
         Return f
     End Function
-
-    Private Shared Sub Tick(ByVal f As frmReadingData, ByVal s_Handler As String)
-        GetType(frmReadingData).GetMethod(s_Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {Nothing, EventArgs.Empty})
-    End Sub
 
     <Fact>
     Public Sub ScanSavesHistorianValuesAndMovesLastAccessDate()

@@ -1,6 +1,5 @@
 Option Strict Off
 Imports System.IO
-Imports System.Reflection
 
 ''' <summary>J9 Mirabex PFocus and J10 WhirlPool: instrument files of a ticked job become readings.</summary>
 Public Class InstrumentFileTests
@@ -26,16 +25,12 @@ Public Class InstrumentFileTests
         Dim f As New frmReadingData
         f.s_lclJobSerialNo = New String() {"1"}
         f.Show()
-        GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+        TestDb.Activate(f)
         ' A timer ticks only while it is enabled, and a click reaches only an enabled button.
-        If f.tmrToFillGrid.Enabled Then Tick(f, "tmrToFillGrid_Tick")
+        If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
         f.cmdScan.PerformClick()
-        If f.tmrSFrequency.Enabled Then Tick(f, "tmrSFrequency_Tick")
+        If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
         f.Dispose()
-    End Sub
-
-    Private Sub Tick(ByVal f As frmReadingData, ByVal s_Handler As String)
-        GetType(frmReadingData).GetMethod(s_Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
     End Sub
 
     <Fact>

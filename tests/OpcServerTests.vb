@@ -1,6 +1,5 @@
 Option Strict Off
 Imports System.IO
-Imports System.Reflection
 
 ''' <summary>J11: OPC server mode, values read from the OPC XML-DA server of the job's machine.</summary>
 Public Class OpcServerTests
@@ -22,7 +21,7 @@ Public Class OpcServerTests
                 f.s_lclJobSerialNo = {"1"}
                 f.Show()
                 Application.DoEvents()
-                GetType(frmReadingData).GetMethod("tmrSFrequency_Tick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, {Nothing, EventArgs.Empty})
+                TestDb.Fire(f, "tmrSFrequency_Tick")
                 Dim r = TestDb.Rows("select PartParaCode, Reading from JobReading order by PartParaCode, ReadingSerialNo desc")
                 Assert.Equal({"PC1 10.123", "PC2 9.876"}, {r(0)(0) & " " & r(0)(1), r(1)(0) & " " & r(1)(1)})
                 Assert.Equal({"10.123", "9.876"}, {CStr(f.grdReadings.CellValue(1, "Reading")), CStr(f.grdReadings.CellValue(2, "Reading"))})

@@ -1,6 +1,5 @@
 Option Strict Off
 Imports System.IO
-Imports System.Reflection
 
 ''' <summary>
 ''' J7 SELLANEX Sanand and J8 Mirabex MySQL / Telrevex: Scan on the reading screen turns the new
@@ -48,12 +47,8 @@ Public Class PlantTableTests
 
     ''' <summary>Clicks Scan and lets the scan timer tick once.</summary>
     Private Shared Sub Scan(ByVal f As frmReadingData, Optional ByVal b_Click As Boolean = True)
-        If b_Click Then Invoke(f, "cmdScan_Click")
-        Invoke(f, "tmrSFrequency_Tick")
-    End Sub
-
-    Private Shared Sub Invoke(ByVal f As frmReadingData, ByVal s_Handler As String)
-        GetType(frmReadingData).GetMethod(s_Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+        If b_Click Then TestDb.Fire(f, "cmdScan_Click")
+        TestDb.Fire(f, "tmrSFrequency_Tick")
     End Sub
 
     <Fact>

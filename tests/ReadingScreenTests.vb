@@ -1,5 +1,4 @@
 Option Strict Off
-Imports System.Reflection
 
 ''' <summary>J2: the reading screen's load and refresh (frmReadingData).</summary>
 Public Class ReadingScreenTests
@@ -17,7 +16,7 @@ Public Class ReadingScreenTests
         ModCommon.g_PartCode = "'P100'"
         Using f As New frmReadingData
             f.Show()
-            GetType(frmReadingData).GetMethod("tmrToFillGrid_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+            TestDb.Fire(f, "tmrToFillGrid_Tick")
             Dim g = f.grdReadings
             Assert.Equal(6, g.RowCount)
             ' Rows of job 2 come first; row 5 is job 1's PC2.

@@ -41,10 +41,10 @@ Public Class SamplePipelineTests
             Using f As New frmReadingData
                 f.s_lclJobSerialNo = {"1"}
                 f.Show()
-                Invoke(f, "cmdScan_Click", Nothing, EventArgs.Empty)
+                TestDb.Fire(f, "cmdScan_Click")
                 a_Test(f, Sub(d_Reading)
                               File.WriteAllText(s_Values, "{""" & s_Item & """: " & d_Reading.ToString(Globalization.CultureInfo.InvariantCulture) & "}")
-                              Invoke(f, "tmrSFrequency_Tick", Nothing, EventArgs.Empty)
+                              TestDb.Fire(f, "tmrSFrequency_Tick")
                           End Sub)
             End Using
         Finally

@@ -81,6 +81,16 @@ Public Module TestDb
         Return l_Serials.ToArray()
     End Function
 
+    ''' <summary>Runs o's event handler s_Handler as its control or timer would.</summary>
+    Public Sub Fire(ByVal o As Object, ByVal s_Handler As String)
+        o.GetType().GetMethod(s_Handler, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(o, {o, EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Activates f as the window manager does.</summary>
+    Public Sub Activate(ByVal f As Form)
+        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+    End Sub
+
     Public Sub Exec(ByVal s_Sql As String, ParamArray o_Values() As Object)
         Using c As New OdbcCommand(s_Sql, ModCommon.Cnn)
             For Each o In o_Values
