@@ -41,14 +41,15 @@ Public Class PlantTableTests
         Dim f As New frmReadingData
         f.Show()
         f.ChkBuzzer.Checked = False
-        Application.DoEvents()
+        TestDb.Activate(f)
+        If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
         Return f
     End Function
 
     ''' <summary>Clicks Scan and lets the scan timer tick once.</summary>
     Private Shared Sub Scan(ByVal f As frmReadingData, Optional ByVal b_Click As Boolean = True)
-        If b_Click Then TestDb.Fire(f, "cmdScan_Click")
-        TestDb.Fire(f, "tmrSFrequency_Tick")
+        If b_Click Then f.cmdScan.PerformClick()
+        If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
     End Sub
 
     <Fact>

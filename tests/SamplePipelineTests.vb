@@ -41,10 +41,12 @@ Public Class SamplePipelineTests
             Using f As New frmReadingData
                 f.s_lclJobSerialNo = {"1"}
                 f.Show()
-                TestDb.Fire(f, "cmdScan_Click")
+                TestDb.Activate(f)
+                If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
+                f.cmdScan.PerformClick()
                 a_Test(f, Sub(d_Reading)
                               File.WriteAllText(s_Values, "{""" & s_Item & """: " & d_Reading.ToString(Globalization.CultureInfo.InvariantCulture) & "}")
-                              TestDb.Fire(f, "tmrSFrequency_Tick")
+                              If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
                           End Sub)
             End Using
         Finally
