@@ -36,11 +36,11 @@ Public Class CsvFileTests
 
         Using f As New frmReadingData
             f.Show()
-            ' Activation (no window manager here) would start this refresh.
-            TestDb.Fire(f, "tmrToFillGrid_Tick")
+            TestDb.Activate(f)
+            If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
             f.ChkBuzzer.Checked = False
             f.cmdScan.PerformClick()
-            TestDb.Fire(f, "tmrSFrequency_Tick")
+            If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
             Assert.Equal("Red", f.grdReadings.Rows(0).Cells("Reading").Style.BackColor.Name)
         End Using
 

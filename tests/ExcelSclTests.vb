@@ -28,11 +28,10 @@ Public Class ExcelSclTests
 
         Using f As New frmReadingData
             f.Show()
-            For Each s In {"frmReadingData_Activated", "tmrToFillGrid_Tick"}
-                TestDb.Fire(f, s)
-            Next
+            TestDb.Activate(f)
+            If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
             f.cmdScan.PerformClick()
-            TestDb.Fire(f, "tmrSFrequency_Tick")
+            If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
 
             Assert.Empty(TestDb.Messages)
             Dim grids() As DataGridView = GetType(frmReadingData).GetField("DgvFileStatus", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
@@ -61,7 +60,7 @@ Public Class ExcelSclTests
         ModCommon.g_PartCode = "C:\CMM1"
         Using f As New frmReadingData
             f.Show()
-            TestDb.Fire(f, "frmReadingData_Activated")
+            TestDb.Activate(f)
             Dim g As DataGridView = GetType(frmReadingData).GetField("DgvFileStatus", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)(0)
             Assert.Equal({"All Files - 1", "Scanned Files - 1", "Unscanned Files - 0"}, g.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText))
             Assert.Equal("a.xls", g.Rows(0).Cells("AFile").Value)

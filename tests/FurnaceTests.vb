@@ -36,7 +36,7 @@ Public Class FurnaceTests
         Dim r As frmReadingData = Global.ProRead.My.MyProject.Forms.frmReadingData
         r.Show()
         TestDb.Activate(r)
-        TestDb.Fire(r, "tmrToFillGrid_Tick")
+        If r.tmrToFillGrid.Enabled Then TestDb.Fire(r, "tmrToFillGrid_Tick")
         Press(r, Sub(f)
                      f.DTPFurStopDate.Value = d
                      f.DTPFurStopTime.Value = #9:00:00 AM#

@@ -16,9 +16,9 @@ Public Class HeatTreatmentTests
         Dim f As New frmReadingData
         f.Show()
         TestDb.Activate(f)
-        TestDb.Fire(f, "tmrToFillGrid_Tick")
+        If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
         f.cmdScan.PerformClick()
-        TestDb.Fire(f, "tmrSFrequency_Tick")
+        If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
         Return f
     End Function
 

@@ -20,8 +20,9 @@ Public Class OpcServerTests
             Using f As New frmReadingData
                 f.s_lclJobSerialNo = {"1"}
                 f.Show()
-                Application.DoEvents()
-                TestDb.Fire(f, "tmrSFrequency_Tick")
+                TestDb.Activate(f)
+                f.cmdScan.PerformClick()
+                If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
                 Dim r = TestDb.Rows("select PartParaCode, Reading from JobReading order by PartParaCode, ReadingSerialNo desc")
                 Assert.Equal({"PC1 10.123", "PC2 9.876"}, {r(0)(0) & " " & r(0)(1), r(1)(0) & " " & r(1)(1)})
                 Assert.Equal({"10.123", "9.876"}, {CStr(f.grdReadings.CellValue(1, "Reading")), CStr(f.grdReadings.CellValue(2, "Reading"))})

@@ -16,7 +16,8 @@ Public Class ReadingScreenTests
         ModCommon.g_PartCode = "'P100'"
         Using f As New frmReadingData
             f.Show()
-            TestDb.Fire(f, "tmrToFillGrid_Tick")
+            TestDb.Activate(f)
+            If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
             Dim g = f.grdReadings
             Assert.Equal(6, g.RowCount)
             ' Rows of job 2 come first; row 5 is job 1's PC2.
