@@ -35,12 +35,9 @@ Public Class CsvFileTests
         Next
 
         Using f As New frmReadingData
-            f.Show()
-            TestDb.Activate(f)
-            If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
+            TestDb.Open(f)
             f.ChkBuzzer.Checked = False
-            f.cmdScan.PerformClick()
-            If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
+            TestDb.Scan(f)
             Assert.Equal("Red", f.grdReadings.Rows(0).Cells("Reading").Style.BackColor.Name)
         End Using
 

@@ -27,11 +27,8 @@ Public Class ExcelSclTests
         ModCommon.g_PartCode = s_Share & "\CMM1," & s_Share & "\CMM3"
 
         Using f As New frmReadingData
-            f.Show()
-            TestDb.Activate(f)
-            If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
-            f.cmdScan.PerformClick()
-            If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
+            TestDb.Open(f)
+            TestDb.Scan(f)
 
             Assert.Empty(TestDb.Messages)
             Dim grids() As DataGridView = GetType(frmReadingData).GetField("DgvFileStatus", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
@@ -59,8 +56,7 @@ Public Class ExcelSclTests
         TestDb.Exec("insert into ScanUnscanFile values ('CMM1', ?, ?, '08:00:00 AM', 'a.xls', 'a.xls', '')", ModCommon.gblLocalHostName, Today)
         ModCommon.g_PartCode = "C:\CMM1"
         Using f As New frmReadingData
-            f.Show()
-            TestDb.Activate(f)
+            TestDb.Open(f)
             Dim g As DataGridView = GetType(frmReadingData).GetField("DgvFileStatus", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)(0)
             Assert.Equal({"All Files - 1", "Scanned Files - 1", "Unscanned Files - 0"}, g.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText))
             Assert.Equal("a.xls", g.Rows(0).Cells("AFile").Value)

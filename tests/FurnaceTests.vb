@@ -34,9 +34,7 @@ Public Class FurnaceTests
         Dim d As Date = Today.AddDays(-1)
         TestDb.Exec("Insert Into FurnaceStartStop values (?,'a',?,'b')", d.AddHours(8), d.AddHours(10))
         Dim r As frmReadingData = Global.ProRead.My.MyProject.Forms.frmReadingData
-        r.Show()
-        TestDb.Activate(r)
-        If r.tmrToFillGrid.Enabled Then TestDb.Fire(r, "tmrToFillGrid_Tick")
+        TestDb.Open(r)
         Press(r, Sub(f)
                      f.DTPFurStopDate.Value = d
                      f.DTPFurStopTime.Value = #9:00:00 AM#

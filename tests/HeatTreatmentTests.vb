@@ -14,11 +14,8 @@ Public Class HeatTreatmentTests
         File.WriteAllLines(s_File, s_Lines)
         Environment.SetEnvironmentVariable("PROREAD_PLANTSCAPE", s_File)
         Dim f As New frmReadingData
-        f.Show()
-        TestDb.Activate(f)
-        If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
-        f.cmdScan.PerformClick()
-        If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
+        TestDb.Open(f)
+        TestDb.Scan(f)
         Return f
     End Function
 

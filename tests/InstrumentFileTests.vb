@@ -24,12 +24,8 @@ Public Class InstrumentFileTests
     Private Sub Scan()
         Dim f As New frmReadingData
         f.s_lclJobSerialNo = New String() {"1"}
-        f.Show()
-        TestDb.Activate(f)
-        ' A timer ticks only while it is enabled, and a click reaches only an enabled button.
-        If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
-        f.cmdScan.PerformClick()
-        If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
+        TestDb.Open(f)
+        TestDb.Scan(f)
         f.Dispose()
     End Sub
 

@@ -19,10 +19,8 @@ Public Class OpcServerTests
             TestDb.Exec("update Machine set OPCServerUrl = 'http://127.0.0.1:8191/OPCXMLDA'")
             Using f As New frmReadingData
                 f.s_lclJobSerialNo = {"1"}
-                f.Show()
-                TestDb.Activate(f)
-                f.cmdScan.PerformClick()
-                If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
+                TestDb.Open(f)
+                TestDb.Scan(f)
                 Dim r = TestDb.Rows("select PartParaCode, Reading from JobReading order by PartParaCode, ReadingSerialNo desc")
                 Assert.Equal({"PC1 10.123", "PC2 9.876"}, {r(0)(0) & " " & r(0)(1), r(1)(0) & " " & r(1)(1)})
                 Assert.Equal({"10.123", "9.876"}, {CStr(f.grdReadings.CellValue(1, "Reading")), CStr(f.grdReadings.CellValue(2, "Reading"))})

@@ -15,9 +15,7 @@ Public Class ReadingScreenTests
         TestDb.Exec("update WoQapParameter set CriticalInd = 'C' where PartParaCode = 'PC1'")
         ModCommon.g_PartCode = "'P100'"
         Using f As New frmReadingData
-            f.Show()
-            TestDb.Activate(f)
-            If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
+            TestDb.Open(f)
             Dim g = f.grdReadings
             Assert.Equal(6, g.RowCount)
             ' Rows of job 2 come first; row 5 is job 1's PC2.

@@ -40,9 +40,7 @@ Public Class SamplePipelineTests
             Threading.Thread.Sleep(1000)
             Using f As New frmReadingData
                 f.s_lclJobSerialNo = {"1"}
-                f.Show()
-                TestDb.Activate(f)
-                If f.tmrToFillGrid.Enabled Then TestDb.Fire(f, "tmrToFillGrid_Tick")
+                TestDb.Open(f)
                 f.cmdScan.PerformClick()
                 a_Test(f, Sub(d_Reading)
                               File.WriteAllText(s_Values, "{""" & s_Item & """: " & d_Reading.ToString(Globalization.CultureInfo.InvariantCulture) & "}")

@@ -91,6 +91,19 @@ Public Module TestDb
         GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
     End Sub
 
+    ''' <summary>Shows the reading screen as the program does: activated, then its grid refreshed while that timer runs.</summary>
+    Friend Sub Open(ByVal f As frmReadingData)
+        f.Show()
+        Activate(f)
+        If f.tmrToFillGrid.Enabled Then Fire(f, "tmrToFillGrid_Tick")
+    End Sub
+
+    ''' <summary>Clicks Scan (only an enabled button answers), then one tick of the scan timer while it runs.</summary>
+    Friend Sub Scan(ByVal f As frmReadingData)
+        f.cmdScan.PerformClick()
+        If f.tmrSFrequency.Enabled Then Fire(f, "tmrSFrequency_Tick")
+    End Sub
+
     Public Sub Exec(ByVal s_Sql As String, ParamArray o_Values() As Object)
         Using c As New OdbcCommand(s_Sql, ModCommon.Cnn)
             For Each o In o_Values
