@@ -6,8 +6,8 @@ Imports System.Reflection
 Public Class SamplePipelineTests
     Private Const Port As Integer = 8214
 
-    Friend Shared Sub Seed()
-        TestDb.SeedJobs(1, 1)
+    Friend Shared Sub Seed(Optional ByVal i_Params As Integer = 1)
+        TestDb.SeedJobs(1, i_Params)
         TestDb.Exec("update JobParameter set ReCalcLimitAfterSamples = 5")
         TestDb.Exec("update Machine set OPCServerUrl = ?", "http://127.0.0.1:" & Port & "/OPCXMLDA")
         ' Flags in column order, PointsOutsideLimitMean to LessThanMeanRangeLevel2: limits, up mean.
@@ -31,9 +31,10 @@ Public Class SamplePipelineTests
 
     ''' <summary>
     ''' The reading screen on job 1 in OPC mode after Scan, given to a_Test with a feed that serves one
-    ''' reading of s_Item from this test's OPC stand-in and lets the timer read it.
+    ''' reading of each of s_Items (Para 1 when none) from this test's OPC stand-in and lets the timer read it.
     ''' </summary>
-    Friend Shared Sub WithScreen(ByVal a_Test As Action(Of frmReadingData, Action(Of Double)), Optional ByVal s_Item As String = "Para 1")
+    Friend Shared Sub WithScreen(ByVal a_Test As Action(Of frmReadingData, Action(Of Double)), ParamArray s_Items() As String)
+        If s_Items.Length = 0 Then s_Items = {"Para 1"}
         Dim s_Values As String = Path.GetTempFileName()
         Dim p As Process = Process.Start(New ProcessStartInfo("python3", String.Format("""{0}"" --values ""{1}"" --port {2}", Path.Combine(TestDb.Repo, "stubs", "opcserver.py"), s_Values, Port)) With {.UseShellExecute = False, .RedirectStandardError = True})
         Try
@@ -43,7 +44,7 @@ Public Class SamplePipelineTests
                 TestDb.Open(f)
                 f.cmdScan.PerformClick()
                 a_Test(f, Sub(d_Reading)
-                              File.WriteAllText(s_Values, "{""" & s_Item & """: " & d_Reading.ToString(Globalization.CultureInfo.InvariantCulture) & "}")
+                              File.WriteAllText(s_Values, "{" & String.Join(", ", s_Items.Select(Function(s) """" & s & """: " & d_Reading.ToString(Globalization.CultureInfo.InvariantCulture))) & "}")
                               If f.tmrSFrequency.Enabled Then TestDb.Fire(f, "tmrSFrequency_Tick")
                           End Sub)
             End Using
@@ -56,7 +57,9 @@ Public Class SamplePipelineTests
     <Fact>
     Public Sub ReadingsFillSamplesLimitsCapabilityAndTrends()
         TestDb.Fresh("OPCServer")
-        Seed()
+        Seed(2)
+        ' PC2 is read singly: each reading is its own sample, under the moving-range constants.
+        TestDb.Exec("update JobParameter set SampleSize = 1 where PartParaCode = 'PC2'")
         ' Seven samples of five, each mean 0.05 above the one before, range 0.2.
         Dim d_Offsets() As Double = {-0.1, 0, 0.1, 0.05, -0.05}
         WithScreen(Sub(f, Feed)
@@ -64,9 +67,14 @@ Public Class SamplePipelineTests
                        For i As Integer = 0 To 34
                            Feed(0.05 * (i \ 5) + d_Offsets(i Mod 5))
                        Next
-                   End Sub)
+                   End Sub, "Para 1", "Para 2")
         Assert.Empty(TestDb.Messages)
-        Dim r As DataRowCollection = TestDb.Rows("Select SampleNo, XBar, SampleRange, LCLx, UCLx, Cp, Cpk from JobSample order by SampleNo")
+        Dim r As DataRowCollection = TestDb.Rows("Select SampleNo, XBar, SampleRange, LCLx, UCLx, Cp, Cpk, Pp, Ppk from JobSample where PartParaCode = 'PC2' order by SampleNo")
+        Assert.Equal(35, r.Count)
+        ' Sample 5 is reading 9.95 with range 0; the limits are the first five readings' mean 10 (R-bar 0),
+        ' Pp = Ppk = 2 / (6 s) with s = sqrt(0.025 / 4) of those readings.
+        Assert.Equal({9.95, 0, 10, 10, 0, 0, 4.2164, 4.2164}, r(4).ItemArray.Skip(1).Select(Function(v) CDbl(v)))
+        r = TestDb.Rows("Select SampleNo, XBar, SampleRange, LCLx, UCLx, Cp, Cpk from JobSample where PartParaCode = 'PC1' order by SampleNo")
         Assert.Equal(7, r.Count)
         ' Sample 5: X-bar 10.2, range 0.2; X-double-bar (10+10.05+...+10.2)/5 = 10.1, R-bar 0.2,
         ' limits 10.1 -/+ 0.577 * 0.2.

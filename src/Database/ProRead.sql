@@ -527,8 +527,10 @@ CREATE TABLE StatsConstants (
 );
 
 -- Published control-chart constants for subgroups of 2 to 25 (the median chart's A2 is
--- published for 2 to 10).
+-- published for 2 to 10). Size 1 holds the individuals chart's moving-range constants (those of
+-- a subgroup of two).
 INSERT INTO StatsConstants (SampleSize, A2, A3, B3, B4, D2, D3, D4, C4, E2, A2Median) VALUES
+    (1, NULL, NULL, NULL, NULL, 1.128, 0, 3.267, NULL, 2.660, NULL),
     (2, 1.880, 2.659, 0, 3.267, 1.128, 0, 3.267, 0.7979, 2.660, 1.880),
     (3, 1.023, 1.954, 0, 2.568, 1.693, 0, 2.574, 0.8862, 1.772, 1.187),
     (4, 0.729, 1.628, 0, 2.266, 2.059, 0, 2.282, 0.9213, 1.457, 0.796),
