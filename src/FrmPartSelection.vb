@@ -231,19 +231,7 @@ ErrHandler:
                 Next L_i_Count
             End If
 
-            If lcl_i_Count = 0 Then
-                chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Unchecked
-                cmdOk.Enabled = False
-            ElseIf lcl_i_Count = grdPart.RowCount Then
-                chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Checked
-                cmdOk.Enabled = True
-            ElseIf lcl_i_Count < grdPart.RowCount Then
-                ' With only some rows ticked, the box is unticked without letting its handler
-                ' clear those rows.
-                If chkSelectAllPart.CheckState <> System.Windows.Forms.CheckState.Unchecked Then b_lclChkRemSelectAll = True
-                chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Unchecked
-                cmdOk.Enabled = True
-            End If
+            ShowTickCount(lcl_i_Count)
         ElseIf (g_MirabexPFocus Or g_Telrevex Or g_OPCServer Or g_WhirlPool) And eventArgs.lCol = 7 Then
             ReDim s_lclJobSerialNo(grdPart.RowCount - 1)
             For L_i_Count = 1 To grdPart.RowCount
@@ -252,19 +240,7 @@ ErrHandler:
                     lcl_i_Count = lcl_i_Count + 1
                 End If
             Next L_i_Count
-            ' Same rule as for the part grid: nothing ticked disables OK, all ticked ticks the box,
-            ' and some ticked unticks it under b_lclChkRemSelectAll.
-            If lcl_i_Count = 0 Then
-                chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Unchecked
-                cmdOk.Enabled = False
-            ElseIf lcl_i_Count = grdPart.RowCount Then
-                chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Checked
-                cmdOk.Enabled = True
-            ElseIf lcl_i_Count < grdPart.RowCount Then
-                If chkSelectAllPart.CheckState <> System.Windows.Forms.CheckState.Unchecked Then b_lclChkRemSelectAll = True
-                chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Unchecked
-                cmdOk.Enabled = True
-            End If
+            ShowTickCount(lcl_i_Count)
         End If
         g_PartCode = lcl_s_PartCode
 
@@ -272,6 +248,25 @@ ErrHandler:
 
 AfterCommitEdit_Err:
         DisplayError(Err.Number, Err.Description, "", "")
+    End Sub
+
+    ''' <summary>
+    ''' The same rule for the part grid and the job grid: nothing ticked disables OK, all ticked
+    ''' ticks the select-all box, and some ticked unticks it without letting its handler clear
+    ''' those rows.
+    ''' </summary>
+    Private Sub ShowTickCount(ByVal lcl_i_Count As Short)
+        If lcl_i_Count = 0 Then
+            chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Unchecked
+            cmdOk.Enabled = False
+        ElseIf lcl_i_Count = grdPart.RowCount Then
+            chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Checked
+            cmdOk.Enabled = True
+        ElseIf lcl_i_Count < grdPart.RowCount Then
+            If chkSelectAllPart.CheckState <> System.Windows.Forms.CheckState.Unchecked Then b_lclChkRemSelectAll = True
+            chkSelectAllPart.CheckState = System.Windows.Forms.CheckState.Unchecked
+            cmdOk.Enabled = True
+        End If
     End Sub
 
 
