@@ -13,9 +13,8 @@ Public Class OpcServerTests
         TestDb.Exec("insert into JobReading (JobSerialNo, PartParaCode, SampleNo, ReadingSerialNo, Reading, JobStartDate, JobStartTime, ReadingDate, ReadingTime) values (1, 'PC2', 1, 1, 10.1, ?, '08:00:00 AM', ?, '09:00:00 AM')", Today, Today)
         Dim s_Values As String = Path.GetTempFileName()
         File.WriteAllText(s_Values, "{""Para 1"": 10.123, ""Para 2"": 9.876}")
-        Dim p As Process = Process.Start(New ProcessStartInfo("python3", String.Format("""{0}"" --values ""{1}"" --port 8191", Path.Combine(TestDb.Repo, "stubs", "opcserver.py"), s_Values)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim p As Process = TestDb.StartOpc(s_Values, 8191)
         Try
-            p.StandardOutput.ReadLine()
             TestDb.Exec("update Machine set OPCServerUrl = 'http://127.0.0.1:8191/OPCXMLDA'")
             Using f As New frmReadingData
                 f.s_lclJobSerialNo = {"1"}

@@ -36,9 +36,8 @@ Public Class SamplePipelineTests
     Friend Shared Sub WithScreen(ByVal a_Test As Action(Of frmReadingData, Action(Of Double)), ParamArray s_Items() As String)
         If s_Items.Length = 0 Then s_Items = {"Para 1"}
         Dim s_Values As String = Path.GetTempFileName()
-        Dim p As Process = Process.Start(New ProcessStartInfo("python3", String.Format("""{0}"" --values ""{1}"" --port {2}", Path.Combine(TestDb.Repo, "stubs", "opcserver.py"), s_Values, Port)) With {.UseShellExecute = False, .RedirectStandardError = True})
+        Dim p As Process = TestDb.StartOpc(s_Values, Port)
         Try
-            Threading.Thread.Sleep(1000)
             Using f As New frmReadingData
                 f.s_lclJobSerialNo = {"1"}
                 TestDb.Open(f)

@@ -104,6 +104,13 @@ Public Module TestDb
         If f.tmrSFrequency.Enabled Then Fire(f, "tmrSFrequency_Tick")
     End Sub
 
+    ''' <summary>Starts the OPC stand-in on i_Port, serving the values of the JSON file s_Values, and waits until it listens.</summary>
+    Friend Function StartOpc(ByVal s_Values As String, ByVal i_Port As Integer) As Process
+        Dim p As Process = Process.Start(New ProcessStartInfo("python3", String.Format("""{0}"" --values ""{1}"" --port {2}", Path.Combine(Repo, "stubs", "opcserver.py"), s_Values, i_Port)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        p.StandardOutput.ReadLine()
+        Return p
+    End Function
+
     Public Sub Exec(ByVal s_Sql As String, ParamArray o_Values() As Object)
         Using c As New OdbcCommand(s_Sql, ModCommon.Cnn)
             For Each o In o_Values
