@@ -39,6 +39,7 @@ Partial Friend Class ClsTrendAnalysis
             i_lclNoOfTrends = 2       'Set 2 as Minimum No of Trends
 
             RaisingTrendSetting = b_lclSettingNotDone
+            s_lclActiveForm = ""
             Exit Function
         End If
 
@@ -236,14 +237,15 @@ ERR_RaisingTrendSetting:
             d_lclPrevRange = DsJobSample.Tables.Item(0).Rows(0).Item("SampleRange")
         End If
         ' i_JobSampleCnt is 0 when no previous sample exists, so callers should check it before
-        ' trusting the previous mean and range. If an error is raised earlier, this line is
-        ' skipped and the count keeps its old value.
+        ' trusting the previous mean and range. If an error is raised earlier, the error handler
+        ' sets the count to 0 instead.
         i_JobSampleCnt = DsJobSample.Tables.Item(0).Rows.Count
         Exit Sub
 ' Errors are shown through DisplayError and not raised, so the caller cannot tell a failed query
 ' from a missing sample.
 ERR_PreviousMeanRange:
         Call DisplayError(Err.Number, Err.Description, "", "")
+        i_JobSampleCnt = 0
         Exit Sub
 
     End Sub
