@@ -176,6 +176,7 @@ Partial Friend Class ClsTrendAnalysis
             If My.Application.OpenForms.Item(lngCounter).Name = s_lclActiveForm And Not s_lclActiveForm = "" Then
                 i_lclTrendsRuns = 0
                 i_lclTrendsRunsDown = 0
+                i_lclTrendsRunsRange = 0
                 i_lclTrendsDownRange = 0
                 i_lclGreaterThanMean = 0
                 i_lclLessThanMean = 0
