@@ -75,7 +75,7 @@ Partial Friend Class frmReadingData
         strSQL = strSQL & " " & IIf(g_SellanexCommonFile Or g_Telrevex, ChangeDateFormat(SampleDateString), ChangeDateFormat(Now.Date)) & ","
         strSQL = strSQL & " '" & IIf(g_SellanexCommonFile Or g_Telrevex, SampleTimeString, Replace(VB6.Format(TimeOfDay, "HH:MM:SS AM/PM"), ".", ":")) & "',"
         strSQL = strSQL & " 'V'," & ReplaceCommaByDecimal(d_lclCurrentStdDev) & " , " & "'" & s_lclSetFault & "','" & s_lclDisposalActionTakenInd & "', "
-        strSQL = strSQL & " '" & s_lclMachineNo & "','" & "ADMIN" & "','" & "N" & "'"
+        strSQL = strSQL & " '" & Replace(s_lclMachineNo, "'", "''") & "','" & "ADMIN" & "','" & "N" & "'"
         ' The screen holds no die code or supervisor, so Solbetix's two columns get none.
         If g_IsSolbetix = True Then strSQL = strSQL & ", Null, Null"
         strSQL = strSQL & ")"
@@ -259,9 +259,9 @@ DISPLY:
             strSQL = strSQL + strTemp
         End If
 
-        strSQL1 = " where partno = '" & s_lclPartcode & "' and " & " processcode = '" & s_lclProcessCode & "'"
+        strSQL1 = " where partno = '" & Replace(s_lclPartcode, "'", "''") & "' and " & " processcode = '" & s_lclProcessCode & "'"
         strSQL1 = strSQL1 & "  and  PartParaCode = '" & s_lclParameterCode & "' and " & " workorderno = '" & s_lclWorkOrderNumber & "'"
-        strSQL1 = strSQL1 & "  and  batchno = '" & s_lclBatchNo & "' and  MachineNo = '" & s_lclMachineNo & "'"
+        strSQL1 = strSQL1 & "  and  batchno = '" & Replace(s_lclBatchNo, "'", "''") & "' and  MachineNo = '" & Replace(s_lclMachineNo, "'", "''") & "'"
         strSQL1 = strSQL1 & " and JobSerialNo = " & l_lclJobSerialNumber & ""
         strSQL = strSQL & strSQL1
         ExecuteNonQueryForDML(strSQL)
