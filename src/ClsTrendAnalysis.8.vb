@@ -88,7 +88,7 @@ Partial Friend Class ClsTrendAnalysis
                 Else
                     ' A flat or falling reading breaks the up run when down tracking is off for
                     ' that level.
-                    If d_lclXMean <= d_lclPrevMean And s_lclTrendsDownMean = "N" Or d_lclXMean < d_lclPrevMean And s_lclTrendsDownMeanLevel2 = "N" Then
+                    If d_lclXMean <= d_lclPrevMean And s_lclTrendsDownMean = "N" Or d_lclXMean <= d_lclPrevMean And s_lclTrendsDownMeanLevel2 = "N" Then
                         i_lclTrendsRuns = 0
                     End If
                 End If

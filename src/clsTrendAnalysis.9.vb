@@ -89,7 +89,7 @@ Partial Friend Class ClsTrendAnalysis
                     i_lclTrendsDownRange = i_lclTrendsDownRange + 1
                     i_lclTrendsRunsRange = 0
                 End If
-            ElseIf (d_lclRange <= d_lclPrevRange And s_lclTrendsDownRange = "N") Or (d_lclRange < d_lclPrevRange And s_lclTrendsDownRangeLevel2 = "N") Then
+            ElseIf (d_lclRange <= d_lclPrevRange And s_lclTrendsDownRange = "N") Or (d_lclRange <= d_lclPrevRange And s_lclTrendsDownRangeLevel2 = "N") Then
                 i_lclTrendsRunsRange = 0
             End If
             ' A rise clears the down counter when either up flag is "N".
