@@ -264,6 +264,7 @@ Public Class ClsCalculateControlLimitCpk
 
         Exit Sub
 L0:
+        If Not reader Is Nothing AndAlso Not reader.IsClosed Then reader.Close()
         DisplayError(Err.Number, Err.Description, "", "")
     End Sub
     ''' <summary>
@@ -344,7 +345,7 @@ L0:
             s_lclSQLstr = s_lclSQLstr & " And Year(SampleDate) = Year('" & s_lclDateSelect & "')"
             s_lclSQLstr = s_lclSQLstr & " order by SampleNo"
             ds_lclRetValue = DataSetReturn(s_lclSQLstr)
-            If ds_lclRetValue.Tables(0).Rows.Count > 0 Then
+            If ds_lclRetValue.Tables(0).Rows.Count > 0 AndAlso Not IsDBNull(ds_lclRetValue.Tables(0).Rows(0).Item("SampleNo")) Then
                 l_lclFromSampleNo = ds_lclRetValue.Tables(0).Rows(0).Item("SampleNo").ToString()
                 Exit Do
             End If
@@ -413,8 +414,8 @@ L0:
         s_lclUpdateSQLstr = "Update ControlLimitsRevision set "
         ' The values come from the fields set by CalculateCpkValue and CalculatePpkValue, so those
         ' must run first. The row updated is the revision that starts at l_FromSampleNo.
-        s_lclUpdateSQLstr = s_lclUpdateSQLstr & " Cp = " & d_lclCpValue & ", Cpk = " & d_lclCpkValue & ","
-        s_lclUpdateSQLstr = s_lclUpdateSQLstr & " Pp = " & d_lclPpValue & ", Ppk = " & d_lclPpkValue & ""
+        s_lclUpdateSQLstr = s_lclUpdateSQLstr & " Cp = " & ReplaceCommaByDecimal(d_lclCpValue) & ", Cpk = " & ReplaceCommaByDecimal(d_lclCpkValue) & ","
+        s_lclUpdateSQLstr = s_lclUpdateSQLstr & " Pp = " & ReplaceCommaByDecimal(d_lclPpValue) & ", Ppk = " & ReplaceCommaByDecimal(d_lclPpkValue) & ""
 
         s_lclUpdateSQLstr = s_lclUpdateSQLstr & " Where FromSample = " & l_FromSampleNo & ""
         s_lclUpdateSQLstr = s_lclUpdateSQLstr & " And JobSerialNo = " & l_JobSerialNo & ""
@@ -665,6 +666,7 @@ L0:
 
         Exit Sub
 L0:
+        If Not reader Is Nothing AndAlso Not reader.IsClosed Then reader.Close()
         DisplayError(Err.Number, Err.Description, "", "")
     End Sub
     'Calculates Cpk for last sample no
@@ -862,6 +864,8 @@ L0:
                 If d_StandardDeviation <> 0 Then
                     d_lclLastPpValue = (d_lclUSL - d_lclLSL) / (6 * d_StandardDeviation)
                     d_lclLastPpValue = FormatNumber(d_lclLastPpValue, i_lclPrecisionInd, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
+                Else
+                    d_lclLastPpValue = 0.0#
                 End If
             Else
                 d_lclLastPpValue = 0.0#
@@ -928,6 +932,8 @@ L0:
                 If d_StandardDeviation <> 0 Then
                     d_lclPpValue = (d_lclUSL - d_lclLSL) / (6 * d_StandardDeviation)
                     d_lclPpValue = FormatNumber(d_lclPpValue, i_lclPrecisionInd, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
+                Else
+                    d_lclPpValue = 0.0#
                 End If
             Else
                 d_lclPpValue = 0.0#
@@ -1047,13 +1053,13 @@ L0:
                 If s_lclMonthYearStart <> s_lclMonthYearEnd Then
                     s_lclMonthYearStart = s_lclMonthYearStart
                     s_lclSQLStr = s_lclSQLStr & " And SampleDate >= " & ChangeDateFormat(s_lclMonthYearStart) & ""
-                    ' Past data stops before the end month's date. Current data instead compares
-                    ' the month and the year of SampleDate separately against the end month.
+                    ' Past data stops before the end month's date. Current data instead runs
+                    ' through the last day of the end month.
                     If b_ForCurrentData = False Then
                         s_lclSQLStr = s_lclSQLStr & " And SampleDate < " & ChangeDateFormat(s_lclMonthYearEnd) & " "
                     Else
-                        s_lclSQLStr = s_lclSQLStr & " And  Month(SampleDate) <= " & Month(s_lclMonthYearEnd) & " "
-                        s_lclSQLStr = s_lclSQLStr & " And  Year(SampleDate) <= " & Year(s_lclMonthYearEnd) & " "
+                        s_lclSQLStr = s_lclSQLStr & " And (Year(SampleDate) < " & Year(s_lclMonthYearEnd) & " Or (Year(SampleDate) = " & Year(s_lclMonthYearEnd) & " "
+                        s_lclSQLStr = s_lclSQLStr & " And  Month(SampleDate) <= " & Month(s_lclMonthYearEnd) & ")) "
                     End If
                 End If
             End If
@@ -1100,6 +1106,7 @@ L0:
         Dim i_lclCounter As Integer
         Dim ds_lclStdDeviation As New DataSet
         Dim d_lclGroupOFReading() As Double
+        Dim i_lclValidCount As Integer = 0
         s_lclStdDeviationSQLStr = ""
         i_lclCounter = 0
 
@@ -1120,11 +1127,12 @@ L0:
         If ds_lclStdDeviation.Tables(0).Rows.Count > 0 Then
             For i_lclCounter = 0 To ds_lclStdDeviation.Tables(0).Rows.Count - 1
                 If Not IsDBNull(ds_lclStdDeviation.Tables(0).Rows(i_lclCounter).Item("Reading")) Then
-                    d_lclGroupOFReading(i_lclCounter) = ds_lclStdDeviation.Tables(0).Rows(i_lclCounter).Item("Reading")
+                    d_lclGroupOFReading(i_lclValidCount) = ds_lclStdDeviation.Tables(0).Rows(i_lclCounter).Item("Reading")
+                    i_lclValidCount = i_lclValidCount + 1
                 End If
             Next
         End If
-        StdDeviationForLastSampleNo = cPQMS.StandardDeviation(d_lclGroupOFReading, ds_lclStdDeviation.Tables(0).Rows.Count)
+        StdDeviationForLastSampleNo = cPQMS.StandardDeviation(d_lclGroupOFReading, i_lclValidCount)
         ds_lclStdDeviation.Clear()
         Exit Function
 

@@ -414,6 +414,7 @@ lclErr:
         Dim d_lclAryRDR() As Double
         Dim rsSampleReading As DataSet
         Dim i_lclCount As Integer = 0
+        Dim i_lclValidCount As Integer = 0
 
         s_lclSql = " Select JR.Reading, JR.ReadingSerialNo" & _
                                         " from JobReading JR, " & _
@@ -426,20 +427,21 @@ lclErr:
 
         rsSampleReading = DataSetReturn(s_lclSql)
 
-        ' The array is sized to row count + 1, while only the row count is passed on, so the extra
-        ' slot lies outside the count. NULL readings stay 0 in their slots.
+        ' The array is sized to row count + 1. Only the non-NULL readings are packed into it and
+        ' counted, so the slots after them lie outside the count.
         ReDim Preserve d_lclAryRDR(rsSampleReading.Tables(0).Rows.Count)
         If rsSampleReading.Tables(0).Rows.Count > 0 Then
             For i_lclCount = 0 To rsSampleReading.Tables(0).Rows.Count - 1
                 ' Rows are ordered by sample and then reading serial, and the filter matches the
                 ' sample window used for the sums.
                 If Not IsDBNull(rsSampleReading.Tables(0).Rows(i_lclCount).Item("Reading")) Then
-                    d_lclAryRDR(i_lclCount) = CDbl((rsSampleReading.Tables(0).Rows(i_lclCount).Item("Reading")).ToString)
+                    d_lclAryRDR(i_lclValidCount) = CDbl((rsSampleReading.Tables(0).Rows(i_lclCount).Item("Reading")).ToString)
+                    i_lclValidCount = i_lclValidCount + 1
                 End If
             Next i_lclCount
         End If
 
-        StdDeviationForLastSampleNo = cPQMS.StandardDeviation(d_lclAryRDR, rsSampleReading.Tables(0).Rows.Count)
+        StdDeviationForLastSampleNo = cPQMS.StandardDeviation(d_lclAryRDR, i_lclValidCount)
 
         rsSampleReading.Dispose()
 

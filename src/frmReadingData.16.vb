@@ -39,6 +39,7 @@ Partial Friend Class frmReadingData
 
         Dim l_lclGridRow, index_chkReadingData As Integer
         Dim l_lclSumOfDelSample As Long
+        Dim i_lclValidReadings As Integer = 0
         index_chkReadingData = 0
         l_lclGridRow = 0
         l_lclReCalculateAfterSamples = 0
@@ -153,11 +154,12 @@ Partial Friend Class frmReadingData
                 If rsDelReadings.Tables(0).Rows.Count > 0 Then
                     For index_chkReadingData = 0 To rsDelReadings.Tables(0).Rows.Count - 1
                         If IsDBNull(rsDelReadings.Tables(0).Rows(index_chkReadingData).Item("Reading")) = False Then
-                            d_lclDelSamples(i_lclSampleSize + index_chkReadingData) = rsDelReadings.Tables(0).Rows(index_chkReadingData).Item("Reading")
+                            d_lclDelSamples(i_lclSampleSize + i_lclValidReadings) = rsDelReadings.Tables(0).Rows(index_chkReadingData).Item("Reading")
+                            i_lclValidReadings = i_lclValidReadings + 1
                         End If
                     Next
                 End If
-                d_lclStandardDeviation = cPQMS.StandardDeviation(d_lclDelSamples, rsDelReadings.Tables(0).Rows.Count + i_lclSampleSize)
+                d_lclStandardDeviation = cPQMS.StandardDeviation(d_lclDelSamples, i_lclValidReadings + i_lclSampleSize)
                 l_lclSumOfDelSample = rsDelReadings.Tables(0).Rows.Count + (i_lclSampleSize)
                 rsDelReadings.Clear()
             End If
