@@ -17,6 +17,7 @@ Friend Class clsCommon
        Private i_lclCount1 As Short
        Private i_lclCount2 As Short
        Private b_lclModify As Boolean
+       Private b_lclTextField As Boolean
 
        Private Declare Function GetThreadLocale Lib "kernel32" () As Integer
        Private Declare Function GetUserDefaultLCID Lib "kernel32" () As Short
@@ -152,6 +153,7 @@ ErrHandler:
            Exit Function
 ErrPart:
            Call DisplayError(Err.Number, Err.Description)
+           DeleteOk = False
        End Function
 
        Public Function DeleteOkArray(ByRef strarrlFields() As String, ByRef strFieldVal() As String, ByRef strarryTableName() As String) As Boolean
@@ -181,6 +183,7 @@ ErrPart:
            Exit Function
 ErrPart:
            Call DisplayError(Err.Number, Err.Description)
+           DeleteOkArray = False
        End Function
 
        Public Function WODeleteOkArray(ByRef strarrlFields() As String, ByRef strFieldVal() As String, ByRef strarryTableName() As String) As Boolean
@@ -210,6 +213,7 @@ ErrPart:
            Exit Function
 ErrPart:
            Call DisplayError(Err.Number, Err.Description)
+           WODeleteOkArray = False
        End Function
 
        Public Function CheckDuplicateRecord(ByRef strTablename As Object, ByRef strarrFields() As String, ByRef strarrFieldValues() As String) As Short
@@ -361,6 +365,7 @@ ExitPart:
            Exit Sub
 ErrPart:
            Call DisplayError(Err.Number, Err.Description)
+           i_lclDuplicateRecord = 3
        End Sub
 
        Private Sub RDBMSGetFieldType(ByRef strlTableName As String, ByRef strFieldName As String)
@@ -380,6 +385,7 @@ ErrPart:
            s_fieldName = ""
            s_lclFieldPreFix = ""
            s_lclFieldPostFix = ""
+           b_lclTextField = False
 
            s_sql = "select * from " & strlTableName
            rsFields = DataSetReturn(s_sql)
@@ -390,6 +396,7 @@ ErrPart:
                    s_dbFieldValue = rsFields.Tables(0).Columns(s_fieldName).DataType.Name
                    Select Case UCase(s_dbFieldValue)
                        Case "STRING"
+                           b_lclTextField = True
                            s_lclFieldPostFix = "'"
                            s_lclFieldPreFix = "'"
                            Exit Sub
@@ -427,10 +434,13 @@ ErrPart:
            Db = DAODBEngine_definst.OpenDatabase(My.Application.Info.DirectoryPath & "\Data\proqms.mdb")
            strSql = "Delete * from " & strTablename
            Db.Execute(strSql)
+           Db.Close()
+           Db = Nothing
 
            Exit Sub
 ErrPart:
            Call DisplayError(Err.Number, Err.Description)
+           If Not Db Is Nothing Then Db.Close()
        End Sub
 
        Public Function GetDateVal(ByRef lclDateVal As String) As String
@@ -508,7 +518,7 @@ ErrPart:
                    s_lclFieldName = strarrlFields(i_lclCount1)
                    Call RDBMSGetFieldType(s_lclTableName, s_lclFieldName)
 
-                   If IsDate(Trim(strarrlFieldValues(i_lclCount1))) = True Then
+                   If IsDate(Trim(strarrlFieldValues(i_lclCount1))) = True And b_lclTextField = False Then
                        strSql = strSql & ChangeDateFormat(Trim(strarrlFieldValues(i_lclCount1)))
                    Else
                        strSql = strSql & s_lclFieldPreFix
@@ -562,6 +572,7 @@ ErrPart:
            End If
            rsFields.Open(strSql, db, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockUnspecified)
            If rsFields.BOF Then
+               rsFields.Close()
                Exit Sub
            End If
            If Not rsFields.BOF Then
@@ -586,6 +597,7 @@ ErrPart:
                    combo.Text = CStr(rsFields.Fields(0).Value)
                End If
            End If
+           rsFields.Close()
            rsFields = Nothing
            Exit Sub
 ErrPart:
@@ -656,7 +668,7 @@ ErrPart:
            End If
 
            If i_Len > Precision Then
-               Return CStr(Math.Round(CDbl(strDecval), Precision))
+               Return Math.Round(CDbl(strDecval), Precision).ToString("F" & Precision)
            ElseIf i_Len = 0 Then
                Return strDecval & "." & New String("0"c, Precision)
            Else
@@ -887,6 +899,7 @@ ErrPart:
            Exit Function
 ErrPart:
            Call DisplayError(Err.Number, Err.Description)
+           ChkReferenceforDelete = False
 
        End Function
 
@@ -1481,8 +1494,8 @@ ErrPart:
            s_sql = " Insert into ControlLimitsRevision (Month,Year,JobSerialNo,PartParacode,LCLXBar,UCLXBar,XDBar,"
            s_sql = s_sql & " LCLR,UCLR,RBar,FromSample)"
            s_sql = s_sql & " Values ('" & g_MonthForcalCulation & "','" & g_YearForcalCulation & "'," & l_JobSerialNo & ","
-           s_sql = s_sql & " '" & Replace(s_PartParacode, "'", "''") & "'," & d_LCLXBar & "," & d_UCLXBar & "," & d_XDBar & "," & d_LCLR & ","
-           s_sql = s_sql & " " & d_UCLR & "," & d_RBar & "," & l_FromSample & ""
+           s_sql = s_sql & " '" & Replace(s_PartParacode, "'", "''") & "'," & ReplaceCommaByDecimal(d_LCLXBar) & "," & ReplaceCommaByDecimal(d_UCLXBar) & "," & ReplaceCommaByDecimal(d_XDBar) & "," & ReplaceCommaByDecimal(d_LCLR) & ","
+           s_sql = s_sql & " " & ReplaceCommaByDecimal(d_UCLR) & "," & ReplaceCommaByDecimal(d_RBar) & "," & l_FromSample & ""
            s_sql = s_sql & " )"
 
            ExecuteNonQueryForDML(s_sql)

@@ -403,7 +403,7 @@ ErrHandler:
 		End If
 		
 		If i_lclNoOfDec > Precision Then
-			DecToString = CStr(System.Math.Round(CDbl(s_lclDecVal), Precision))
+			DecToString = System.Math.Round(CDbl(s_lclDecVal), Precision).ToString("F" & Precision)
 			Exit Function
 		ElseIf i_lclNoOfDec = 0 Then 
 			DecToString = s_lclDecVal & g_DecimalSep & New String("0"c, Precision)

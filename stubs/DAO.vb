@@ -1,5 +1,5 @@
 ' Stand-in for DAO (Data Access Objects, the Jet database engine's COM library, which Mono lacks):
-' DBEngine.OpenDatabase and Database.Execute, done through System.Data.Odbc with the Access driver
+' DBEngine.OpenDatabase, Database.Execute and Close, done through System.Data.Odbc with the Access driver
 ' (the only caller, clsCommon.DeleteFromTempTable, is never reached).
 Imports System.Data.Odbc
 
@@ -26,6 +26,10 @@ Namespace DAO
             Using cmd As New OdbcCommand(Query, m_cn)
                 cmd.ExecuteNonQuery()
             End Using
+        End Sub
+
+        Public Sub Close()
+            m_cn.Close()
         End Sub
     End Class
 
