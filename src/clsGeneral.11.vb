@@ -51,7 +51,7 @@ ErrHandler:
         Dim dsCompany As DataSet
         dsCompany = DataSetReturn("select ConfidenceLevel from company")
         If dsCompany.Tables(0).Rows.Count > 0 Then
-            If IsDBNull((dsCompany.Tables(0).Rows(0)("ConfidenceLevel")).ToString) = False Then
+            If IsDBNull(dsCompany.Tables(0).Rows(0)("ConfidenceLevel")) = False Then
                 d_lclConfidenceLevel = CDbl((dsCompany.Tables(0).Rows(0)("ConfidenceLevel")).ToString)
             End If
         End If
@@ -60,7 +60,7 @@ ErrHandler:
         ds_lclChiSquareTable = DataSetReturn("select ChiSquareVal from ChiSquare where DegreeOfFreedom = " & i_lclDegreeOfFreedom & " and ConfidenceLevel = " & d_lclConfidenceLevel)
 
         If ds_lclChiSquareTable.Tables(0).Rows.Count > 0 Then
-            If IsDBNull((ds_lclChiSquareTable.Tables(0).Rows(0)("ChiSquareVal")).ToString) = False Then
+            If IsDBNull(ds_lclChiSquareTable.Tables(0).Rows(0)("ChiSquareVal")) = False Then
                 d_lclChiSquareTableVal = CDbl((ds_lclChiSquareTable.Tables(0).Rows(0)("ChiSquareVal")).ToString)
             End If
         End If
@@ -124,9 +124,11 @@ ErrHandler:
                 FindStdNormalProbability = 0
             End If
         End If
+        rsStd.Close()
         rsStd = Nothing
         Exit Function
 ErrHandler:
+        If Not rsStd Is Nothing AndAlso rsStd.State = ADODB.ObjectStateEnum.adStateOpen Then rsStd.Close()
         DisplayError(Err.Number, Err.Description, "", "")
     End Function
     Private Function CalculateChiSquare() 'Output parameter is d_lclCalChiSquare <output>. Input parametrs are i_lclNoOfClasses, s_lclarrExpectedFreq and s_lclarrObservedFreq

@@ -23,6 +23,10 @@ Namespace ADODB
         adLockOptimistic = 3
     End Enum
 
+    Public Enum ObjectStateEnum
+        adStateOpen = 1
+    End Enum
+
     Public Class Connection
 
         Private ReadOnly m_Errors As New Errors
