@@ -224,10 +224,14 @@ ErrorHandler:
             d_lclStdDevBoxCox = dArAvg / dD2
         End If
 		
+        If rsD2.State = ObjectStateEnum.adStateOpen Then rsD2.Close()
         rsD2 = Nothing
 		
 		Exit Function
 ErrorHandler: 
         Call DisplayError(Err.Number, Err.Description, "", "")
+        If Not rsD2 Is Nothing Then
+            If rsD2.State = ObjectStateEnum.adStateOpen Then rsD2.Close()
+        End If
     End Function
 End Class
