@@ -250,9 +250,9 @@ ErrorHandler:
 
             For i = 0 To l_lclNoOfReadings - 1
 
-                ' A zero probability is stored as 0 instead of taking Log(0).
+                ' A zero probability is stored as negative infinity, the value of Log(0).
                 If d_stdNormal_Sort(i) = 0 Then
-                    d_logOfZ(i) = 0
+                    d_logOfZ(i) = Double.NegativeInfinity
                 Else
                     d_logOfZ(i) = FormatNumber(Math.Log(d_stdNormal_Sort(i)), 13)
                 End If
