@@ -179,6 +179,7 @@ ErrHandler:
         rs = db.Execute(s_SqlStatement)
 
         If rs.EOF = False Then EventRemarks = rs.Fields("Remarks").Value
+        rs.Close()
         rs = Nothing
         Exit Function
 ErrHandler:
@@ -224,9 +225,12 @@ ErrHandler:
 
         Loop
         MachineEventRemarks = VB6.CopyArray(s_EventRem)
+        rs.Close()
         rs = Nothing
         Exit Function
 ErrHandler:
+        If Not rs Is Nothing AndAlso rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
+        rs = Nothing
         Call DisplayError(Err.Number, Err.Description, "", "")
     End Function
 
