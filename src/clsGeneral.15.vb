@@ -364,11 +364,12 @@ lclErr:
             d_lclXbar = d_XDoubleBarSum / i_SampleCount
 
             If s_lclOneSidedInd = "B" Then
-                ' On a two-sided spec with zero sigma, Pp is not reset and keeps whatever value it
-                ' held before.
+                ' On a two-sided spec with zero sigma, Pp is set to 0.
                 If d_StandardDeviation <> 0 Then
                     d_lclLastPpValue = (d_lclUSL - d_lclLSL) / (6 * d_StandardDeviation)
                     d_lclLastPpValue = FormatNumber(d_lclLastPpValue, i_lclPrecisionInd)
+                Else
+                    d_lclLastPpValue = 0
                 End If
             Else
                 d_lclLastPpValue = 0
