@@ -27,61 +27,61 @@ Partial Friend Class clsGeneral
         ' For a sample size of 1 or less, no constants are read, so the values from an earlier
         ' call, or the zero defaults, stay in place.
         If SampleSize > 1 Then 'get constants for that particular sample size
-            s_lclSQLString = " Select a2,d3,d4,d2,a3,B3,B4,E2,a2median from  statsconstants  where samplesize = " & i_lclSampleSize
+            s_lclSQLString = " Select a2,d3,d4,d2,a3,B3,B4,E2,a2median from  statsconstants  where samplesize = " & SampleSize
             rsAdjustmentFactor = db.Execute(s_lclSQLString)
             ' If no row matches, every constant keeps its previous value rather than being reset.
             If Not rsAdjustmentFactor.BOF Then
                 ' A null or empty constant becomes 0, which puts both limits on the centre line.
                 ' For example, A3 = 0 gives UCL = LCL = X double bar.
-                If IsDBNull(rsAdjustmentFactor.Fields("A2").Value) Or rsAdjustmentFactor.Fields("A2").Value = "" Then
+                If IsDBNull(rsAdjustmentFactor.Fields("A2").Value) OrElse CStr(rsAdjustmentFactor.Fields("A2").Value) = "" Then
                     s_lclA2 = 0
                 Else
                     s_lclA2 = CSng(rsAdjustmentFactor.Fields("A2").Value)
                 End If
 
-                If IsDBNull(rsAdjustmentFactor.Fields("D3").Value) Or rsAdjustmentFactor.Fields("D3").Value = "" Then
+                If IsDBNull(rsAdjustmentFactor.Fields("D3").Value) OrElse CStr(rsAdjustmentFactor.Fields("D3").Value) = "" Then
                     s_lclD3 = 0
                 Else
                     s_lclD3 = CSng(rsAdjustmentFactor.Fields("D3").Value)
                 End If
 
-                If IsDBNull(rsAdjustmentFactor.Fields("D4").Value) Or rsAdjustmentFactor.Fields("D4").Value = "" Then
+                If IsDBNull(rsAdjustmentFactor.Fields("D4").Value) OrElse CStr(rsAdjustmentFactor.Fields("D4").Value) = "" Then
                     s_lclD4 = 0
                 Else
                     s_lclD4 = CSng(rsAdjustmentFactor.Fields("D4").Value)
                 End If
 
-                If IsDBNull(rsAdjustmentFactor.Fields("D2").Value) Or rsAdjustmentFactor.Fields("D2").Value = "" Then
+                If IsDBNull(rsAdjustmentFactor.Fields("D2").Value) OrElse CStr(rsAdjustmentFactor.Fields("D2").Value) = "" Then
                     s_lclD2 = 0
                 Else
                     s_lclD2 = CSng(rsAdjustmentFactor.Fields("D2").Value)
                 End If
 
-                If IsDBNull(rsAdjustmentFactor.Fields("A3").Value) Or rsAdjustmentFactor.Fields("A3").Value = "" Then
+                If IsDBNull(rsAdjustmentFactor.Fields("A3").Value) OrElse CStr(rsAdjustmentFactor.Fields("A3").Value) = "" Then
                     s_lclA3 = 0
                 Else
                     s_lclA3 = CSng(rsAdjustmentFactor.Fields("A3").Value)
                 End If
 
-                If IsDBNull(rsAdjustmentFactor.Fields("B3").Value) Or rsAdjustmentFactor.Fields("B3").Value = "" Then
+                If IsDBNull(rsAdjustmentFactor.Fields("B3").Value) OrElse CStr(rsAdjustmentFactor.Fields("B3").Value) = "" Then
                     s_lclB3 = 0
                 Else
                     s_lclB3 = CSng(rsAdjustmentFactor.Fields("B3").Value)
                 End If
 
-                If IsDBNull(rsAdjustmentFactor.Fields("B4").Value) Or rsAdjustmentFactor.Fields("B4").Value = "" Then
+                If IsDBNull(rsAdjustmentFactor.Fields("B4").Value) OrElse CStr(rsAdjustmentFactor.Fields("B4").Value) = "" Then
                     s_lclB4 = 0
                 Else
                     s_lclB4 = CSng(rsAdjustmentFactor.Fields("B4").Value)
                 End If
 
-                If IsDBNull(rsAdjustmentFactor.Fields("E2").Value) Or rsAdjustmentFactor.Fields("E2").Value = "" Then
+                If IsDBNull(rsAdjustmentFactor.Fields("E2").Value) OrElse CStr(rsAdjustmentFactor.Fields("E2").Value) = "" Then
                     s_lclE2 = 0
                 Else
                     s_lclE2 = CSng(rsAdjustmentFactor.Fields("E2").Value)
                 End If
 
-                If IsDBNull(rsAdjustmentFactor.Fields("a2median").Value) Or rsAdjustmentFactor.Fields("a2median").Value = "" Then
+                If IsDBNull(rsAdjustmentFactor.Fields("a2median").Value) OrElse CStr(rsAdjustmentFactor.Fields("a2median").Value) = "" Then
                     s_lclA2Median = 0
                 Else
                     s_lclA2Median = CSng(rsAdjustmentFactor.Fields("a2median").Value)
@@ -89,6 +89,7 @@ Partial Friend Class clsGeneral
             End If
         End If
 
+        If rsAdjustmentFactor.State = ADODB.ObjectStateEnum.adStateOpen Then rsAdjustmentFactor.Close()
         rsAdjustmentFactor = Nothing
         Exit Sub
 
@@ -96,6 +97,9 @@ PROC_ERR:
         ' The error is shown and not raised again, so the caller carries on with whatever values
         ' were set before the failure.
         DisplayError(Err.Number, Err.Description, "", "")
+        If Not rsAdjustmentFactor Is Nothing Then
+            If rsAdjustmentFactor.State = ADODB.ObjectStateEnum.adStateOpen Then rsAdjustmentFactor.Close()
+        End If
 
     End Sub
 
