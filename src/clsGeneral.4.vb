@@ -53,9 +53,9 @@ Partial Friend Class clsGeneral
                         s_SampleSQL = s_SampleSQL & " and " & " to_date('01/01/2002'||sampletime, '" & "dd/mm/yyyy hh:mi:ss pm" & "') >= " & " to_date('01/01/2002'||'" & s_lclTimeStart & "', " & " 'dd/mm/yyyy hh:mi:ss am')) or " & " (sampledate = " & ModCommon.ChangeDateFormat(gblToDates) & " and " & " to_date('01-01-2002'||sampletime, " & " 'dd/mm/yyyy hh:mi:ss pm') <= " & " to_date('01/01/2002'||'" & s_lclTimeEnd & "', " & " 'dd/mm/yyyy hh:mi:ss am')) "
                     Else
                         If gblBackEnd = "DB2" Then
-                            s_SampleSQL = s_SampleSQL & " and " & DB2TimeBulider("sampletime", s_StartTimeStamp)
+                            s_SampleSQL = s_SampleSQL & " and " & DB2TimeBulider("sampletime", s_StartTimeStamp) & ")"
                             s_SampleSQL = s_SampleSQL & " OR (" & "sampledate" & " = " & ModCommon.ChangeDateFormat(gblToDates)
-                            s_SampleSQL = s_SampleSQL & " And " & DB2TimeBulider("sampletime", s_EndTimeStamp)
+                            s_SampleSQL = s_SampleSQL & " And " & DB2TimeBulider("sampletime", s_EndTimeStamp) & ")"
                         Else
                             ' Style 109 is the SQL Server format with month name and AM or PM,
                             ' used on both the column and the bound.
@@ -87,7 +87,7 @@ Partial Friend Class clsGeneral
 		' If RecordCount is not above zero, l_lclSampleNo keeps whatever value it had before this
 		' call.
 		If l_SampleNo_RS.RecordCount > 0 Then
-			If IsDBNull(l_SampleNo_RS.Fields(0).Value) Or l_SampleNo_RS.Fields(0).Value = "" Then
+			If IsDBNull(l_SampleNo_RS.Fields(0).Value) OrElse CStr(l_SampleNo_RS.Fields(0).Value) = "" Then
 				
 				l_lclSampleNo = 0
 			Else
@@ -115,9 +115,9 @@ Partial Friend Class clsGeneral
                         Homogenizedsamples_SQL = Homogenizedsamples_SQL & " and " & " to_date('01/01/2002'||sampletime, '" & "dd/mm/yyyy hh:mi:ss pm" & "') >= " & " to_date('01/01/2002'||'" & s_lclTimeStart & "', " & " 'dd/mm/yyyy hh:mi:ss am')) or " & " (sampledate = " & ModCommon.ChangeDateFormat(gblToDates) & " and " & " to_date('01-01-2002'||sampletime, " & " 'dd/mm/yyyy hh:mi:ss pm') <= " & " to_date('01/01/2002'||'" & s_lclTimeEnd & "', " & " 'dd/mm/yyyy hh:mi:ss am')) "
                     Else
                         If gblBackEnd = "DB2" Then
-                            Homogenizedsamples_SQL = Homogenizedsamples_SQL & " and " & DB2TimeBulider("sampletime", s_StartTimeStamp)
+                            Homogenizedsamples_SQL = Homogenizedsamples_SQL & " and " & DB2TimeBulider("sampletime", s_StartTimeStamp) & ")"
                             Homogenizedsamples_SQL = Homogenizedsamples_SQL & " OR (" & "sampledate" & " = " & ModCommon.ChangeDateFormat(gblToDates)
-                            Homogenizedsamples_SQL = Homogenizedsamples_SQL & " And " & DB2TimeBulider("sampletime", s_EndTimeStamp)
+                            Homogenizedsamples_SQL = Homogenizedsamples_SQL & " And " & DB2TimeBulider("sampletime", s_EndTimeStamp) & ")"
                         Else
                             Homogenizedsamples_SQL = Homogenizedsamples_SQL & " and " & " convert(datetime,sampletime,109) >= " & " convert(datetime,'" & s_lclTimeStart & "',109)) or (sampledate = " & ModCommon.ChangeDateFormat(gblToDates) & " and " & " convert(datetime,sampletime,109) <= " & " convert(datetime,'" & s_lclTimeEnd & "',109))"
                         End If
@@ -147,7 +147,7 @@ Partial Friend Class clsGeneral
 		' If RecordCount is not above zero, i_lclHomogenizedSamples keeps whatever value it had
 		' before this call.
 		If l_HomogenizedSamples_RS.RecordCount > 0 Then
-			If IsDBNull(l_HomogenizedSamples_RS.Fields(0).Value) Or l_HomogenizedSamples_RS.Fields(0).Value = "" Then
+			If IsDBNull(l_HomogenizedSamples_RS.Fields(0).Value) OrElse CStr(l_HomogenizedSamples_RS.Fields(0).Value) = "" Then
 				
 				i_lclHomogenizedSamples = 0
 			Else
@@ -155,6 +155,8 @@ Partial Friend Class clsGeneral
 			End If
 		End If
 		
+		l_SampleNo_RS.Close()
+		l_HomogenizedSamples_RS.Close()
 		l_SampleNo_RS = Nothing
 		l_HomogenizedSamples_RS = Nothing
 		Exit Sub
@@ -162,6 +164,8 @@ Partial Friend Class clsGeneral
 ' Only shows the error; the counts are not reset here.
 ErrHandler: 
 		Call DisplayError(Err.Number, Err.Description, "", "")
+		If Not l_SampleNo_RS Is Nothing AndAlso l_SampleNo_RS.State = ADODB.ObjectStateEnum.adStateOpen Then l_SampleNo_RS.Close()
+		If Not l_HomogenizedSamples_RS Is Nothing AndAlso l_HomogenizedSamples_RS.State = ADODB.ObjectStateEnum.adStateOpen Then l_HomogenizedSamples_RS.Close()
 		
 	End Sub
 End Class
