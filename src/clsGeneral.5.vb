@@ -84,9 +84,9 @@ Partial Friend Class clsGeneral
                                         " 'dd/mm/yyyy hh:mi:ss am')) "
 
                             Case "DB2"
-                                s_lclSQl = s_lclSQl & " and " & DB2TimeBulider("ReadingTime", s_StartTimeStamp)
+                                s_lclSQl = s_lclSQl & " and " & DB2TimeBulider("ReadingTime", s_StartTimeStamp) & ")"
                                 s_lclSQl = s_lclSQl & " OR (JR.ReadingDate = " & ChangeDateFormat(gblToDates)
-                                s_lclSQl = s_lclSQl & " And " & DB2TimeBulider("ReadingTime", s_EndTimeStamp)
+                                s_lclSQl = s_lclSQl & " And " & DB2TimeBulider("ReadingTime", s_EndTimeStamp) & ")"
                             Case Else
                                 ' Both sides are converted with style 109, so the text times are
                                 ' compared as datetimes rather than as strings.
@@ -160,9 +160,9 @@ Partial Friend Class clsGeneral
                                         " 'dd/mm/yyyy hh:mi:ss am')) "
 
                             Case "DB2"
-                                s_lclSQl = s_lclSQl & " and " & DB2TimeBulider("ReadingTime", s_StartTimeStamp)
+                                s_lclSQl = s_lclSQl & " and " & DB2TimeBulider("ReadingTime", s_StartTimeStamp) & ")"
                                 s_lclSQl = s_lclSQl & " OR (JR.ReadingDate = " & ChangeDateFormat(gblToDates)
-                                s_lclSQl = s_lclSQl & " And " & DB2TimeBulider("ReadingTime", s_EndTimeStamp)
+                                s_lclSQl = s_lclSQl & " And " & DB2TimeBulider("ReadingTime", s_EndTimeStamp) & ")"
                             Case Else
                                 s_lclSQl = s_lclSQl & " and  convert(datetime,JR.ReadingTime,109)" & _
                                         " >=  convert(datetime,'" & s_lclTimeStart & "',109))  or" & _
@@ -226,6 +226,7 @@ Partial Friend Class clsGeneral
             d_lclStandardDeviation = cCommon.StandardDeviation(s_lclReading, Rs_lclReading.RecordCount)
         End If
 
+        Rs_lclReading.Close()
         Rs_lclReading = Nothing
 
         Exit Sub
@@ -233,5 +234,8 @@ ErrHand:
         ' The error is only displayed and not raised again, so callers cannot tell that the
         ' deviation was not updated.
         DisplayError(Err.Number, Err.Description, "", "")
+        If Rs_lclReading IsNot Nothing AndAlso (Rs_lclReading.State And ADODB.ObjectStateEnum.adStateOpen) <> 0 Then
+            Rs_lclReading.Close()
+        End If
     End Sub
 End Class
