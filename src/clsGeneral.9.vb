@@ -305,7 +305,7 @@ UpdateErr:
         ' Every column is checked, so if a code occurs twice the last match wins. With no match,
         ' the four values are left unchanged.
         For i = 0 To UBound(v_lclarrParaDetails, 2)
-            If v_lclarrParaDetails(0, i) = s_lclPartParaCode Then
+            If v_lclarrParaDetails(0, i) = PartParaCode Then
                 d_lclCpValue = v_lclarrParaDetails(1, i)
                 d_lclCpkValue = v_lclarrParaDetails(2, i)
                 d_lclPpValue = v_lclarrParaDetails(3, i)
@@ -401,6 +401,7 @@ UpdateErr:
             & "' and historywoqapParameter.workorderdate = " & s_lclDateWorkOrderDate _
             & " and historywoqapParameter.PartParaCode = '" & Replace(Trim(s_lclPartParaCode), "'", "''") & "'"
 
+            rs_lclApParameter.Close()
             rs_lclApParameter = Nothing
             rs_lclApParameter = db.Execute(v_lclSelectCriteria)
             If rs_lclApParameter.RecordCount > 0 Then
@@ -518,10 +519,15 @@ UpdateErr:
             v_lclLCLc = "NA"
         End If
 
+        rs_lclApParameter.Close()
         rs_lclApParameter = Nothing
 
         Exit Sub
 UpdateErr:
+        If Not rs_lclApParameter Is Nothing Then
+            If rs_lclApParameter.State = ADODB.ObjectStateEnum.adStateOpen Then rs_lclApParameter.Close()
+            rs_lclApParameter = Nothing
+        End If
         Call DisplayError(Err.Number, Err.Description, "", "")
     End Sub
 
