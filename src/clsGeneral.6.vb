@@ -56,9 +56,9 @@ Partial Friend Class clsGeneral
                         ' day is compared.
                         s_lclSQL = s_lclSQL & " and  to_date('01/01/2002'||ReadingTime, 'dd/mm/yyyy hh:mi:ss pm') >=  to_date('01/01/2002'||'" & Replace(s_lclTimeStart, "'", "''") & "',  'dd/mm/yyyy hh:mi:ss am')) or  (ReadingDate = " & ChangeDateFormat(gblToDates) & " and  to_date('01-01-2002'||ReadingTime,  'dd/mm/yyyy hh:mi:ss pm') <=  to_date('01/01/2002'||'" & Replace(s_lclTimeEnd, "'", "''") & "',  'dd/mm/yyyy hh:mi:ss am')) "
                     ElseIf gblBackEnd = "DB2" Then
-                        s_lclSQL = s_lclSQL & " and " & DB2TimeBulider("ReadingTime", s_StartTimeStamp)
+                        s_lclSQL = s_lclSQL & " and " & DB2TimeBulider("ReadingTime", s_StartTimeStamp) & ")"
                         s_lclSQL = s_lclSQL & " OR (ReadingDate = " & ChangeDateFormat(gblToDates)
-                        s_lclSQL = s_lclSQL & " And " & DB2TimeBulider("ReadingTime", s_EndTimeStamp)
+                        s_lclSQL = s_lclSQL & " And " & DB2TimeBulider("ReadingTime", s_EndTimeStamp) & ")"
                     Else
                         ' Style 109 is applied to both the column and the bound so both sides are
                         ' parsed the same way.

@@ -515,9 +515,9 @@ ErrHandler:
 					' only.
 					joinCondition = joinCondition & " and  to_date('01/01/2002'||sampletime, 'dd/mm/yyyy hh:mi:ss pm') >=  to_date('01/01/2002'||'" & timeStart & "',  'dd/mm/yyyy hh:mi:ss am')) or  (ReadingDate = " & ChangeDateFormat(datEnd) & " and  to_date('01-01-2002'||sampletime,  'dd/mm/yyyy hh:mi:ss pm') <=  to_date('01/01/2002'||'" & timeEnd & "',  'dd/mm/yyyy hh:mi:ss am')) "
 				ElseIf gblBackEnd = "DB2" Then 
-					joinCondition = joinCondition & " and " & DB2TimeBulider("ReadingTime", dateStr)
+					joinCondition = joinCondition & " and " & DB2TimeBulider("ReadingTime", dateStr) & ")"
 					joinCondition = joinCondition & " OR (ReadingDate = " & ChangeDateFormat(datEnd)
-					joinCondition = joinCondition & " And " & DB2TimeBulider("ReadingTime", dateEnd)
+					joinCondition = joinCondition & " And " & DB2TimeBulider("ReadingTime", dateEnd) & ")"
 				Else
 					' The column and the literal are both converted with style 109, so they
 					' compare as date-times on the same basis.
