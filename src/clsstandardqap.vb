@@ -16,7 +16,7 @@ Friend Class clsStandardQap
 
         On Error GoTo SrvErr
 
-        Dim Rs As Odbc.OdbcDataReader
+        Dim Rs As Odbc.OdbcDataReader = Nothing
         Dim Szsql As String = ""
 
         ' Doubling quotes keeps a value with an apostrophe inside the SQL literal; O'Ring is sent
@@ -33,6 +33,7 @@ Friend Class clsStandardQap
         Exit Property
 SrvErr:
         ModCommon.DisplayError(Err.Number, Err.Description, "", "")
+        If Rs IsNot Nothing AndAlso Not Rs.IsClosed Then Rs.Close()
         Exit Property
 
         End Get
@@ -129,7 +130,7 @@ SrvErr:
         DsRst = ModCommon.DataSetReturn(Szsql)
 
 
-        If Not IsDBNull(DsRst.Tables(0).Rows(0).Item("Description").ToString) Then
+        If DsRst.Tables(0).Rows.Count > 0 AndAlso Not IsDBNull(DsRst.Tables(0).Rows(0).Item("Description").ToString) Then
             GetInstrumentDescription = (DsRst.Tables(0).Rows(0).Item("Description").ToString)
         Else
             GetInstrumentDescription = ""
@@ -225,8 +226,6 @@ SrvErr:
             Rs1 = ModCommon.ExecuteReaderSelect(Szsql)
             PopulateProcess = Rs1
 
-            Rs1.Close()
-
 
         End If
 
@@ -264,8 +263,6 @@ SrvErr:
 
             Rs1 = ModCommon.ExecuteReaderSelect(Szsql)
             PopulatePartPara = Rs1
-
-            Rs1.Close()
 
         End If
 
