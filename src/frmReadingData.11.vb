@@ -200,6 +200,14 @@ PROC_ERR:
 		'*** Generic Procedure Error Handler
 
 		DisplayError(Err.Number, Err.Description, "", "")
+		If Not g_SELLANEXSanand And Not g_MirabexPFocus And Not g_MirabexMySQL And Not g_Telrevex And Not g_WhirlPool Then
+			If Not objExcelApp Is Nothing Then
+				If Not objExcelApp.ActiveWorkbook Is Nothing Then objExcelApp.ActiveWorkbook.Close(0)
+				objExcelApp.Quit()
+				If System.Runtime.InteropServices.Marshal.IsComObject(objExcelApp) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(objExcelApp)
+				objExcelApp = Nothing
+			End If
+		End If
 	End Function
 	
 End Class

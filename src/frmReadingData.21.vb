@@ -418,6 +418,7 @@ err_Renamed:
 		
 err_Renamed: 
 		Call DisplayError(Err.Number, Err.Description)
+		If Not objExcelApp Is Nothing Then objExcelApp.Quit()
 		
 	End Function
 	
