@@ -127,9 +127,9 @@ Partial Friend Class frmReadingData
                         Else
                             'ER 3957
                             TempStr1 = Replace(Trim(s_ReadingData(0)), ".", "/") & " " & Trim(s_ReadingData(1))
-                            ' Builds "0M/DD/YYYY" from a column-1 value laid out as "DD.M.YYYY".
-                            ' Only a single-digit month at position 3 fits this layout.
-                            TempStr1 = "0" + s_ReadingData(0).Substring(3, 1) + "/" + s_ReadingData(0).Substring(0, 2) + "/" + s_ReadingData(0).Substring(5, 4)
+                            ' Builds "MM/DD/YYYY" from a column-1 value laid out as "DD.M.YYYY"
+                            ' or "DD.MM.YYYY". A single-digit month is zero-padded.
+                            TempStr1 = VB.Right("0" + Split(s_ReadingData(0), ".")(1), 2) + "/" + Split(s_ReadingData(0), ".")(0) + "/" + VB.Left(Split(s_ReadingData(0), ".")(2), 4)
                             s_lclCSVFileReadingDate = ChangeDateFormat(TempStr1)
                             ' Date and time are carried together in the date field.
                             ' s_lclCSVFileReadingTime is not assigned on this path.

@@ -157,11 +157,10 @@ Partial Friend Class frmReadingData
                                 s_DBName = Trim(Csv(0))
                                 LinearRecrod = InStr(1, s_DBName, ":")
                                 s_DBName = Format(Replace(Trim(Csv(0)), ".", "/"), "dd/MM/yyyy")
-                                ' Builds a month/day/year string from fixed character positions:
-                                ' "0", the character at index 3, "/", characters 0-1, "/",
-                                ' characters 5-8. For example "12.3.2024" gives "03/12/2024". The
-                                ' layout must be a two-digit day and a single-digit month.
-                                s_DBName = "0" & Csv(0).Substring(3, 1) & "/" & Csv(0).Substring(0, 2) & "/" & Csv(0).Substring(5, 4)
+                                ' Builds "MM/DD/YYYY" from a value laid out as "D.M.YYYY", with day
+                                ' and month of one or two digits. For example "12.3.2024" gives
+                                ' "03/12/2024".
+                                s_DBName = Microsoft.VisualBasic.Right("0" & Split(Csv(0), ".")(1), 2) & "/" & Split(Csv(0), ".")(0) & "/" & Microsoft.VisualBasic.Left(Split(Csv(0), ".")(2), 4)
                                 s_lclCSVFileReadingDate = ModCommon.ChangeDateFormat(s_DBName)
                                 s_lclCSVFileReadingDate = Replace(s_lclCSVFileReadingDate, "'", "") & " " & Trim(Csv(1))
                                 s_lclMirabexInstrumentNo = s_InstrumentNo
