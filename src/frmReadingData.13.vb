@@ -144,7 +144,7 @@ CheckReadingInConfigLimit_Err:
         ' below then appends to that file.
         If s_FSO.FolderExists(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles") = False Then
             s_FSO.CreateFolder(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles")
-            s_FSO.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles\" & s_LogFileName)
+            s_FSO.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles\" & s_LogFileName).Close()
         End If
 
         If oFSO.FileExists(s_Path & s_LogFileName) = True Then

@@ -324,7 +324,7 @@ err_Renamed:
 		' is taken.
 		If oFSO2.FolderExists(s_FolderPath) = False Then
 			oFSO2.CreateFolder(s_FolderPath)
-			oFSO2.CreateTextFile(s_FolderPath & "\" & s_FileName)
+			oFSO2.CreateTextFile(s_FolderPath & "\" & s_FileName).Close()
 		End If
 		If oFSO.FileExists(s_FolderPath & "\" & s_FileName) Then
 			tsOut = oFSO.OpenTextFile(s_FolderPath & "\" & s_FileName, Scripting.IOMode.ForAppending, False, Scripting.Tristate.TristateFalse)

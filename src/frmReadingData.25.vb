@@ -143,15 +143,15 @@ Partial Friend Class frmReadingData
 			FSO.CreateFolder(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime")
 			' Day, month and year are joined without zero padding, so the length of the file name
 			' varies with the date.
-			FSO.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime\" & DateAndTime.Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt")
+			FSO.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime\" & DateAndTime.Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt").Close()
 		Else
 			If FSO.FolderExists(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime") = False Then
 				FSO.CreateFolder(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime")
-				FSO.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime\" & DateAndTime.Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt")
+				FSO.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime\" & DateAndTime.Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt").Close()
 			End If
 		End If
 		If FSO.FileExists(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime\" & DateAndTime.Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt") = False Then
-			FSO.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime\" & DateAndTime.Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt")
+			FSO.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime\" & DateAndTime.Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt").Close()
 		End If
 		
 		l_PHTFileName = DateAndTime.Day(Now.Date) & Month(Now.Date) & Year(Now.Date) & ".txt"

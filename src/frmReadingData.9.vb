@@ -104,17 +104,17 @@ Partial Friend Class frmReadingData
             objProcessTimefs.CreateFolder(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime")
             ' Day and month are not zero-padded, so day 5 of month 3 gives "53" followed by the
             ' four-digit year and ".txt".
-            objProcessTimefs.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime" & "\" & CStr(DateAndTime.Day(Now.Date)) & CStr(Month(Now.Date)) & (CStr(Year(Now.Date)) & ".txt"))
+            objProcessTimefs.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime" & "\" & CStr(DateAndTime.Day(Now.Date)) & CStr(Month(Now.Date)) & (CStr(Year(Now.Date)) & ".txt")).Close()
         Else
             If objProcessTimefs.FolderExists(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime") = False Then
                 objProcessTimefs.CreateFolder(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime")
-                objProcessTimefs.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime" & "\" & CStr(DateAndTime.Day(Now.Date)) & CStr(Month(Now.Date)) & (CStr(Year(Now.Date)) & ".txt"))
+                objProcessTimefs.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime" & "\" & CStr(DateAndTime.Day(Now.Date)) & CStr(Month(Now.Date)) & (CStr(Year(Now.Date)) & ".txt")).Close()
             End If
         End If
 
         ' Covers the case where the folders already existed but today's file does not.
         If objProcessTimefs.FileExists(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime" & "\" & CStr(DateAndTime.Day(Now.Date)) & CStr(Month(Now.Date)) & (CStr(Year(Now.Date)) & ".txt")) = False Then
-            objProcessTimefs.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime" & "\" & CStr(DateAndTime.Day(Now.Date)) & CStr(Month(Now.Date)) & (CStr(Year(Now.Date)) & ".txt"))
+            objProcessTimefs.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ProcessTime" & "\" & CStr(DateAndTime.Day(Now.Date)) & CStr(Month(Now.Date)) & (CStr(Year(Now.Date)) & ".txt")).Close()
         End If
         ' The name is fixed once per run, so a run that passes midnight keeps appending to the
         ' file named at the start.
