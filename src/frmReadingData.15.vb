@@ -148,7 +148,7 @@ Partial Friend Class frmReadingData
             ' decimal point. Example: "12.34567" with precision 3 gives "12.345".
             Sr_lclReading = d_lclReading
             ctr = InStr(1, Sr_lclReading, ".")
-            Sr_lclReading = Mid(Sr_lclReading, 1, (ctr + i_lclPrecisionInd))
+            If ctr > 0 Then Sr_lclReading = Mid(Sr_lclReading, 1, (ctr + i_lclPrecisionInd))
             d_lclReading = Sr_lclReading
         End If
 
@@ -397,7 +397,7 @@ Partial Friend Class frmReadingData
                             End If
                         End If
                         s_lclTimeTest = s_CSVFileReadingTime
-                        ExecuteNonQueryForDML(s_DBVariable)
+                        If g_SellanexCommonFile = True Or g_MirabexPFocus = True Or g_MirabexMySQL = True Or g_Telrevex = True Or g_OPCServer = True Then ExecuteNonQueryForDML(s_DBVariable)
 
                         Dim Logintime As DateTime = Now
                         Dim Logindate As Date
@@ -411,9 +411,9 @@ Partial Friend Class frmReadingData
                         ' Variation is called before the reading is inserted.
                         Call Variation(d_lclReading, d_lclLSL, d_lclUSL, i_lclGridRow)
 
-                        If g_SellanexCommonFile = True Then
+                        If g_SellanexCommonFile = True Or g_MirabexPFocus = True Or g_MirabexMySQL = True Or g_Telrevex = True Or g_OPCServer = True Then
                             s_DBVariable = " Insert into JobReading (Reading, SampleNo, JobSerialNo, PartParaCode,  JobStartDate, JobStartTime, ReadingSerialNo, ReadingDate, ReadingTime,HomogenizationInd,Variation"
-                            If g_HeatTreatment = False Then
+                            If g_HeatTreatment = False And s_lclInstrumentType <> "TXTWABC" And g_OPCServer = False Then
                                 s_DBVariable = s_DBVariable & ",BatchNo"
                             End If
                             If g_ExcelScl = True Then
@@ -427,7 +427,7 @@ Partial Friend Class frmReadingData
                             s_DBVariable = s_DBVariable & _
                             IIf(g_SellanexCommonFile = True And g_HeatTreatment = False, "" & ChangeDateFormat(s_CSVFileReadingDate), ChangeDateFormat(d_lclReadingDate)) & ","
                             s_DBVariable = s_DBVariable & "'" & Replace(s_CSVFileReadingTime, "'", "''") & "'" & "," & "'N'," & ReplaceCommaByDecimal(d_lclVariation)
-                            If g_HeatTreatment = False Then
+                            If g_HeatTreatment = False And s_lclInstrumentType <> "TXTWABC" And g_OPCServer = False Then
                                 s_DBVariable = s_DBVariable & ",'" & Replace(Mid(s_lclCSVBatchNo, 1, 20), "'", "''") & "'"
                             End If
                             If g_ExcelScl Then
@@ -437,7 +437,7 @@ Partial Friend Class frmReadingData
                             End If
                         End If
 
-                        ExecuteNonQueryForDML(s_DBVariable)
+                        If g_SellanexCommonFile = True Or g_MirabexPFocus = True Or g_MirabexMySQL = True Or g_Telrevex = True Or g_OPCServer = True Then ExecuteNonQueryForDML(s_DBVariable)
 
                         Dim Logintime_1 As DateTime = Now
                         Dim Logindate_1 As Date
