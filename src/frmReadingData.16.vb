@@ -173,7 +173,7 @@ Partial Friend Class frmReadingData
             If (g_SellanexCsvFile = True Or g_SellanexEngineCSVFile = True Or g_HeatTreatment = True) Then
                 s_lclRegCalCtrlLimitForAngle = GetSetting("Pro-qms", "Startup", "CalculateControlLimitAngle", "")
                 s_lclRegCalCtrlLimitForTorque = GetSetting("Pro-qms", "Startup", "CalculateControlLimitTorque", "")
-                If Trim(s_lclRegCalCtrlLimit) <> "" Then
+                If Trim(s_lclRegCalCtrlLimitForAngle) <> "" Or Trim(s_lclRegCalCtrlLimitForTorque) <> "" Then
                     d_lclUCL = j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).d_UCLx
                     d_lclLCL = j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).d_LCLx
                     d_lclUCLr = j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).d_UCLr
