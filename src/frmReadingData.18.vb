@@ -153,10 +153,11 @@ ErrHandler:
                 Exit Function
             Else
                 ' The start time is reduced to its time of day and TimeOfDay carries no date
-                ' either, so only clock times are compared. Example: a start of 10:50:00 AM with a
-                ' frequency of 15 gives 11:05:00 AM, and the check turns True from then on.
-                v_lclADDTime = DateAdd(DateInterval.Minute, i_SampleFreq, CDate(VB6.Format(v_lclElapseTime, "hh:mm:ss AM/PM")))
-                If TimeOfDay >= v_lclADDTime Then
+                ' either, so the clock time since the start is taken, wrapping past midnight.
+                ' Example: a start of 10:50:00 AM with a frequency of 15 is due at 11:05:00 AM,
+                ' and the check turns True from then on.
+                v_lclADDTime = CDate(VB6.Format(v_lclElapseTime, "hh:mm:ss AM/PM"))
+                If (DateDiff(DateInterval.Second, CDate(v_lclADDTime), TimeOfDay) + 86400) Mod 86400 >= i_SampleFreq * 60 Then
                     ElapseSampleFreq = True
                     ' Clearing the start time makes later calls return False until the start time
                     ' is set again, so each elapsed interval is reported once.
