@@ -91,10 +91,10 @@ Partial Friend Class frmReadingData
 		If b_lclMannedStation And Not (j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).s_OnlineChart = "PCT") Then 'Check the Online Chart
 			cTrendAnalysis(TrendIndex).RaisingOfTrendMessage(i_RuleIDs, Me)
 		Else 'If its not Manned, Then on System Generated Message Buzzer will not Off, so Detect the Trend and Add the Corrective Action
-			' Only columns 0 to UBound - 1 are read; the column at UBound is never visited.
+			' Every column from 0 to UBound is read.
 			i_MaxTrend = UBound(i_RuleIDs, 2)
 			b_Flg = True
-			For iCount = 0 To i_MaxTrend - 1
+			For iCount = 0 To i_MaxTrend
 				i_LevelNo = i_RuleIDs(0, iCount) 'These LevelNo and TrendNo are used to Reset The Form
 				i_TrendNo = i_RuleIDs(1, iCount) 'These LevelNo and TrendNo are used to Reset The Form
 				' A trend counts only when both its level and its trend number are above zero.
@@ -130,8 +130,8 @@ ErrHandler:
 		Dim s_Time As String
 		s_Time = "short time"
 		DateTimeQuery = ""
-		' These are formatted before the event time is replaced below. The DB2 branches therefore
-		' use the event time that was passed in.
+		' These are formatted here; the event time is formatted again if it is replaced below,
+		' so the DB2 branches use the stored event time.
 		s_EvetTime = VB6.Format(s_EventTime, "HHMMSS")
 		s_ReadTime = VB6.Format(s_ReadingTime, "HHMMSS")
 		s_Sql = s_Sql & " and MD.SrNo = " & i_SrNo & ""
@@ -140,6 +140,7 @@ ErrHandler:
 		If Rst.Tables(0).Rows.Count > 0 Then
 			d_EventDate = CDate(Rst.Tables(0).Rows(0)("EventDate").ToString)
 			s_EventTime = VB6.Format(Rst.Tables(0).Rows(0)("EventTime").ToString, "h:mm:ss AM/PM")
+			s_EvetTime = VB6.Format(s_EventTime, "HHMMSS")
 		End If
 
 		' For an event on the 10th at 22:00 and a reading on the 12th at 02:00, this keeps the
@@ -158,9 +159,9 @@ ErrHandler:
 				s_Sql = s_Sql & " and  to_date('01/01/2002'||ReadingTime, 'dd/mm/yyyy hh:mi:ss pm') >=  to_date('01/01/2002'||'" & s_EventTime & "',  'dd/mm/yyyy hh:mi:ss am')) or " & " (ReadingDate = " & ChangeDateFormat(d_ReadingDate)
 				s_Sql = s_Sql & " and  to_date('01-01-2002'||ReadingTime," & "  'dd/mm/yyyy hh:mi:ss pm') <=  to_date('01/01/2002'||'" & s_ReadingTime & "',  'dd/mm/yyyy hh:mi:ss am')) "
 			ElseIf gblBackEnd = "DB2" Then
-				s_Sql = s_Sql & " and " & DB2TimeBulider("ReadingTime", s_EvetTime)
+				s_Sql = s_Sql & " and " & DB2TimeBulider("ReadingTime", s_EvetTime) & ")"
 				s_Sql = s_Sql & " OR (ReadingDate = " & ChangeDateFormat(d_ReadingDate)
-				s_Sql = s_Sql & " And " & DB2TimeBulider("ReadingTime", s_ReadTime)
+				s_Sql = s_Sql & " And " & DB2TimeBulider("ReadingTime", s_ReadTime) & ")"
 			Else
 				' Style 100 parses both sides onto the same default date, so only times are
 				' compared.
