@@ -161,7 +161,7 @@ ErrHndl:
         'To Supress dialog box
         If fso.FolderExists(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles") = False Then
             fso.CreateFolder(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles")
-            fso.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles" & "\" & sFile)
+            fso.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles" & "\" & sFile).Close()
         End If
         If fs.FileExists(Path & sFile) Then
             MyFile = fs.OpenTextFile(Path & sFile, Scripting.IOMode.ForAppending, False)
