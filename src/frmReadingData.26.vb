@@ -331,13 +331,13 @@ FormName_Error:
         Else
             If v_lclFileSystemObject.FolderExists(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles") = False Then
                 v_lclFileSystemObject.CreateFolder(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles")
-                v_lclFileSystemObject.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles\" & s_TextFile)
+                v_lclFileSystemObject.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles\" & s_TextFile).Close()
             End If
         End If
 
         ' This also covers the case where both folders already existed but the log file did not.
         If v_lclFileSystemObject.FileExists(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles\" & s_TextFile) = False Then
-            v_lclFileSystemObject.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles\" & s_TextFile)
+            v_lclFileSystemObject.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\LogFiles\" & s_TextFile).Close()
         End If
         Exit Sub
 
@@ -412,10 +412,10 @@ FormName_Error:
         ' WriteLogFileForServerFurnace opens it for appending.
         If v_FileSystemObject.FolderExists(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ServerLog") = False Then
             v_FileSystemObject.CreateFolder(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ServerLog")
-            v_FileSystemObject.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ServerLog\" & s_TextFile)
+            v_FileSystemObject.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ServerLog\" & s_TextFile).Close()
         End If
         If v_FileSystemObject.FileExists(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ServerLog\" & s_TextFile) = False Then
-            v_FileSystemObject.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ServerLog\" & s_TextFile)
+            v_FileSystemObject.CreateTextFile(My.Application.Info.DirectoryPath & s_lclAppFolderName & "\ServerLog\" & s_TextFile).Close()
         End If
         WriteLogFileForServerFurnace(v_FileSystemObject, s_TextFile, s_lclLogMsg)
         Exit Sub
