@@ -197,7 +197,7 @@ FurnaceError:
                 ' Serial numbers are gathered once each into a comma list for the IN clause. With
                 ' no grid rows the list is empty, the query fails and the handler leaves the
                 ' result False.
-                If InStr(1, s_lclSerialno, CStr(l_lclSerailNo)) = 0 Then
+                If InStr(1, "," & s_lclSerialno & ",", "," & CStr(l_lclSerailNo) & ",") = 0 Then
                     s_lclSerialno = s_lclSerialno & "," & CStr(l_lclSerailNo)
                 End If
 
