@@ -190,6 +190,7 @@ Partial Friend Class frmReadingData
                         i_FileHistoryNoofRcd = i_FileHistoryNoofRcd + 1
                     End While
                     m.Close()
+                    m = Nothing
                 ElseIf g_WhirlPool = True Then
                     Dim ds As DataSet = Parse(s_FileName, "READ")
                     Dim TempCoulumnTable As DataTable = New DataTable
@@ -306,6 +307,7 @@ Partial Friend Class frmReadingData
         Catch ex As Exception
             WritrProcessTime(My.Application.Info.DirectoryPath, "ProcessTime", "ReadFileData(), " & ex.Message.ToString)
         Finally
+            If Not m Is Nothing Then m.Close()
         End Try
 
     End Sub
