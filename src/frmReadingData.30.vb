@@ -61,7 +61,11 @@ Partial Friend Class frmReadingData
                                     s_lcl_FoamatedDateTimeStr_ReadingColName = s_lcl_FoamatedDateTimeStr_ReadingColName & "," & "`" & DsSetSellanexLorrevel.Tables(0).Rows(i_lcl_Index).Item("Field").ToString & "`"
                                 End If
                             Else
-                                s_lcl_FoamatedDateTimeStr_ReadingColName = "`" & DsSetSellanexLorrevel.Tables(0).Rows(i_lcl_Index).Item("Field").ToString & "`"
+                                If i_lcl_Index = i_TimeColIndex - 1 Then
+                                    s_lcl_FoamatedDateTimeStr_ReadingColName = "Format(" & DsSetSellanexLorrevel.Tables(0).Rows(i_lcl_Index).Item("Field").ToString & ",2)"
+                                Else
+                                    s_lcl_FoamatedDateTimeStr_ReadingColName = "`" & DsSetSellanexLorrevel.Tables(0).Rows(i_lcl_Index).Item("Field").ToString & "`"
+                                End If
                             End If
                         Next
                     End If
@@ -393,7 +397,7 @@ ErrHandler:
             i_counter = 1
             Do Until objTextStream.AtEndOfStream
                 str = objTextStream.ReadLine
-                If InStr(1, str, "") = 0 Then Exit Sub
+                If InStr(1, str, "") = 0 Then Continue Do
                 ' Keeps the text after the first comma, e.g. "3, Bore" gives "Bore"; a line with
                 ' no comma is kept whole.
                 str = Mid(str, InStr(1, str, ",") + 1, Len(str))
