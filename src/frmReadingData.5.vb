@@ -685,9 +685,9 @@ Partial Friend Class frmReadingData
             Next
         Next
 
-        rs_partDatSet.Dispose()
-        rs_JobresultDolt.Dispose()
-        rs_lclDataSet.Dispose()
+        If rs_partDatSet IsNot Nothing Then rs_partDatSet.Dispose()
+        If rs_JobresultDolt IsNot Nothing Then rs_JobresultDolt.Dispose()
+        If rs_lclDataSet IsNot Nothing Then rs_lclDataSet.Dispose()
 
         Exit Sub
 UpdateParameterDetailsErr:

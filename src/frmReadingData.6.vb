@@ -67,6 +67,7 @@ ErrHandler:
         s_lclHomogenizedInd = "Y"
         'ALM - 8011.Content moved to resource file
         For i_lclJobNo = 0 To (i_lcljobCount - 1)
+            l_lclNoOfReadings1 = 0
             ' Parameters are read from index 0 to UBound - 1, so the element at UBound is not
             ' visited. The same bound is used in the other loops here.
             i_lclJobReadCount = UBound(j_lclJobs(i_lclJobNo).JobPrameters)
@@ -180,9 +181,9 @@ ErrHandler:
             End If
             'ALM 5948
         Next
-        rs_SampleData.Dispose()
-        rs_TempSampleData.Dispose()
-        rs_MaxNoOfReadings.Dispose()
+        If rs_SampleData IsNot Nothing Then rs_SampleData.Dispose()
+        If rs_TempSampleData IsNot Nothing Then rs_TempSampleData.Dispose()
+        If rs_MaxNoOfReadings IsNot Nothing Then rs_MaxNoOfReadings.Dispose()
         Exit Sub
 ErrHandler:
         DisplayError(Err.Number, Err.Description, "", "") 'Call the ErrorLog Class and Log the Error Message
@@ -296,7 +297,7 @@ ErrHandler:
                 End If
             Next d_TempPartParaIndNo
         Next i_lclJobNo
-        rs_SampleData.Dispose()
+        If rs_SampleData IsNot Nothing Then rs_SampleData.Dispose()
         Exit Sub
 ErrHandler:
         DisplayError(Err.Number, Err.Description, "", "") 'Call the ErrorLog Class and Log the Error Message

@@ -193,7 +193,7 @@ Partial Friend Class frmReadingData
 
         Next i
 
-        rsReadings.Dispose()
+        If rsReadings IsNot Nothing Then rsReadings.Dispose()
 
         Exit Sub
 
