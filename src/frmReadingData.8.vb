@@ -88,7 +88,7 @@ ErrHandler:
         s_Sql = s_Sql & " and  JR.PartParaCode = '" & Replace(Trim(s_ParameterCode), "'", "''") & "' And Jr.SampleNo >= " & l_SampleNo & ""
 
         ' Only readings not marked for homogenization are considered.
-        s_Sql = s_Sql & " and (JR.HomogenizationInd Is Null Or JR.HomogenizationInd='N')"
+        s_Sql = s_Sql & " and (JR.HomogenizationInd Is Null Or JR.HomogenizationInd='N') Order By JR.SampleNo Desc"
 
         'Create A Dynamic Resultset
         rsJobReading = DataSetReturn(s_Sql)
