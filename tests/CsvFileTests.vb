@@ -55,5 +55,17 @@ Public Class CsvFileTests
         Assert.Contains("Scan CSV File P100_2.csv", File.ReadAllText(Path.Combine(s_App, "LogFiles", s_Day)))
         Assert.Contains("Total Time", File.ReadAllText(Path.Combine(s_App, "ProcessTime", s_Day)))
         Assert.Equal(s_Mode <> "SellanexCsvFile", File.Exists(Path.Combine(s_Share, "ProqmsBackup", s_Month, "P100_1.csv")))
+
+        ' Ofm at precision 1: a whole reading keeps its digits (1 + 10 is stored as 11).
+        If s_Mode.EndsWith("Ofm") Then
+            TestDb.Exec("update WoQapParameter set PrecisionInd = 1")
+            File.WriteAllText(Path.Combine(s_Share, "P100_3.csv"), "Part,B7" & vbCrLf & "Batch,B7" & vbCrLf & "x" & vbCrLf & "x" & vbCrLf & "x" & vbCrLf & "x" & vbCrLf & "P1,,,1" & vbCrLf)
+            File.SetLastWriteTime(Path.Combine(s_Share, "P100_3.csv"), Now.AddMinutes(-10))
+            Using f As New frmReadingData
+                TestDb.Open(f)
+                TestDb.Scan(f)
+            End Using
+            Assert.Equal(11, CDbl(TestDb.Rows("select Reading from JobReading order by ReadingSerialNo desc")(0)("Reading")))
+        End If
     End Sub
 End Class

@@ -88,4 +88,32 @@ Public Class SamplePipelineTests
         Assert.Equal(1, c.Count)
         Assert.Equal(7, c(0)("SampleNo"))
     End Sub
+
+    <Fact>
+    Public Sub OfmStoresEachReadingOnce()
+        TestDb.Fresh("OPCServer", "Ofm")
+        Seed()
+        WithScreen(Sub(f, Feed)
+                       f.ChkBuzzer.Checked = False
+                       Feed(0)
+                       Feed(1.2)
+                   End Sub)
+        Assert.Equal("10;11.2", String.Join(";", From r As DataRow In TestDb.Rows("select Reading from JobReading order by ReadingSerialNo") Select CStr(r!Reading)))
+        ' One corrective action for the out-of-spec reading.
+        Assert.Equal(1, TestDb.Rows("select * from CorrectiveAction").Count)
+    End Sub
+
+    <Fact>
+    Public Sub LastSamplePpIsZeroWithoutSpread()
+        TestDb.Fresh("OPCServer")
+        Seed()
+        TestDb.Exec("update JobParameter set SampleSize = 2, CpkPpkLastSamples = 1")
+        WithScreen(Sub(f, Feed)
+                       For Each d As Double In {-0.5, 0.5, 0, 0}
+                           Feed(d)
+                       Next
+                   End Sub)
+        ' Pp over the last sample only: 2 / (6 s) for sample 1 (9.5, 10.5), 0 for sample 2 (10, 10).
+        Assert.Equal({0.4714, 0}, From r As DataRow In TestDb.Rows("select Pp from JobSample order by SampleNo") Select CDbl(r!Pp))
+    End Sub
 End Class
