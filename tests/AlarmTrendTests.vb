@@ -51,18 +51,21 @@ Public Class AlarmTrendTests
     ''' <summary>
     ''' Samples of two ("mean/range" offsets from 10) under fixed limits (mean 9.5-10.5, range 0-1) and
     ''' the rule flags of SamplePipelineTests.Settings; each trend in s_Trends gets its corrective
-    ''' action, updated from its Trends row (the unmanned path through the analyser's result).
+    ''' action, updated from its Trends row (the unmanned path through the analyser's result), and
+    ''' each sample is stored with no error shown; the job on machine s_Machine.
     ''' </summary>
     <Theory>
     <InlineData("NNNNNNNNNNNNNNNNNNNNNNNNNN", "0.7/0.2 0/1.2", "2 3")>
+    <InlineData("NNNNNNNNNNNNNNNNNNNNNNNNNN", "0.7/0.2 0/1.2", "2 3", "M'1")>
     <InlineData("NNNYYNNNNNNNNNNNNNNNNNNNNN", "0.3/0.1 0.2/0.2 0.1/0.3 0/0.4 -0.1/0.5 -0.2/0.6 -0.3/0.7", "5 6")>
     <InlineData("NNNNNNYNNYNNNNNNNNNNNNNNNN", "0.1/0.2 0.1/0.2 0.1/0.2 0.1/0.2 0.1/0.2 0.1/0.2 0.1/0.2", "8 11")>
     <InlineData("NNNNNNNNNNYNNNNNNNNNNNNNNN", "0/0.5 0/0.5 0/0.5 0/0.5", "12")>
     <InlineData("NNNNNNNNNNNNYNNNNNNNNNNNNN", "0.4/0.2 0.4/0.2", "18")>
     <InlineData("NNNNNNNNNNNNNNNYNNNNNNNNNN", "0/0.9 0/0.9", "24 28")>
-    Public Sub TrendFamiliesRaiseTheirCorrectiveActions(ByVal s_Flags As String, ByVal s_Samples As String, ByVal s_Trends As String)
+    Public Sub TrendFamiliesRaiseTheirCorrectiveActions(ByVal s_Flags As String, ByVal s_Samples As String, ByVal s_Trends As String, Optional ByVal s_Machine As String = "M1")
         TestDb.Fresh("OPCServer")
         SamplePipelineTests.Seed()
+        TestDb.Exec("update Machine, Job, JobParameter set Machine.MachineNo = ?, Job.MachineNo = ?, JobParameter.MachineNo = ?", s_Machine, s_Machine, s_Machine)
         TestDb.Exec("update JobParameter set ReCalcLimitAfterSamples = 0, SampleSize = 2")
         SamplePipelineTests.Settings(s_Flags)
         TestDb.Exec("update XBarSettings set RaisePpkTrend = ?", If(s_Trends.Contains("28"), "Y", "N"))
@@ -81,5 +84,7 @@ Public Class AlarmTrendTests
         For Each s_Trend In s_Trends.Split(" "c)
             Assert.NotEmpty(TestDb.Rows("Select 1 from CorrectiveAction where Trend = ? and RootCause = 'RC'", CInt(s_Trend)))
         Next
+        Assert.Equal(s_Samples.Split(" "c).Length, TestDb.Rows("Select 1 from JobSample where MachineNo = ?", s_Machine).Count)
+        Assert.Empty(TestDb.Messages)
     End Sub
 End Class

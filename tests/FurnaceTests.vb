@@ -56,4 +56,18 @@ Public Class FurnaceTests
         Assert.Equal(1, rs.Count)
         Assert.Equal({ModCommon.objLanguage.GetResString(ModCommon.PROQMSErrorsMultiLang.ErrInvalidCharacter), ModCommon.objLanguage.GetResString(ModCommon.PROQMSErrorsMultiLang.MsgGtThanPrevFurStartDateTime)}, TestDb.Messages)
     End Sub
+
+    <Fact>
+    Public Sub StopRefusedWhileAnyJobHasDataToRead()
+        TestDb.Fresh("SellanexCommonFile", "HeatTreatment")
+        TestDb.SeedJobs(11, 1)
+        ' Of jobs 1 to 11 only job 1's parameter still has data to read.
+        TestDb.Exec("update JobParameter set LastAccessDate = ? where JobSerialNo = 1", Format(Now.AddMinutes(-10), "dd-MMM-yyyy hh:mm:00 tt"))
+        Dim r As frmReadingData = Global.ProRead.My.MyProject.Forms.frmReadingData
+        TestDb.Open(r)
+        Press(r, Sub(f)
+                 End Sub)
+        r.Dispose()
+        Assert.Equal({ModCommon.objLanguage.GetResString(ModCommon.PROQMSErrorsMultiLang.MsgBefFurStopDumpedForAllPara)}, TestDb.Messages)
+    End Sub
 End Class
