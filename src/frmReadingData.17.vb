@@ -276,21 +276,21 @@ DISPLY:
                 g_YearForcalCulation = (DatePart("YYYY", d_lclReadingDate))
                 d_lclXDBarCntRevTbl = FormatNumber(d_lclXDBarCntRevTbl, i_lclPrecisionInd)
                 j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).i_FromSample = j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).l_SampleNumber - 1
-                cPQMS.InsertIntoControlLimitsRevision(j_lclJobs(i_lcljobIndex).l_JobSerialNumber, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).s_Code, CDbl(ReplaceCommaByDecimal(d_lclLCL)), CDbl(ReplaceCommaByDecimal(d_lclUCL)), d_lclXDBarCntRevTbl, CDbl(ReplaceCommaByDecimal(d_lclLCLr)), CDbl(ReplaceCommaByDecimal(d_lclUCLr)), d_lclRBar, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).i_FromSample)
+                cPQMS.InsertIntoControlLimitsRevision(j_lclJobs(i_lcljobIndex).l_JobSerialNumber, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).s_Code, d_lclLCL, d_lclUCL, d_lclXDBarCntRevTbl, d_lclLCLr, d_lclUCLr, d_lclRBar, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).i_FromSample)
 
             ElseIf b_lclCntrlLmtCalculatePrd = False And j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).l_SampleCount = 1 Then
                 g_MonthForcalCulation = Mid(MonthName(DatePart("M", d_lclReadingDate)), 1, 3)
                 g_YearForcalCulation = (DatePart("YYYY", d_lclReadingDate))
                 d_lclXDoubleBar = FormatNumber(d_lclXDoubleBar, i_lclPrecisionInd)
                 j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).i_FromSample = j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).l_SampleNumber - 1
-                cPQMS.InsertIntoControlLimitsRevision(j_lclJobs(i_lcljobIndex).l_JobSerialNumber, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).s_Code, CDbl(ReplaceCommaByDecimal(d_lclLCL)), CDbl(ReplaceCommaByDecimal(d_lclUCL)), d_lclXDBarCntRevTbl, CDbl(ReplaceCommaByDecimal(d_lclLCLr)), CDbl(ReplaceCommaByDecimal(d_lclUCLr)), d_lclRBarCntRevTbl, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).i_FromSample)
+                cPQMS.InsertIntoControlLimitsRevision(j_lclJobs(i_lcljobIndex).l_JobSerialNumber, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).s_Code, d_lclLCL, d_lclUCL, d_lclXDBarCntRevTbl, d_lclLCLr, d_lclUCLr, d_lclRBarCntRevTbl, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).i_FromSample)
 
             ElseIf b_lclCntrlLmtCalculatePrd = True Then
                 g_MonthForcalCulation = Mid(MonthName(DatePart("M", d_lclReadingDate)), 1, 3)
                 g_YearForcalCulation = (DatePart("YYYY", d_lclReadingDate))
                 d_lclXDBarCntRevTbl = FormatNumber(d_lclXDBarCntRevTbl, i_lclPrecisionInd)
                 j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).i_FromSample = j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).l_SampleNumber - 1
-                cPQMS.InsertIntoControlLimitsRevision(j_lclJobs(i_lcljobIndex).l_JobSerialNumber, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).s_Code, CDbl(ReplaceCommaByDecimal(d_lclLCL)), CDbl(ReplaceCommaByDecimal(d_lclUCL)), d_lclXDBarCntRevTbl, CDbl(ReplaceCommaByDecimal(d_lclLCLr)), CDbl(ReplaceCommaByDecimal(d_lclUCLr)), d_lclRBarCntRevTbl, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).l_SampleNumber)
+                cPQMS.InsertIntoControlLimitsRevision(j_lclJobs(i_lcljobIndex).l_JobSerialNumber, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).s_Code, d_lclLCL, d_lclUCL, d_lclXDBarCntRevTbl, d_lclLCLr, d_lclUCLr, d_lclRBarCntRevTbl, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).l_SampleNumber)
                 cClsCalculation.UpdateToSample(j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).i_FromSample, j_lclJobs(i_lcljobIndex).l_JobSerialNumber, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).s_Code, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).i_FromSample, g_MonthForcalCulation, g_YearForcalCulation)
                 cClsCalculation.UpdateCpkPpkValues(g_MonthForcalCulation, g_YearForcalCulation, g_FromSample, j_lclJobs(i_lcljobIndex).l_JobSerialNumber, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).s_Code, j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).l_SampleNumber, True, d_lclRBarCntRevTbl)
                 j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).i_FromSample = j_lclJobs(i_lcljobIndex).JobPrameters(i_lclParaIndex).l_SampleNumber
