@@ -35,7 +35,7 @@ Partial Friend Class frmReadingData
             objExcelApp.ScreenUpdating = False
             objExcelApp.EnableEvents = False
             objExcelApp.WorkBooks.Open(s_FileName)
-            objExcelApp.Visible = False  '' JIRA-187
+            objExcelApp.Visible = False
 
 			If g_ExcelSCL Then
 				objRange = objExcelApp.Range("A1:H500")

@@ -119,13 +119,11 @@ Partial Friend Class frmReadingData
                         s_lclCSVFileReadingTime = Replace(VB6.Format(Mid(TempStr1, datecount + 1, Len(TempStr1)), "hh:mm:ss AM/PM"), ".", ":")
                     Else
                         If s_lclInstrumentType = "PFCMAC" Then
-                            'ER 3518
                             TempStr1 = Trim(s_ReadingData(337))
                             datecount = InStr(1, TempStr1, " ")
                             s_lclCSVFileReadingDate = Trim(Mid(TempStr1, 1, datecount - 1))
                             s_lclCSVFileReadingTime = Replace(VB6.Format(Mid(TempStr1, datecount + 1, Len(TempStr1)), "hh:mm:ss AM/PM"), ".", ":")
                         Else
-                            'ER 3957
                             TempStr1 = Replace(Trim(s_ReadingData(0)), ".", "/") & " " & Trim(s_ReadingData(1))
                             ' Builds "MM/DD/YYYY" from a column-1 value laid out as "DD.M.YYYY"
                             ' or "DD.MM.YYYY". A single-digit month is zero-padded.
@@ -206,7 +204,6 @@ Partial Friend Class frmReadingData
                     End If
                     If g_MirabexPFocus Then
                         If s_lclInstrumentType = "PFOCUS" Then
-                            'ER 3518
                             s_lclCSVBatchNo = VB.Right(s_ReadingData(221), Len(s_ReadingData(221)) - Len(VB.Left(s_ReadingData(221), 0)))
                         End If
                     End If

@@ -121,7 +121,7 @@ Partial Friend Class frmReadingData
                                 s_lclCSVFileReadingDate = s_lclCSVFileReadingDate & " " & (Replace(VB6.Format(Mid(s_DBName, LinearRecrod + 1, Len(s_DBName)), "hh:mm:ss AM/PM"), ".", ":"))
                                 s_lclMirabexInstrumentNo = s_InstrumentNo
 
-                                If s_Date <> "" Then 'Modified on 30th May 2007 for isuuebox
+                                If s_Date <> "" Then
                                     ' strFirstTimeFlg limits the "start" log entry to one per
                                     ' file.
                                     If strFirstTimeFlg = False Then
@@ -164,7 +164,7 @@ Partial Friend Class frmReadingData
                                 s_lclCSVFileReadingDate = ModCommon.ChangeDateFormat(s_DBName)
                                 s_lclCSVFileReadingDate = Replace(s_lclCSVFileReadingDate, "'", "") & " " & Trim(Csv(1))
                                 s_lclMirabexInstrumentNo = s_InstrumentNo
-                                If s_Date <> "" Then 'Modified on 30th May 2007 for isuuebox
+                                If s_Date <> "" Then
                                     If strFirstTimeFlg = False Then
                                         WritrProcessTime(My.Application.Info.DirectoryPath, "ProcessTime", objLanguage.getresstring(4376) & objLanguage.getresstring(3231) & s_Date)
                                         strFirstTimeFlg = True
