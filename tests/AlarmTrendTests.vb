@@ -1,6 +1,6 @@
 Option Strict Off
 
-''' <summary>J12-J14 rules: cell colours and the buzzer, the overdue-sample check, the trend families.</summary>
+''' <summary>Cell colours and the buzzer, the overdue-sample check, the trend families.</summary>
 Public Class AlarmTrendTests
 
     ''' <summary>Feeds one reading and returns its cell colour and whether the buzzer sounds.</summary>

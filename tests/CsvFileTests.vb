@@ -1,7 +1,7 @@
 Option Strict Off
 Imports System.IO
 
-''' <summary>J3: Sellanex CSV and Engine CSV files of the share folder become readings.</summary>
+''' <summary>Sellanex CSV and Engine CSV files of the share folder become readings.</summary>
 Public Class CsvFileTests
     ''' <summary>
     ''' Scan, then one tick, with two files of the open job's part (the first with a zero value, the

@@ -2,7 +2,7 @@ Option Strict Off
 Imports System.IO
 Imports System.Reflection
 
-''' <summary>J4: CMM sheets in the ticked share folders become readings (Excel SCL mode).</summary>
+''' <summary>CMM sheets in the ticked share folders become readings (Excel SCL mode).</summary>
 Public Class ExcelSclTests
     ' tests/data/cmm1.xls (made with python3-xlwt) is a CMM1 sheet: batch A1, date/time G5, part B8 (P100),
     ' machine F10 (M1), readings F12 and F13; cmm3.xls a CMM3 sheet: machine I1 (M1), date A2, part B6

@@ -1,6 +1,6 @@
 Option Strict Off
 
-''' <summary>J6: a furnace stop and its start recorded through the reading screen's Furnace Stop/Start button and FrmFurnace.</summary>
+''' <summary>A furnace stop and its start recorded through the reading screen's Furnace Stop/Start button and FrmFurnace.</summary>
 Public Class FurnaceTests
     ''' <summary>Keys typed into t, each through its KeyPress and kept unless the handler drops it.</summary>
     Private Shared Sub Type(ByVal t As TextBox, ByVal s As String)

@@ -1,7 +1,7 @@
 Option Strict Off
 Imports System.IO
 
-''' <summary>J5: heat treatment readings pulled from the plant historian on Scan.</summary>
+''' <summary>Heat treatment readings pulled from the plant historian on Scan.</summary>
 Public Class HeatTreatmentTests
     ''' <summary>Open jobs 1 (tags PC1, PC2; samples of 2) and 2 (tag PC2; samples of 3), the historian holding s_Lines; Scan and one poll.</summary>
     Private Shared Function Scan(ByVal s_LastAccess As Object, ParamArray s_Lines() As String) As frmReadingData

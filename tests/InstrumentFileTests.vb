@@ -1,7 +1,7 @@
 Option Strict Off
 Imports System.IO
 
-''' <summary>J9 Mirabex PFocus and J10 WhirlPool: instrument files of a ticked job become readings.</summary>
+''' <summary>Mirabex PFocus and WhirlPool: instrument files of a ticked job become readings.</summary>
 Public Class InstrumentFileTests
     ''' <summary>A ticked job whose parameters read instrument s_Instrument through interface s_Interface, the instrument's folder (name after a backslash, as the code cuts it) last scanned at s_LastScan.</summary>
     Private Function Setup(ByVal s_Interface As String, ByVal s_Instrument As String, ByVal s_LastScan As String, ByVal i_Map1 As Integer, ByVal i_Map2 As Integer) As String

@@ -1,7 +1,7 @@
 Option Strict Off
 Imports System.IO
 
-''' <summary>J11: OPC server mode, values read from the OPC XML-DA server of the job's machine.</summary>
+''' <summary>OPC server mode, values read from the OPC XML-DA server of the job's machine.</summary>
 Public Class OpcServerTests
     <Fact>
     Public Sub TickSavesAndShowsTheServersValues()

@@ -1,7 +1,7 @@
 Option Strict Off
 Imports System.Reflection
 
-''' <summary>J1: the start and the part/job selection (frmPartSelection).</summary>
+''' <summary>The start and the part/job selection (frmPartSelection).</summary>
 Public Class PartSelectionTests
     ''' <summary>Shows the selection as the start does.</summary>
     Private Function Start() As frmPartSelection

@@ -2,7 +2,7 @@ Option Strict Off
 Imports System.IO
 
 ''' <summary>
-''' J7 SELLANEX Sanand and J8 Mirabex MySQL / Telrevex: Scan on the reading screen turns the new
+''' SELLANEX Sanand and Mirabex MySQL / Telrevex: Scan on the reading screen turns the new
 ''' rows of the plant table (the stand-ins of stubs/plantdb.sql, made as NAME_sanand etc.) into
 ''' readings of the open job and records the scan time.
 ''' </summary>

@@ -1,6 +1,6 @@
 Option Strict Off
 
-''' <summary>J2: the reading screen's load and refresh (frmReadingData).</summary>
+''' <summary>The reading screen's load and refresh (frmReadingData).</summary>
 Public Class ReadingScreenTests
     <Theory>
     <InlineData(False)>

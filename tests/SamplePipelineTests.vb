@@ -2,7 +2,7 @@ Option Strict Off
 Imports System.IO
 Imports System.Reflection
 
-''' <summary>J12-J14: readings through the OPC mode into samples, limits, capability, trends and alarms.</summary>
+''' <summary>Readings through the OPC mode into samples, limits, capability, trends and alarms.</summary>
 Public Class SamplePipelineTests
     Private Const Port As Integer = 8214
 
