@@ -7,7 +7,7 @@ Partial Friend Class ClsTrendAnalysis
 
         s_lcltmp = " Select count(Trend)as TrendId from Trends "
 
-        If r_lclTrend.State = 1 Then r_lclTrend.Close()
+        If r_lclTrend.State = ObjectStateEnum.adStateOpen Then r_lclTrend.Close()
         ' The count comes back as a single row aliased TrendId. ADO looks up field names without
         ' regard to case, so "Trendid" reads it.
         r_lclTrend.Open(s_lcltmp, db, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -139,7 +139,7 @@ err_Renamed:
                 "WorkOrderNo =  '" & Replace(s_lclWorkorderNo, "'", "''") & "' and " & _
                 "StationNo ='" & Replace(gblLocalHostName, "'", "''") & "' order by jobserialno desc"
 
-        If r_lclProcessSeqNo.State = 1 Then r_lclProcessSeqNo.Close()
+        If r_lclProcessSeqNo.State = ObjectStateEnum.adStateOpen Then r_lclProcessSeqNo.Close()
         r_lclProcessSeqNo.Open(s_lcltmp, db, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If r_lclProcessSeqNo.RecordCount > 0 Then
 

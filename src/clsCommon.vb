@@ -567,7 +567,7 @@ ErrPart:
            Else
                strSql = CreateSQL(s_lclarrFields, s_lclarrFieldValues, s_lclTableName, s_lclFieldName, False, False)
            End If
-           If rsFields.State = 1 Then
+           If rsFields.State = ObjectStateEnum.adStateOpen Then
                rsFields.Close()
            End If
            rsFields.Open(strSql, db, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockUnspecified)
@@ -986,7 +986,7 @@ ErrPart:
 
                    If Len(s_FieldValue) > 0 And Len(s_FieldValue) <= 4 Then
                        s_Str = " Select ProbeNo from FixtureProbes where Probeno = " & CShort(s_FieldValue) & " and FixtureCode = '" & Replace(s_Fixture, "'", "''") & "'"
-                       If rsResult.State = 1 Then rsResult.Close()
+                       If rsResult.State = ObjectStateEnum.adStateOpen Then rsResult.Close()
                        rsResult.Open(s_Str, db, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
                        If rsResult.RecordCount = 0 Then
                            'There is no probe corresponding to the entered Probe number
