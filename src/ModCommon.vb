@@ -437,16 +437,21 @@ ErrHandler:
         If b_lclOtherInstance.HasValue Then Return b_lclOtherInstance.Value
         b_lclOtherInstance = False
         For Each p_lclOther In Process.GetProcesses()
-            If p_lclOther.Id = p_lclCurrent.Id Then
-            ElseIf Not File.Exists("/proc/" & p_lclOther.Id & "/cmdline") Then
-                If p_lclOther.ProcessName = p_lclCurrent.ProcessName Then b_lclOtherInstance = True
-            Else
-                s_lclCwd = System.Text.Encoding.UTF8.GetString(b_lclCwd, 0, Math.Max(readlink("/proc/" & p_lclOther.Id & "/cwd", b_lclCwd, 4096), 0))
-                For Each s_lclArg In Split(File.ReadAllText("/proc/" & p_lclOther.Id & "/cmdline"), vbNullChar)
-                    If s_lclArg <> "" AndAlso s_lclCwd <> "" AndAlso Path.GetFullPath(Path.Combine(s_lclCwd, s_lclArg)) = s_lclFile _
-                        AndAlso p_lclOther.MainModule.FileName = p_lclCurrent.MainModule.FileName Then b_lclOtherInstance = True
-                Next
-            End If
+            Try
+                If p_lclOther.Id = p_lclCurrent.Id Then
+                ElseIf Not File.Exists("/proc/" & p_lclOther.Id & "/cmdline") Then
+                    If p_lclOther.ProcessName = p_lclCurrent.ProcessName Then b_lclOtherInstance = True
+                Else
+                    s_lclCwd = System.Text.Encoding.UTF8.GetString(b_lclCwd, 0, Math.Max(readlink("/proc/" & p_lclOther.Id & "/cwd", b_lclCwd, 4096), 0))
+                    For Each s_lclArg In Split(File.ReadAllText("/proc/" & p_lclOther.Id & "/cmdline"), vbNullChar)
+                        If s_lclArg <> "" AndAlso s_lclCwd <> "" AndAlso Path.GetFullPath(Path.Combine(s_lclCwd, s_lclArg)) = s_lclFile _
+                            AndAlso p_lclOther.MainModule.FileName = p_lclCurrent.MainModule.FileName Then b_lclOtherInstance = True
+                    Next
+                End If
+            Catch ex As InvalidOperationException
+                ' The process ended while it was looked at, so it is no other copy.
+            Catch ex As IOException
+            End Try
         Next
         Return b_lclOtherInstance.Value
     End Function
