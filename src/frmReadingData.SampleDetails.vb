@@ -16,7 +16,6 @@ Partial Friend Class frmReadingData
         s_lclCSVFolderPath = ""
 
 
-        'ALM-5260 Reading Entries space required in folder path string	
         l_SqlStatement = "SELECT PCSFolderpath,ScanningFrequency from ConfigureFolderPath"
         lcl_ConfigData = DataSetReturn(l_SqlStatement)
         If lcl_ConfigData.Tables(0).Rows.Count > 0 Then
@@ -65,7 +64,6 @@ ErrHandler:
         s_lclSqlstatement = ""
         s_lclTempValue = ""
         s_lclHomogenizedInd = "Y"
-        'ALM - 8011.Content moved to resource file
         For i_lclJobNo = 0 To (i_lcljobCount - 1)
             l_lclNoOfReadings1 = 0
             ' Parameters are read from index 0 to UBound - 1, so the element at UBound is not
@@ -79,7 +77,6 @@ ErrHandler:
                 s_lclSqlstatement = "Select count(*) from JobSample " & _
                                     "   where  HomogenizationInd='" & s_lclHomogenizedInd & "' and " & _
                                     " JobSerialNo  = " & d_TempSampleNo & " "
-                'ALM-5287-Reading No number isn't changing in sequence even after save.(Reading)
                 s_lclSqlstatement = s_lclSqlstatement & " and  PartParaCode= '" & Replace(s_lclPartParaName, "'", "''") & "'"
                 rs_SampleData = DataSetReturn(s_lclSqlstatement)
                 If rs_SampleData.Tables(0).Rows.Count > 0 Then
@@ -160,8 +157,6 @@ ErrHandler:
                     ' total below the count always warns; otherwise frmGlobalJobs suppresses it.
                     If l_lclNoOfReadings1 <> 0 And l_lclNoOfReadings1 <> i_lclJobReadCount Then
                         If (l_lclNoOfReadings1 < i_lclJobReadCount) Then
-                            'ALM - 8011.Content moved to resource file
-                            '06-Apr-2015 ALM 6605
                             RaiseErrorsMultiLang(PROQMSErrorsMultiLang.MsgMeasurementStartIncomplete, j_lclJobs(i_lclJobNo).s_WorkOrderNumber, "", 0, 0, "", "")
                         ElseIf (i_lclJobReadCount <> 0) Then
                             ' Both tests come down to the total not being a whole multiple of the
@@ -170,8 +165,6 @@ ErrHandler:
                             ' warning fires; 6 readings do not.
                             If (i_lclJobReadCount - (l_lclNoOfReadings1 Mod i_lclJobReadCount) <> i_lclJobReadCount) And (i_lclJobReadCount - (l_lclNoOfReadings1 Mod i_lclJobReadCount) <> 0) Then
                                 If g_ScreenActiveForm <> "frmGlobalJobs" Then
-                                    'ALM-1873-Error messages are not arranged in proper format
-                                    'ALM-685-Typographical error found in some of the screens.
                                     RaiseErrorsMultiLang(PROQMSErrorsMultiLang.MsgMeasurementStartIncomplete, "", " " & j_lclJobs(i_lclJobNo).s_WorkOrderNumber, 0, 0, "", "")
                                 End If
                             End If
@@ -179,7 +172,6 @@ ErrHandler:
                     End If
                 End If
             End If
-            'ALM 5948
         Next
         If rs_SampleData IsNot Nothing Then rs_SampleData.Dispose()
         If rs_TempSampleData IsNot Nothing Then rs_TempSampleData.Dispose()
