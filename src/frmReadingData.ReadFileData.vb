@@ -20,12 +20,12 @@ Partial Friend Class frmReadingData
         Dim k As Short
         Dim l As Short
         Dim p As Short
-        Dim LinearRecrod As Integer
+        Dim i_lclSeparatorPos As Integer
         Dim sTest As Short
         Dim f As Object
         Dim m As Object
-        Dim s_DBName As String
-        s_DBName = ""
+        Dim s_lclDateTimeText As String
+        s_lclDateTimeText = ""
         Dim Path As String
         Dim FolderName As String
         Dim FileNameHistory As String
@@ -42,7 +42,7 @@ Partial Friend Class frmReadingData
         Dim sFolder As String
         Dim YearPath As String
         YearPath = ""
-        LinearRecrod = 0
+        i_lclSeparatorPos = 0
         Dim FilePath As String
         Dim FileNumber As Boolean
         Try
@@ -107,18 +107,18 @@ Partial Friend Class frmReadingData
                                     ' PFOCUS keeps its timestamp in column 176 with ":" between
                                     ' date and time. PFCMAC keeps it in column 337 with a space
                                     ' between them.
-                                    s_DBName = Trim(Csv(176))
-                                    LinearRecrod = InStr(1, s_DBName, ":")
+                                    s_lclDateTimeText = Trim(Csv(176))
+                                    i_lclSeparatorPos = InStr(1, s_lclDateTimeText, ":")
                                 ElseIf s_lclInstrumentType = "PFCMAC" Then
-                                    s_DBName = Trim(Csv(337))
-                                    LinearRecrod = InStr(1, s_DBName, " ")
+                                    s_lclDateTimeText = Trim(Csv(337))
+                                    i_lclSeparatorPos = InStr(1, s_lclDateTimeText, " ")
                                 End If
                                 ' The date is the text before the separator and the time the text
                                 ' after it, with dots turned into colons. If the separator is
-                                ' missing, LinearRecrod is 0, Mid gets a length of -1 and throws,
+                                ' missing, i_lclSeparatorPos is 0, Mid gets a length of -1 and throws,
                                 ' and the Catch logs it.
-                                s_lclCSVFileReadingDate = Trim(Mid(s_DBName, 1, LinearRecrod - 1))
-                                s_lclCSVFileReadingDate = s_lclCSVFileReadingDate & " " & (Replace(VB6.Format(Mid(s_DBName, LinearRecrod + 1, Len(s_DBName)), "hh:mm:ss AM/PM"), ".", ":"))
+                                s_lclCSVFileReadingDate = Trim(Mid(s_lclDateTimeText, 1, i_lclSeparatorPos - 1))
+                                s_lclCSVFileReadingDate = s_lclCSVFileReadingDate & " " & (Replace(VB6.Format(Mid(s_lclDateTimeText, i_lclSeparatorPos + 1, Len(s_lclDateTimeText)), "hh:mm:ss AM/PM"), ".", ":"))
                                 s_lclMirabexInstrumentNo = s_InstrumentNo
 
                                 If s_Date <> "" Then
@@ -154,14 +154,14 @@ Partial Friend Class frmReadingData
                             ' The first line is skipped, and every later line is parsed.
                             If i_FileHistoryNoofRcd > 1 Then
                                 Csv = CSVColumnData(GridIndex, s_FileName, , , CsvData(i_FileHistoryNoofRcd - 1).ToString)
-                                s_DBName = Trim(Csv(0))
-                                LinearRecrod = InStr(1, s_DBName, ":")
-                                s_DBName = Format(Replace(Trim(Csv(0)), ".", "/"), "dd/MM/yyyy")
+                                s_lclDateTimeText = Trim(Csv(0))
+                                i_lclSeparatorPos = InStr(1, s_lclDateTimeText, ":")
+                                s_lclDateTimeText = Format(Replace(Trim(Csv(0)), ".", "/"), "dd/MM/yyyy")
                                 ' Builds "MM/DD/YYYY" from a value laid out as "D.M.YYYY", with day
                                 ' and month of one or two digits. For example "12.3.2024" gives
                                 ' "03/12/2024".
-                                s_DBName = Microsoft.VisualBasic.Right("0" & Split(Csv(0), ".")(1), 2) & "/" & Split(Csv(0), ".")(0) & "/" & Microsoft.VisualBasic.Left(Split(Csv(0), ".")(2), 4)
-                                s_lclCSVFileReadingDate = ModCommon.ChangeDateFormat(s_DBName)
+                                s_lclDateTimeText = Microsoft.VisualBasic.Right("0" & Split(Csv(0), ".")(1), 2) & "/" & Split(Csv(0), ".")(0) & "/" & Microsoft.VisualBasic.Left(Split(Csv(0), ".")(2), 4)
+                                s_lclCSVFileReadingDate = ModCommon.ChangeDateFormat(s_lclDateTimeText)
                                 s_lclCSVFileReadingDate = Replace(s_lclCSVFileReadingDate, "'", "") & " " & Trim(Csv(1))
                                 s_lclMirabexInstrumentNo = s_InstrumentNo
                                 If s_Date <> "" Then
