@@ -117,8 +117,9 @@ US_DATE = re.compile(r'\d{1,2}/\d{1,2}/\d{4}(\s+\d{1,2}:\d{2}(:\d{2})?(\s+[AP]M)
 
 
 def us_date(text):
-    """The ISO form of text when it is a whole US date or date-time, or None."""
-    m = US_DATE.fullmatch(text)
+    """The ISO form of text when it is a whole US date or date-time (spaces around it aside, as
+    SQL Server reads it), or None."""
+    m = US_DATE.fullmatch(text.strip())
     iso = m and sql_server_date(text)
     return iso and (iso if m.group(1) else iso[:10])
 

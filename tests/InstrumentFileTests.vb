@@ -69,6 +69,7 @@ Public Class InstrumentFileTests
         Dim r = TestDb.Rows("select PartParaCode, Reading, ReadingDate from JobReading order by PartParaCode")
         Dim d_Read As Date = Today.AddHours(9).AddMinutes(5)
         Assert.Equal({"PC1 10.02 " & d_Read, "PC2 10.03 " & d_Read}, r.Cast(Of DataRow).Select(Function(x) x(0) & " " & CStr(x(1)) & " " & CDate(x(2))))
+        Assert.Equal(d_Read, TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
         Assert.Empty(TestDb.Messages)
     End Sub
 
