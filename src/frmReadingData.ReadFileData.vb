@@ -330,8 +330,8 @@ Partial Friend Class frmReadingData
     End Sub
 
     Private Sub grdReadings_KeyDownEvent(ByVal sender As Object, ByVal e As AxiGrid210_75B4A91C.__iGrid_KeyDownEvent) Handles grdReadings.KeyDownEvent
-        ' Key code 123 is F12. It silences the buzzer only while b_lclBuzzerPlay is set.
-        If b_lclBuzzerPlay And e.keyCode = 123 Then BuzzerSound(False)
+        ' F12 silences the buzzer only while b_lclBuzzerPlay is set.
+        If b_lclBuzzerPlay And e.keyCode = Keys.F12 Then BuzzerSound(False)
     End Sub
 
     Private Sub grdReadings_RequestEditEvent1(ByVal sender As Object, ByVal e As AxiGrid210_75B4A91C.__iGrid_RequestEditEvent) Handles grdReadings.RequestEditEvent
