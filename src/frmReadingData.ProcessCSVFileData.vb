@@ -125,8 +125,8 @@ Partial Friend Class frmReadingData
                             s_lclCSVFileReadingTime = Replace(VB6.Format(Mid(TempStr1, datecount + 1, Len(TempStr1)), "hh:mm:ss AM/PM"), ".", ":")
                         Else
                             TempStr1 = Replace(Trim(s_ReadingData(0)), ".", "/") & " " & Trim(s_ReadingData(1))
-                            ' Builds "MM/DD/YYYY" from a column-1 value laid out as "DD.M.YYYY"
-                            ' or "DD.MM.YYYY". A single-digit month is zero-padded.
+                            ' Builds "MM/D/YYYY" from a column-1 value laid out as "D.M.YYYY", with
+                            ' day and month of one or two digits. A single-digit month is zero-padded.
                             TempStr1 = VB.Right("0" + Split(s_ReadingData(0), ".")(1), 2) + "/" + Split(s_ReadingData(0), ".")(0) + "/" + VB.Left(Split(s_ReadingData(0), ".")(2), 4)
                             s_lclCSVFileReadingDate = ChangeDateFormat(TempStr1)
                             ' Date and time are carried together in the date field.

@@ -157,7 +157,7 @@ Partial Friend Class frmReadingData
                                 s_lclDateTimeText = Trim(Csv(0))
                                 i_lclSeparatorPos = InStr(1, s_lclDateTimeText, ":")
                                 s_lclDateTimeText = Format(Replace(Trim(Csv(0)), ".", "/"), "dd/MM/yyyy")
-                                ' Builds "MM/DD/YYYY" from a value laid out as "D.M.YYYY", with day
+                                ' Builds "MM/D/YYYY" from a value laid out as "D.M.YYYY", with day
                                 ' and month of one or two digits. For example "12.3.2024" gives
                                 ' "03/12/2024".
                                 s_lclDateTimeText = Microsoft.VisualBasic.Right("0" & Split(Csv(0), ".")(1), 2) & "/" & Split(Csv(0), ".")(0) & "/" & Microsoft.VisualBasic.Left(Split(Csv(0), ".")(2), 4)
