@@ -395,9 +395,9 @@ Partial Friend Class frmReadingData
                             Else
                                 s_DBVariable = s_DBVariable & ",'" & "ADMIN" & "','A')"
                             End If
+                            ExecuteNonQueryForDML(s_DBVariable)
                         End If
                         s_lclTimeTest = s_CSVFileReadingTime
-                        If g_SellanexCommonFile = True Or g_MirabexPFocus = True Or g_MirabexMySQL = True Or g_Telrevex = True Or g_OPCServer = True Then ExecuteNonQueryForDML(s_DBVariable)
 
                         Dim Logintime As DateTime = Now
                         Dim Logindate As Date
@@ -435,9 +435,9 @@ Partial Friend Class frmReadingData
                             Else
                                 s_DBVariable = s_DBVariable & ",'" & "ADMIN" & "','A')"
                             End If
+                            ExecuteNonQueryForDML(s_DBVariable)
                         End If
 
-                        If g_SellanexCommonFile = True Or g_MirabexPFocus = True Or g_MirabexMySQL = True Or g_Telrevex = True Or g_OPCServer = True Then ExecuteNonQueryForDML(s_DBVariable)
 
                         Dim Logintime_1 As DateTime = Now
                         Dim Logindate_1 As Date
