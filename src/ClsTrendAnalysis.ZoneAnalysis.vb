@@ -132,6 +132,10 @@ L0:
                 ElseIf ((DsZoneForRange.Tables(0).Rows(i_lclRow).Item("SampleRange") <= CDbl(DecToString(d_lclUCLr - (((d_lclUCLr - d_lclLCLr) * 3) / 6), i_lclPrecision))) And (i_lclZoneCMinusCount <= count)) Then
                     i_lclZoneRangeCMinus = i_lclZoneRangeCMinus + 1
                     i_lclZoneRangeCPlus = 0
+                ElseIf (DsZoneForRange.Tables(0).Rows(i_lclRow).Item("SampleRange") > CDbl(DecToString(d_lclUCLr - (((d_lclUCLr - d_lclLCLr) * 3) / 6), i_lclPrecision))) Then
+                    ' A range above the centre line while the upper run is not checked still ends
+                    ' the lower run.
+                    i_lclZoneRangeCMinus = 0
                 End If
                 'Check for Points greater/lesser than or equal to Zone C 
                 If (i_lclZoneRangeCPlus = 7) Then 'Seven consecutive Samples in the zone c

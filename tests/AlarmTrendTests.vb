@@ -51,8 +51,8 @@ Public Class AlarmTrendTests
     ''' <summary>
     ''' Samples of two ("mean/range" offsets from 10) under fixed limits (mean 9.5-10.5, range 0-1) and
     ''' the rule flags of SamplePipelineTests.Settings; each trend in s_Trends gets its corrective
-    ''' action, updated from its Trends row (the unmanned path through the analyser's result), and
-    ''' each sample is stored with no error shown; the job on machine s_Machine.
+    ''' action (one written -N none), updated from its Trends row (the unmanned path through the
+    ''' analyser's result), and each sample is stored with no error shown; the job on machine s_Machine.
     ''' </summary>
     <Theory>
     <InlineData("NNNNNNNNNNNNNNNNNNNNNNNNNN", "0.7/0.2 0/1.2", "2 3")>
@@ -62,6 +62,7 @@ Public Class AlarmTrendTests
     <InlineData("NNNNNNNNNNYNNNNNNNNNNNNNNN", "0/0.5 0/0.5 0/0.5 0/0.5", "12")>
     <InlineData("NNNNNNNNNNNNYNNNNNNNNNNNNN", "0.4/0.2 0.4/0.2", "18")>
     <InlineData("NNNNNNNNNNNNNNNYNNNNNNNNNN", "0/0.9 0/0.9", "24 28")>
+    <InlineData("NNNNNNNNNNNNNNNNNYNNNNNNNN", "0/0.2 0/0.2 0/0.2 0/0.2 0/0.2 0/0.2 0/0.2 0/0.2 0/0.2 0/0.8 0/0.2", "-21")>
     Public Sub TrendFamiliesRaiseTheirCorrectiveActions(ByVal s_Flags As String, ByVal s_Samples As String, ByVal s_Trends As String, Optional ByVal s_Machine As String = "M1")
         TestDb.Fresh("OPCServer")
         SamplePipelineTests.Seed()
@@ -82,7 +83,9 @@ Public Class AlarmTrendTests
                                            Next
                                        End Sub)
         For Each s_Trend In s_Trends.Split(" "c)
-            Assert.NotEmpty(TestDb.Rows("Select 1 from CorrectiveAction where Trend = ? and RootCause = 'RC'", CInt(s_Trend)))
+            ' A trend written -N must not be raised.
+            Dim r = TestDb.Rows("Select 1 from CorrectiveAction where Trend = ? and RootCause = 'RC'", Math.Abs(CInt(s_Trend)))
+            If s_Trend.StartsWith("-") Then Assert.Empty(r) Else Assert.NotEmpty(r)
         Next
         Assert.Equal(s_Samples.Split(" "c).Length, TestDb.Rows("Select 1 from JobSample where MachineNo = ?", s_Machine).Count)
         Assert.Empty(TestDb.Messages)
