@@ -218,17 +218,17 @@ ERR_CalculateLimits:
     Private Sub CalculateXBarRLimits()
         On Error GoTo ERR_CalculateXBarRLimits
         Dim i_lclCTR As Short
-        Dim i_lclForCp As Integer
-        Dim i_lclForCpk As Integer
+        Dim i_lclForCp As Double
+        Dim i_lclForCpk As Double
         Dim rst_lclMean As ADODB.Recordset
-        Dim rst_lclXBarRHeader As ADODB.Recordset
+        Dim rst_lclXBarRHeader As New ADODB.Recordset
         Dim fld_lclField As ADODB.Field
         i_lclCTR = 0
         i_lclForCp = 0
         i_lclForCpk = 0
         ' This query has no StationNo filter, so header rows from every station are recalculated,
         ' in chart serial order.
-        rst_lclXBarRHeader = db.Execute("Select * from XBarRHeader " & " order by ChartSerialNumber")
+        rst_lclXBarRHeader.Open("Select * from XBarRHeader " & " order by ChartSerialNumber", db, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If rst_lclXBarRHeader.RecordCount > 0 Then
             rst_lclXBarRHeader.MoveFirst()
             For i_lclCTR = 0 To rst_lclXBarRHeader.RecordCount - 1
@@ -254,26 +254,22 @@ ERR_CalculateLimits:
                     rst_lclXBarRHeader.Fields("RBar").Value = rst_lclMean.Fields(1).Value                                                                                   ' Rbar
 
                     ' A zero R bar would make the estimated sigma (R bar / D2) zero, so the
-                    ' capability division is skipped. The two Integer values then keep whatever
-                    ' they held from the previous header.
+                    ' capability is then left as stored.
                     If rst_lclMean.Fields(1).Value <> 0 Then
                         ' Cp is recomputed only when the stored cp is nonzero.
                         If rst_lclXBarRHeader.Fields("cp").Value <> 0 Then
                             rst_lclXBarRHeader.Fields("cp").Value = (rst_lclXBarRHeader.Fields("USLValue").Value - rst_lclXBarRHeader.Fields("LSLvalue").Value) / (6 * (rst_lclMean.Fields(1).Value / s_lclD2))
                         End If
-                        ' CInt rounds only the numerator, and assigning the quotient to an Integer
-                        ' rounds again. For example, X double bar 10.4, LSL 8, R bar 1 and D2 2
-                        ' give sigma 0.5, then CInt(2.4) = 2, then 2 / 1.5 = 1.33, which is stored
-                        ' as 1.
-                        i_lclForCpk = CInt(rst_lclMean.Fields(0).Value - rst_lclXBarRHeader.Fields("LSLvalue").Value) / (3 * (rst_lclMean.Fields(1).Value / s_lclD2))
-                        i_lclForCp = CInt(rst_lclXBarRHeader.Fields("USLValue").Value - rst_lclMean.Fields(0).Value) / (3 * (rst_lclMean.Fields(1).Value / s_lclD2))
-                    End If
-                    ' The smaller one-sided value overwrites the cp set just above, so the stored
-                    ' cp is always this whole-number minimum.
-                    If i_lclForCpk < i_lclForCp Then
-                        rst_lclXBarRHeader.Fields("cp").Value = i_lclForCpk
-                    Else
-                        rst_lclXBarRHeader.Fields("cp").Value = i_lclForCp
+                        ' For example, X double bar 10.4, LSL 8, R bar 1 and D2 2 give sigma 0.5
+                        ' and 2.4 / 1.5 = 1.6 for the lower side.
+                        i_lclForCpk = (rst_lclMean.Fields(0).Value - rst_lclXBarRHeader.Fields("LSLvalue").Value) / (3 * (rst_lclMean.Fields(1).Value / s_lclD2))
+                        i_lclForCp = (rst_lclXBarRHeader.Fields("USLValue").Value - rst_lclMean.Fields(0).Value) / (3 * (rst_lclMean.Fields(1).Value / s_lclD2))
+                        ' The smaller one-sided value is the cpk.
+                        If i_lclForCpk < i_lclForCp Then
+                            rst_lclXBarRHeader.Fields("cpk").Value = i_lclForCpk
+                        Else
+                            rst_lclXBarRHeader.Fields("cpk").Value = i_lclForCp
+                        End If
                     End If
                     rst_lclXBarRHeader.Update()
                     ' The record only advances inside this block, after Update has written the new
@@ -293,10 +289,10 @@ ERR_CalculateXBarRLimits:
     Private Sub CalculateXBarSLimits()
         On Error GoTo ERR_CalculateXBarSLimits
         Dim i_lclCTR As Short
-        Dim i_lclForCp As Integer
-        Dim i_lclForCpk As Integer
+        Dim i_lclForCp As Double
+        Dim i_lclForCpk As Double
         Dim rst_lclMean As ADODB.Recordset
-        Dim rst_lclXBarSHeader As ADODB.Recordset
+        Dim rst_lclXBarSHeader As New ADODB.Recordset
 
 
         Dim fld_lclField As ADODB.Field
@@ -306,7 +302,7 @@ ERR_CalculateXBarRLimits:
 
 
         ' As with XBarRHeader, rows of all stations are read, not just this one.
-        rst_lclXBarSHeader = db.Execute(" Select * from XBarSHeader order by ChartSerialNumber")
+        rst_lclXBarSHeader.Open(" Select * from XBarSHeader order by ChartSerialNumber", db, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rst_lclXBarSHeader.RecordCount > 0 Then
             rst_lclXBarSHeader.MoveFirst()
@@ -335,15 +331,15 @@ ERR_CalculateXBarRLimits:
                         If rst_lclXBarSHeader.Fields("cp").Value <> 0 Then
                             rst_lclXBarSHeader.Fields("cp").Value = (rst_lclXBarSHeader.Fields("USLValue").Value - rst_lclXBarSHeader.Fields("LSLvalue").Value) / (6 * (rst_lclMean.Fields(1).Value / s_lclD2))
                         End If
-                        ' The same rounding and minimum rule as the R chart apply here, with S bar
-                        ' / D2 as sigma.
-                        i_lclForCpk = CInt(rst_lclMean.Fields(0).Value - rst_lclXBarSHeader.Fields("LSLvalue").Value) / (3 * (rst_lclMean.Fields(1).Value / s_lclD2))
-                        i_lclForCp = CInt(rst_lclXBarSHeader.Fields("USLValue").Value - rst_lclMean.Fields(0).Value) / (3 * (rst_lclMean.Fields(1).Value / s_lclD2))
-                    End If
-                    If i_lclForCpk < i_lclForCp Then
-                        rst_lclXBarSHeader.Fields("cp").Value = i_lclForCpk
-                    Else
-                        rst_lclXBarSHeader.Fields("cp").Value = i_lclForCp
+                        ' The same minimum rule as the R chart applies here, with S bar / D2 as
+                        ' sigma.
+                        i_lclForCpk = (rst_lclMean.Fields(0).Value - rst_lclXBarSHeader.Fields("LSLvalue").Value) / (3 * (rst_lclMean.Fields(1).Value / s_lclD2))
+                        i_lclForCp = (rst_lclXBarSHeader.Fields("USLValue").Value - rst_lclMean.Fields(0).Value) / (3 * (rst_lclMean.Fields(1).Value / s_lclD2))
+                        If i_lclForCpk < i_lclForCp Then
+                            rst_lclXBarSHeader.Fields("cpk").Value = i_lclForCpk
+                        Else
+                            rst_lclXBarSHeader.Fields("cpk").Value = i_lclForCp
+                        End If
                     End If
                     rst_lclXBarSHeader.Update()
                     rst_lclXBarSHeader.MoveNext()
