@@ -190,16 +190,19 @@ Herr:
         End If
         'Calculating  (Rectifing Error no : '2775)
         d_lclUSPPLH = CDbl(FormatNumber((USLValue - Mean) / StdDev, 2))
-        ' A z beyond 8 or -8 on either side returns 0 for the whole result, as does a zero StdDev.
+        ' A zero StdDev returns 0. A z beyond 8 puts no defect on its side, and one beyond -8 puts
+        ' all of them there.
         If d_lclUSPPLH > 8 Or d_lclUSPPLH < -8 Then ''001
-            Exit Function
+            d_lclUSPPLH = IIf(d_lclUSPPLH > 8, 0, 100)
+        Else
+            d_lclUSPPLH = CalZUpperZLower(d_lclUSPPLH) ''001
         End If
-        d_lclUSPPLH = CalZUpperZLower(d_lclUSPPLH) ''001
         d_lclLSPPLH = CDbl(FormatNumber((Mean - LSLvalue) / StdDev, 2))
         If d_lclLSPPLH > 8 Or d_lclLSPPLH < -8 Then ''001
-            Exit Function
+            d_lclLSPPLH = IIf(d_lclLSPPLH > 8, 0, 100)
+        Else
+            d_lclLSPPLH = CalZUpperZLower(d_lclLSPPLH) ''001
         End If
-        d_lclLSPPLH = CalZUpperZLower(d_lclLSPPLH) ''001
         ' Each side is a percentage, so multiplying by 10000 gives parts per million: 0.5 + 0.5
         ' percent gives 10000.
         Return (d_lclUSPPLH + d_lclLSPPLH) * 10000
@@ -379,8 +382,9 @@ Herr:
         s_lclUaQty = s_lclTempB1 * s_lclTempB2 - s_lclTempA * s_lclTempBQty
         s_lclTempUa = ((d_XFirstLinePt1 - d_XSecondLinePt1) * s_lclTempBQty + (d_YSecondLinePt1 - d_YFirstLinePt1) * s_lclTempB2) / s_lclUaQty ' ( X1 + Ua*ChgInXLine1 , y1 + Ua*ChgInYline1 ) = ( X2 + Va*ChgInXline2 , Y2 + Va*ChgInYline2 )
 
-        ' Only an error raised in the division sets this marker; 10^38 still fits in a Single.
-        If Err.Number Then
+        ' Parallel lines (a zero divisor) set this marker, as does an error in the division; 10^38
+        ' still fits in a Single.
+        If Err.Number Or s_lclUaQty = 0 Then
             s_lclInterx = 10 ^ 38
             s_lclIntery = 10 ^ 38
             Exit Sub
