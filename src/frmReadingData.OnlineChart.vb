@@ -112,9 +112,8 @@ ErrPart:
                     If Trim(s_lclRegCalCtrlLimitForAngle) <> "" Then Exit Sub
                 End If
                 ' Limits are recalculated only on every Nth sample. With an interval of 5, that is
-                ' samples 5, 10, 15 and so on. A zero interval here raises an error that goes to
-                ' ErrPart.
-                If l_lclSampleCount Mod i_lclReCalcLimitAfterSamples = 0 Then
+                ' samples 5, 10, 15 and so on. A zero interval recalculates none, as below.
+                If i_lclReCalcLimitAfterSamples > 0 AndAlso l_lclSampleCount Mod i_lclReCalcLimitAfterSamples = 0 Then
                     ' Taking X̿ = 50, R̄ = 2 and A2 = 0.577, UCL = 51.154 and LCL = 48.846. Each
                     ' limit is rounded to the parameter precision right after it is computed.
                     d_lclUCL = d_lclXDoubleBar + (d_lclA2 * d_lclRangeBar)
