@@ -20,6 +20,7 @@ Imports Microsoft.VisualBasic.Compatibility
 Friend Class FrmFurnace
     Private cPQMS As New clsCommon
     Dim b_lclFurnaceStop As Boolean
+    Dim b_lclActivated As Boolean 'set on the first activation after FurnaceStatus, so later ones keep the user's entry
     Private Sub FrmFurnace_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         Err.Clear()
         On Error GoTo err_handler
@@ -32,8 +33,10 @@ err_handler:
     Private Sub FrmFurnace_Activated(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Activated
         Err.Clear()
         On Error GoTo err_handler
-        ' Activated fires every time the form regains focus, not only on first show, so the
-        ' pickers are set back to now on each activation.
+        ' Activated fires every time the form regains focus (e.g. after a message box), so the
+        ' pickers are set to now only on the first activation after FurnaceStatus.
+        If b_lclActivated = True Then Exit Sub
+        b_lclActivated = True
         If b_lclFurnaceStop = True Then 'if form is being opened for furnace stop
             Call EnableDisableControl(True, False)
             Me.DTPFurStopDate.Value = System.DateTime.Now
@@ -314,6 +317,7 @@ EventExitSub:
             Err.Clear()
             On Error GoTo err_handler
             b_lclFurnaceStop = Value
+            b_lclActivated = False
             Exit Property
 err_handler:
             Call DisplayError(Err.Number, Err.Description)

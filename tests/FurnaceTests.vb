@@ -40,6 +40,8 @@ Public Class FurnaceTests
                      f.DTPFurStopTime.Value = #9:00:00 AM#
                      Type(f.txtFurStopRemarks, "gas#")
                      f.cmdOK.PerformClick()
+                     ' The message box closes and the form is active again; the picked date stays.
+                     TestDb.Activate(f)
                      f.DTPFurStopTime.Value = #11:00:00 AM#
                      f.cmdOK.PerformClick()
                  End Sub)
