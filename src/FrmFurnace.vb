@@ -98,9 +98,7 @@ err_handler:
                     End If
                 End If
             End If
-            ' The date is turned into text and parsed back by CDate, so it depends on the system
-            ' culture reading MM/dd/yyyy.
-            d_CurrentDate = CDate(Format(System.DateTime.Now, "MM/dd/yyyy") & " " & TimeOfDay)
+            d_CurrentDate = System.DateTime.Now
             'check if furnace stop date<=current date
             If DateDiff(VB.DateInterval.Day, d_CurrentDate, CDate(Me.DTPFurStopDate.Value)) > 0 Then 'Error message will be raised if stop date given is more than current date
                 RaiseErrorsMultiLang(PROQMSErrorsMultiLang.MsgShdNotBeGtThanCrDate, objLanguage.GetResString(4064))
@@ -158,7 +156,7 @@ err_handler:
             End If
             ' Despite its name, this now holds the current date and time, used to reject a start
             ' in the future.
-            d_LastStopDate = CDate(Format(System.DateTime.Now, "MM/dd/yyyy") & " " & TimeOfDay)
+            d_LastStopDate = System.DateTime.Now
             If DateDiff(VB.DateInterval.Day, d_LastStopDate, CDate(Me.DTPFurStartDate.Value)) > 0 Then 'Error message will be raised if current date is less than Start  date
                 RaiseErrorsMultiLang(PROQMSErrorsMultiLang.MsgShdNotBeGtThanCrDate, objLanguage.GetResString(4066))
                 Me.DTPFurStartDate.Focus()
