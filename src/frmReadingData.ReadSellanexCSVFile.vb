@@ -432,10 +432,10 @@ Partial Friend Class frmReadingData
                         lblFileName.Visible = True
                         lblFileStatus.Visible = True
                         lblFileStatus.Text = ((iRowCount + 1) & " / " & Temp & " ") & objLanguage.GetResString(2382)
-                        ' Step is rounded to a whole number, so with Maximum 100 and 3 tables each
-                        ' table adds 33.
+                        ' The bar shows the share of tables done, so a rounded step (17 for 6
+                        ' tables) cannot carry it past Maximum: 3 of 6 tables gives Value 50.
                         PBarFileStatus.Step = PBarFileStatus.Maximum / Temp
-                        PBarFileStatus.Value = PBarFileStatus.Value + PBarFileStatus.Step
+                        PBarFileStatus.Value = CInt((iRowCount + 1) / Temp * PBarFileStatus.Maximum)
                         lblFileName.Text = ArrayFileData(iRowCount, 0)
                         lblFileName.Refresh() 'Add code for  progerssbar 29/04/2011
                         lblFileStatus.Refresh() 'Add code for  progerssbar 29/04/2011

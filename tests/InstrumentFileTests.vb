@@ -3,9 +3,9 @@ Imports System.IO
 
 ''' <summary>Mirabex PFocus and WhirlPool: instrument files of a ticked job become readings.</summary>
 Public Class InstrumentFileTests
-    ''' <summary>A ticked job whose parameters read instrument s_Instrument through interface s_Interface, the instrument's folder (name after a backslash, as the code cuts it) last scanned at s_LastScan.</summary>
-    Private Function Setup(ByVal s_Interface As String, ByVal s_Instrument As String, ByVal s_LastScan As String, ByVal i_Map1 As Integer, ByVal i_Map2 As Integer) As String
-        TestDb.SeedJobs(1, 2)
+    ''' <summary>i_Jobs ticked jobs whose parameters read instrument s_Instrument through interface s_Interface, the instrument's folder (name after a backslash, as the code cuts it) last scanned at s_LastScan.</summary>
+    Private Function Setup(ByVal s_Interface As String, ByVal s_Instrument As String, ByVal s_LastScan As String, ByVal i_Map1 As Integer, ByVal i_Map2 As Integer, Optional ByVal i_Jobs As Integer = 1) As String
+        TestDb.SeedJobs(i_Jobs, 2)
         TestDb.Exec("insert into InstrumentInterface (InterfaceCode) values (?)", s_Interface)
         TestDb.Exec("insert into InstrumentType (InstrumentType, InterfaceCode) values ('IT1', ?)", s_Interface)
         TestDb.Exec("update JobParameter set InstrumentNo = ?, InstrumentType = 'IT1'", s_Instrument)
@@ -20,10 +20,10 @@ Public Class InstrumentFileTests
         Return Path.Combine(s_Dir, s_Instrument)
     End Function
 
-    ''' <summary>Opens the reading screen on job 1 (activation, then the grid timer it starts), clicks Scan and lets the scan timer tick.</summary>
-    Private Sub Scan()
+    ''' <summary>Opens the reading screen on jobs 1 to i_Jobs (activation, then the grid timer it starts), clicks Scan and lets the scan timer tick.</summary>
+    Private Sub Scan(Optional ByVal i_Jobs As Integer = 1)
         Dim f As New frmReadingData
-        f.s_lclJobSerialNo = New String() {"1"}
+        f.s_lclJobSerialNo = Enumerable.Range(1, i_Jobs).Select(Function(n) CStr(n)).ToArray()
         TestDb.Open(f)
         TestDb.Scan(f)
         f.Dispose()
@@ -70,6 +70,20 @@ Public Class InstrumentFileTests
         Dim d_Read As Date = Today.AddHours(9).AddMinutes(5)
         Assert.Equal({"PC1 10.02 " & d_Read, "PC2 10.03 " & d_Read}, r.Cast(Of DataRow).Select(Function(x) x(0) & " " & CStr(x(1)) & " " & CDate(x(2))))
         Assert.Equal(d_Read, TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
+        Assert.Empty(TestDb.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub SixJobsOnOneInstrumentAllGetReadings()
+        TestDb.Fresh("MirabexPFocus")
+        Dim s_Folder As String = Setup("TXTWABC", "TXTWABC", Format(Today, "MM/dd/yyyy") & " 09:00:00 AM", 3, 4, 6)
+        Dim s_Today As String = Format(Today, "d.M.yyyy")
+        File.WriteAllLines(Path.Combine(s_Folder, s_Today & ".txt"), {"Date" & vbTab & "Time" & vbTab & "A" & vbTab & "B", s_Today & vbTab & "09:05:00" & vbTab & "0.02" & vbTab & "0.03"})
+
+        ' Six job rows: the progress bar stays within its maximum up to the last one.
+        Scan(6)
+
+        Assert.Equal({1, 2, 3, 4, 5, 6}, TestDb.Rows("select distinct JobSerialNo from JobReading order by JobSerialNo").Cast(Of DataRow).Select(Function(x) CInt(x(0))))
         Assert.Empty(TestDb.Messages)
     End Sub
 
