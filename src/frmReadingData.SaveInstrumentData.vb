@@ -370,9 +370,13 @@ Partial Friend Class frmReadingData
                                         End If
                                         ' The move runs only after ReadFileData has read the copy,
                                         ' so the source file stays in place while it is read.
-                                        ' File.Move fails if the target name already exists in
-                                        ' this month's folder, and the Catch then ends the whole
-                                        ' pass.
+                                        ' A file of the same name already in this month's folder
+                                        ' sends this one to a subfolder named from the current
+                                        ' time, as ReadSellanexCSVFile does.
+                                        If System.IO.File.Exists(s_HistoryDirectoryName & "\" & s_FileList(k).ToString) Then
+                                            s_HistoryDirectoryName = s_HistoryDirectoryName & "\" & VB6.Format(Now, "dd") & VB6.Format(Now, "mmm") & VB6.Format(Now, "yyyy") & VB6.Format(Now, "hh") & Minute(Now) & VB6.Format(Now, "ss")
+                                            My.Computer.FileSystem.CreateDirectory(s_HistoryDirectoryName)
+                                        End If
                                         System.IO.File.Move(arr_ShareFolder(i, 0).ToString & "\" & s_FileList(k).ToString, s_HistoryDirectoryName & "\" & s_FileList(k).ToString)
                                     End If
 

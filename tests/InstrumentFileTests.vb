@@ -113,6 +113,15 @@ Public Class InstrumentFileTests
             Assert.Empty(Directory.GetFiles(s_Folder))
             Assert.Equal(4, Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HistoryFiles", "WP01", Format(Today, "MMMyyyy"))).Length)
             Assert.Empty(TestDb.Messages)
+
+            ' run1.xls written again this month goes to a subfolder of the month named from the time.
+            Dim s_Month As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HistoryFiles", "WP01", Format(Today, "MMMyyyy"))
+            File.Copy(Path.Combine(TestDb.Repo, "tests", "data", "whirlpool.xls"), Path.Combine(s_Folder, "run1.xls"))
+            File.SetLastWriteTime(Path.Combine(s_Folder, "run1.xls"), Now.AddMinutes(-10))
+            Scan()
+            Assert.Empty(Directory.GetFiles(s_Folder))
+            Assert.Equal(2, Directory.GetFiles(s_Month, "run1.xls", SearchOption.AllDirectories).Length)
+            Assert.Empty(TestDb.Messages)
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = c_Culture
         End Try
