@@ -58,32 +58,20 @@ Public Class InstrumentFileTests
     <Fact>
     Public Sub TxtWabcFileOfTodayBecomesReadings()
         TestDb.Fresh("MirabexPFocus")
-        Dim s_Folder As String = Setup("TXTWABC", "TXTWABC", Format(Today, "MM/dd/yyyy") & " 09:00:00 AM", 3, 4)
+        ' Six jobs on the instrument: the progress bar stays within its maximum up to the last one.
+        Dim s_Folder As String = Setup("TXTWABC", "TXTWABC", Format(Today, "MM/dd/yyyy") & " 09:00:00 AM", 3, 4, 6)
         ' Today's file, named d.M.yyyy: a header line, then tab-separated rows of date (d.M.yyyy),
         ' time and one value per parameter.
         Dim s_Today As String = Format(Today, "d.M.yyyy")
         File.WriteAllLines(Path.Combine(s_Folder, s_Today & ".txt"), {"Date" & vbTab & "Time" & vbTab & "A" & vbTab & "B", s_Today & vbTab & "09:05:00" & vbTab & "0.02" & vbTab & "0.03"})
 
-        Scan()
-
-        Dim r = TestDb.Rows("select PartParaCode, Reading, ReadingDate from JobReading order by PartParaCode")
-        Dim d_Read As Date = Today.AddHours(9).AddMinutes(5)
-        Assert.Equal({"PC1 10.02 " & d_Read, "PC2 10.03 " & d_Read}, r.Cast(Of DataRow).Select(Function(x) x(0) & " " & CStr(x(1)) & " " & CDate(x(2))))
-        Assert.Equal(d_Read, TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
-        Assert.Empty(TestDb.Messages)
-    End Sub
-
-    <Fact>
-    Public Sub SixJobsOnOneInstrumentAllGetReadings()
-        TestDb.Fresh("MirabexPFocus")
-        Dim s_Folder As String = Setup("TXTWABC", "TXTWABC", Format(Today, "MM/dd/yyyy") & " 09:00:00 AM", 3, 4, 6)
-        Dim s_Today As String = Format(Today, "d.M.yyyy")
-        File.WriteAllLines(Path.Combine(s_Folder, s_Today & ".txt"), {"Date" & vbTab & "Time" & vbTab & "A" & vbTab & "B", s_Today & vbTab & "09:05:00" & vbTab & "0.02" & vbTab & "0.03"})
-
-        ' Six job rows: the progress bar stays within its maximum up to the last one.
         Scan(6)
 
         Assert.Equal({1, 2, 3, 4, 5, 6}, TestDb.Rows("select distinct JobSerialNo from JobReading order by JobSerialNo").Cast(Of DataRow).Select(Function(x) CInt(x(0))))
+        Dim r = TestDb.Rows("select PartParaCode, Reading, ReadingDate from JobReading where JobSerialNo = 1 order by PartParaCode")
+        Dim d_Read As Date = Today.AddHours(9).AddMinutes(5)
+        Assert.Equal({"PC1 10.02 " & d_Read, "PC2 10.03 " & d_Read}, r.Cast(Of DataRow).Select(Function(x) x(0) & " " & CStr(x(1)) & " " & CDate(x(2))))
+        Assert.Equal(d_Read, TestDb.Rows("select LastScanDateTime from ConfigureFolderPath")(0)(0))
         Assert.Empty(TestDb.Messages)
     End Sub
 
