@@ -537,7 +537,8 @@ Partial Friend Class frmReadingData
 								' returned beyond that count are passed over without being saved.
 								If l_noofrec <= l_reqtimdiff - 1 Then
 									' When the server returned fewer values than expected,
-									' timestamps count from the window end and the first value
+									' timestamps count back from the window end, one averaging
+									' step per index (index 0 at the end), and the first value
 									' handled sets l_BlankLine, so the gap is logged below.
 									' Otherwise they count from the window start.
 									If l_reqtimdiff > UBound(l_ReadValue) Then
@@ -549,7 +550,7 @@ Partial Friend Class frmReadingData
 										l_BlankLine = False
 										If l_noofrec = UBound(l_ReadValue) Then
 											l_BlankLine = True
-											l_RqstTagCounter = l_RqstTagCounter + l_FirstAgType - l_noofrec
+											l_RqstTagCounter = l_RqstTagCounter - l_noofrec * l_FirstAgType
 										Else
 											l_RqstTagCounter = l_RqstTagCounter + l_FirstAgType
 										End If
