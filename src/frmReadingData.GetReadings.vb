@@ -205,8 +205,8 @@ GetReadings_Error:
 	''' <summary>
 	''' Splits each parameter's readings into samples of i_lclSampleSize consecutive rows, in
 	''' SampleNo and ReadingSerialNo order. It takes each sample's median and sets the median chart
-	''' limits. The centre line is the average of the sample medians. No constants are fetched here,
-	''' so s_lclA2Median is whatever the last FetchStatsConstants call loaded.
+	''' limits. The centre line is the average of the sample medians. The constants are fetched for
+	''' each parameter's own sample size.
 	''' </summary>
 	Private Sub CalculateMedian()
 		
@@ -275,6 +275,7 @@ GetReadings_Error:
                 ' Assign Sample Size and Precision to variable
                 i_lclPrecisionInd = j_lclJobs(i_JobsCount).JobPrameters(i_MedianNo).i_PrecisionInd + 1
                 i_lclSampleSize = j_lclJobs(i_JobsCount).JobPrameters(i_MedianNo).i_SampleSize
+                FetchStatsConstants()
 
                 ' Assign Sum Range of X Bar and Median
                 sumRange = j_lclJobs(i_JobsCount).JobPrameters(i_MedianNo).d_RangeSum
@@ -307,9 +308,8 @@ GetReadings_Error:
                     ' reading counter is already 1 when first compared.
                     s_TotalSamples = 0
                 Else
-                    ' Assigning to Short rounds to the nearest whole number, with halves to even.
-                    ' Twelve readings in samples of 5 give 2.4, so 2.
-                    s_TotalSamples = s_SampleNo_Reading / i_lclSampleSize
+                    ' Only full samples get a median: 13 readings in samples of 5 give 2.
+                    s_TotalSamples = s_SampleNo_Reading \ i_lclSampleSize
                 End If
 
                 ' ReDeclare Medians Array for storing Medians
