@@ -432,9 +432,7 @@ Partial Friend Class frmReadingData
                         lblFileName.Visible = True
                         lblFileStatus.Visible = True
                         lblFileStatus.Text = ((iRowCount + 1) & " / " & Temp & " ") & objLanguage.GetResString(2382)
-                        ' The bar shows the share of tables done, so a rounded step (17 for 6
-                        ' tables) cannot carry it past Maximum: 3 of 6 tables gives Value 50.
-                        PBarFileStatus.Step = PBarFileStatus.Maximum / Temp
+                        ' The bar shows the share of tables done: 3 of 6 tables gives Value 50.
                         PBarFileStatus.Value = CInt((iRowCount + 1) / Temp * PBarFileStatus.Maximum)
                         lblFileName.Text = ArrayFileData(iRowCount, 0)
                         lblFileName.Refresh() 'Add code for  progerssbar 29/04/2011

@@ -83,9 +83,7 @@ Partial Friend Class frmReadingData
 						lblFileName.Visible = True
 						lblFileStatus.Visible = True
 						lblFileStatus.Text = j + 1 & " / " & dtSet.Tables(0).Rows.Count & " " & objLanguage.GetResString(2382)
-						' The bar shows the share of job rows done, so a rounded step (17 for 6
-						' rows) cannot carry it past Maximum: 3 of 6 rows gives Value 50.
-						PBarFileStatus.Step = PBarFileStatus.Maximum / dtSet.Tables(0).Rows.Count
+						' The bar shows the share of job rows done: 3 of 6 rows gives Value 50.
 						PBarFileStatus.Value = CInt((j + 1) / dtSet.Tables(0).Rows.Count * PBarFileStatus.Maximum)
 						lblFileName.Refresh()
 						lblFileStatus.Refresh()
